@@ -1,0 +1,35 @@
+''' <summary>The main MDI window: its Screens menu opens each top-level screen as an MDI child.</summary>
+Public Class MainWindow
+    Inherits Form
+
+    Private ReadOnly screensMenu As New ToolStripMenuItem("&Screens")
+
+    Public Sub New()
+        Text = "Office Activities"
+        IsMdiContainer = True
+        WindowState = FormWindowState.Maximized
+        Dim menu As New MenuStrip()
+        menu.Items.Add(screensMenu)
+        MainMenuStrip = menu
+        Controls.Add(menu)
+    End Sub
+
+    ''' <summary>The screens the menu opens, by caption.</summary>
+    Public ReadOnly Property Screens As ToolStripItemCollection
+        Get
+            Return screensMenu.DropDownItems
+        End Get
+    End Property
+
+    ''' <summary>Opens a screen as an MDI child of this window.</summary>
+    Public Function OpenScreen(ByVal screen As Form) As Form
+        screen.MdiParent = Me
+        screen.Show()
+        Return screen
+    End Function
+
+    Private Sub AddScreen(ByVal caption As String, ByVal create As Func(Of Form))
+        screensMenu.DropDownItems.Add(caption, Nothing, Sub() OpenScreen(create()))
+    End Sub
+
+End Class

@@ -1,0 +1,36 @@
+Imports System.Data.SqlClient
+Imports Melralin.Solutions.globals
+
+''' <summary>The program's start: reads the settings, opens the connections, sets the globals and shows the main window.</summary>
+Public Module Program
+
+    Public Sub Main()
+        Application.EnableVisualStyles()
+        Application.SetCompatibleTextRenderingDefault(False)
+        Connect()
+        Application.Run(New MainWindow())
+    End Sub
+
+    ''' <summary>Opens the three connections the screens use and sets the globals from the settings.</summary>
+    Public Sub Connect()
+        Dim settings = My.Settings
+        swglobals.gDBConnection1 = OpenConnection(settings.ConnectionString)
+        swglobals.gDBConnection2 = OpenConnection(settings.ConnectionString)
+        swglobals.gDBConnection4 = OpenConnection(settings.ConnectionString)
+        swglobals.gnEmployeeId = settings.EmployeeId
+        swglobals.gSystemOfficeId = settings.OfficeId
+        swglobals.gTimeOffset = settings.TimeOffset
+        swglobals.gNickNameRule = settings.NickNameRule
+        swglobals.gApplicationExeDirectory = AppDomain.CurrentDomain.BaseDirectory
+        If Not swglobals.gApplicationExeDirectory.EndsWith(IO.Path.DirectorySeparatorChar) Then
+            swglobals.gApplicationExeDirectory &= IO.Path.DirectorySeparatorChar
+        End If
+    End Sub
+
+    Private Function OpenConnection(ByVal connectionString As String) As SqlConnection
+        Dim connection As New SqlConnection(connectionString)
+        connection.Open()
+        Return connection
+    End Function
+
+End Module
