@@ -12,6 +12,8 @@ Public Class MainWindow
         menu.Items.Add(screensMenu)
         MainMenuStrip = menu
         Controls.Add(menu)
+        AddScreen("Test Encryption", Function() New melralin.solutions.chirowrite.officeactivities.TestEncryption())
+        AddScreen("Hash Validator", Function() New melralin.solutions.chirowrite.officeactivities.HashValidator())
     End Sub
 
     ''' <summary>The screens the menu opens, by caption.</summary>
