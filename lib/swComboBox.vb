@@ -15,10 +15,22 @@ Namespace Melralin.Solutions.swWindowControls
         Public Property ZIsKey As Boolean
         Public Property ZTableName As String
 
+        ''' <summary>An entry of a loaded list: its value (as text) and the text it shows.</summary>
+        Private Class ListItem
+            Public Value As String
+            Public Text As String
+            Public Overrides Function ToString() As String
+                Return Text
+            End Function
+        End Class
+
+        Private bLoaded As Boolean
+
         ''' <summary>
         ''' Fills the list named by ZComboBoxId: a positive id runs the SELECT in
         ''' combo_box_definitions.query_text (value first, display text second); 0 and negative ids
-        ''' take the fixed rows of combo_box_items in sort_order. Values are text, shown text is Text.
+        ''' take the fixed rows of combo_box_items in sort_order. The first entry is then selected,
+        ''' which raises SelectedIndexChanged.
         ''' </summary>
         Public Sub LoadComboBox()
             Dim reader As SqlDataReader
@@ -35,23 +47,37 @@ Namespace Melralin.Solutions.swWindowControls
                     New SqlParameter("@id", ZComboBoxId))
             End If
 
-            Dim list As New DataTable()
-            list.Columns.Add("value", GetType(String))
-            list.Columns.Add("text", GetType(String))
+            Items.Clear()
             Try
                 While reader.Read()
-                    list.Rows.Add(swglobals.sNullToEmpty(reader(0)), swglobals.sNullToEmpty(reader(1)))
+                    Items.Add(New ListItem With {.Value = swglobals.sNullToEmpty(reader(0)), .Text = swglobals.sNullToEmpty(reader(1))})
                 End While
             Finally
                 reader.Close()
             End Try
-
-            DataSource = Nothing
-            Items.Clear()
-            DisplayMember = "text"
-            ValueMember = "value"
-            DataSource = list
+            bLoaded = True
+            If Items.Count > 0 Then SelectedIndex = 0
         End Sub
+
+        ''' <summary>
+        ''' For a loaded list, the value (text) of the selected entry, Nothing when none; setting it
+        ''' selects the entry with that value, or none when no entry has it.
+        ''' </summary>
+        Public Shadows Property SelectedValue As Object
+            Get
+                If Not bLoaded Then Return MyBase.SelectedValue
+                Dim item As ListItem = TryCast(SelectedItem, ListItem)
+                If item Is Nothing Then Return Nothing
+                Return item.Value
+            End Get
+            Set(ByVal value As Object)
+                If Not bLoaded Then
+                    MyBase.SelectedValue = value
+                    Return
+                End If
+                SelectedIndex = Items.Cast(Of ListItem)().ToList().FindIndex(Function(item) item.Value = swglobals.sNullToEmpty(value))
+            End Set
+        End Property
 
     End Class
 
