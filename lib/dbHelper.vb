@@ -1,7 +1,7 @@
-Imports System.Data.SqlClient
-
 ' Stands in for the maker's database helper (Melralin.Solutions.swdbhelper.dbHelper): runs a command on
 ' one of the program's open connections.
+Imports System.Data.SqlClient
+
 Namespace Melralin.Solutions.swdbhelper
 
     Public Class dbHelper

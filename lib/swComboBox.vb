@@ -1,8 +1,8 @@
+' Stands in for the maker's combo box (Melralin.Solutions.swWindowControls.swComboBox): a ComboBox that
+' fills itself from the list that ZComboBoxId names in combo_box_definitions / combo_box_items.
 Imports System.Data.SqlClient
 Imports Melralin.Solutions.globals
 
-' Stands in for the maker's combo box (Melralin.Solutions.swWindowControls.swComboBox): a ComboBox that
-' fills itself from the list that ZComboBoxId names in combo_box_definitions / combo_box_items.
 Namespace Melralin.Solutions.swWindowControls
 
     Public Class swComboBox

@@ -1,7 +1,7 @@
-Imports Melralin.Solutions.swWindowControls
-
 ' Stands in for the maker's standard screen (Melralin.Solutions.swfrmStandard.swfrmStandard): the base
 ' form of every screen, with the command panel down its left side and a Close button on it.
+Imports Melralin.Solutions.swWindowControls
+
 Namespace Melralin.Solutions.swfrmStandard
 
     Public Class swfrmStandard
@@ -23,6 +23,9 @@ Namespace Melralin.Solutions.swfrmStandard
             myDataset = New DataSet()
             pnlStandard.SuspendLayout()
             SuspendLayout()
+
+            ' The font the screens' Designer sizes (AutoScaleBaseSize 7 x 17) were made with.
+            Font = New Font("Microsoft Sans Serif", 11.25!)
 
             swButtonClose.Location = New Point(8, 8)
             swButtonClose.Name = "swButtonClose"

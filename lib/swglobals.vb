@@ -1,3 +1,5 @@
+' Stands in for the maker's globals module (Melralin.Solutions.globals.swglobals): the globals the start
+' sets and the helpers the screens share.
 Imports System.Data.SqlClient
 Imports System.IO
 Imports System.Net.Mail
@@ -184,6 +186,7 @@ Namespace Melralin.Solutions.globals
         ''' E-mails data as an attachment named attachmentName, through the mail server in
         ''' system_settings. Shows what went wrong and returns False when it can't.
         ''' </summary>
+        ''' <param name="patientId">The patient the mail is about (0: none); sending does not use it.</param>
         Public Function SendAttachment(ByVal patientId As Integer, ByVal sendTo As String, ByVal cc As String,
                                        ByVal subject As String, ByVal body As String, ByVal data As Byte(),
                                        ByVal attachmentName As String) As Boolean
