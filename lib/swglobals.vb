@@ -11,7 +11,7 @@ Namespace Melralin.Solutions.globals
         Public gnEmployeeId As Integer
         Public gSystemOfficeId As Integer
         Public gTimeOffset As Integer
-        Public gNickNameRule As Integer
+        Public gNickNameRule As String = ""
         Public gApplicationExeDirectory As String = ""
 
     End Module

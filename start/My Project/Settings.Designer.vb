@@ -50,10 +50,10 @@ Namespace My
         End Property
 
         <Global.System.Configuration.ApplicationScopedSettingAttribute(),
-         Global.System.Configuration.DefaultSettingValueAttribute("0")>
-        Public ReadOnly Property NickNameRule() As Integer
+         Global.System.Configuration.DefaultSettingValueAttribute("Replace")>
+        Public ReadOnly Property NickNameRule() As String
             Get
-                Return CType(Me("NickNameRule"), Integer)
+                Return CType(Me("NickNameRule"), String)
             End Get
         End Property
     End Class
