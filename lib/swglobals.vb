@@ -18,7 +18,7 @@ Namespace Melralin.Solutions.globals
         Public gnEmployeeId As Integer
         Public gSystemOfficeId As Integer
         Public gTimeOffset As Integer
-        Public gNickNameRule As Integer
+        Public gNickNameRule As String = ""
         Public gApplicationExeDirectory As String = ""
         ''' <summary>The program's data folder (it holds output\), ending in a separator.</summary>
         Public gApplicationDirectory As String = ""
