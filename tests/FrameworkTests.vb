@@ -8,23 +8,23 @@ Imports Melralin.Solutions.swdbhelper
 Imports Melralin.Solutions.swWindowControls
 Imports melralin.solutions.chirowrite.officeactivities
 
-''' <summary>A test that needs the SQL Server stand-in: skipped while nothing listens on its port.</summary>
-Public Class DatabaseFactAttribute
-    Inherits FactAttribute
-
-    Public Sub New()
-        Try
-            Using client As New TcpClient()
-                client.Connect("127.0.0.1", 14330)
-            End Using
-        Catch ex As SocketException
-            Skip = "The SQL Server stand-in is not running on port 14330."
-        End Try
-    End Sub
-
-End Class
-
 Public Class FrameworkTests
+
+    ''' <summary>A test that needs the SQL Server stand-in: skipped while nothing listens on its port.</summary>
+    Public Class DatabaseFactAttribute
+        Inherits FactAttribute
+
+        Public Sub New()
+            Try
+                Using client As New TcpClient()
+                    client.Connect("127.0.0.1", 14330)
+                End Using
+            Catch ex As SocketException
+                Skip = "The SQL Server stand-in is not running on port 14330."
+            End Try
+        End Sub
+
+    End Class
 
     Private Shared bConnected As Boolean
 
