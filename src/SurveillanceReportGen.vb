@@ -2,7 +2,6 @@ Imports System.Data.SqlClient
 Imports Melralin.Solutions.globals.swglobals
 Imports Melralin.Solutions.swdbhelper
 Imports System.IO
-Imports System.String
 ''' <summary>
 ''' Lists matching visits for the chosen diagnoses and dates, and exports one visit as a
 ''' surveillance HL7 message. Rows are loaded in LoadComplete; the export runs from pbExport.
