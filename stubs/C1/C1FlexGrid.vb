@@ -41,6 +41,7 @@ Namespace C1.Win.C1FlexGrid
         Private _dataArea As Rectangle
 
         Private _editor As Control
+        Private _editOnMouseUp As Boolean
         Private _editRow As Integer
         Private _editCol As Integer
 
@@ -460,6 +461,7 @@ Namespace C1.Win.C1FlexGrid
         End Sub
 
         Private Sub EnsureVisible(ByVal row As Integer)
+            If Not IsHandleCreated Then Return
             EnsureLayout()
             Dim k As Integer = _scrollRows.IndexOf(row)
             If k < 0 Then Return
@@ -693,6 +695,7 @@ Namespace C1.Win.C1FlexGrid
             If e.Button <> MouseButtons.Left Then Return
             If CanFocus Then Focus()
             EndEdit(True)
+            _editOnMouseUp = False
             Dim row As Integer = HitRow(e.Y)
             Dim col As Integer = HitCol(e.X)
             If row < _rows.Fixed OrElse col < 0 Then Return
@@ -703,6 +706,15 @@ Namespace C1.Win.C1FlexGrid
             ElseIf IsCheckColumn(col) Then
                 ToggleCheck(row, col)
             ElseIf wasCurrent Then
+                _editOnMouseUp = True
+            End If
+        End Sub
+
+        ''' <summary>The edit a click asks for starts once the button is up, so the click does not take the focus back from the editor.</summary>
+        Protected Overrides Sub OnMouseUp(ByVal e As MouseEventArgs)
+            MyBase.OnMouseUp(e)
+            If _editOnMouseUp Then
+                _editOnMouseUp = False
                 StartEdit(Nothing)
             End If
         End Sub
@@ -794,7 +806,7 @@ Namespace C1.Win.C1FlexGrid
                 _editor = box
             Else
                 Dim tb As New TextBox() With {.Text = If(typed, text)}
-                tb.SelectionStart = tb.TextLength
+                If typed Is Nothing Then tb.SelectAll() Else tb.SelectionStart = tb.TextLength
                 AddHandler tb.KeyDown, AddressOf EditorKeyDown
                 _editor = tb
             End If
