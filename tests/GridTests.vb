@@ -188,6 +188,12 @@ Public Class GridTests
                 Next
             End Using
         Next
+        ' Screens whose constructors need no database find their resources under their own type.
+        For Each screen As Form In {New melralin.solutions.chirowrite.officeactivities.HealthSurveillance(),
+                                    New melralin.solutions.chirowrite.officeactivities.HealthSurveillanceReport(),
+                                    New melralin.solutions.chirowrite.officeactivities.VacReport()}
+            screen.Dispose()
+        Next
     End Sub
 
     <Fact>

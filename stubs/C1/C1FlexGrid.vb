@@ -865,6 +865,10 @@ Namespace C1.Win.C1FlexGrid
             For Each part As String In parts
                 If part.Trim().StartsWith("FixedRows:", StringComparison.OrdinalIgnoreCase) Then fixedRows = CInt(part.Trim().Substring("FixedRows:".Length))
             Next
+            EndEdit(False)
+            _row = -1
+            _col = -1
+            _rowSel = -1
             _cols.Reset(count)
             _rows.Fixed = fixedRows
             Dim captions(count - 1) As String
