@@ -382,13 +382,13 @@ Namespace C1.Win.C1FlexGrid
             Dim width As Integer = ClientSize.Width
             Dim height As Integer = ClientSize.Height
             Dim needV As Boolean = fixedHeight + rowsHeight > height
-            If needV Then width -= SystemInformation.VerticalScrollBarWidth
+            If needV Then width -= _vBar.Width
             Dim needH As Boolean = totalWidth > width
             If needH Then
-                height -= SystemInformation.HorizontalScrollBarHeight
+                height -= _hBar.Height
                 If Not needV AndAlso fixedHeight + rowsHeight > height Then
                     needV = True
-                    width -= SystemInformation.VerticalScrollBarWidth
+                    width -= _vBar.Width
                 End If
             End If
             If _extendLastCol AndAlso _visCols.Count > 0 AndAlso totalWidth < width Then
