@@ -406,7 +406,7 @@ Partial Class GeneratePatientLists
         Me.cmbRace.Size = New System.Drawing.Size(184, 26)
         Me.cmbRace.TabIndex = 61
         Me.cmbRace.ZColumnName = "status"
-        Me.cmbRace.ZComboBoxId = -9
+        Me.cmbRace.ZComboBoxId = 34
         Me.cmbRace.ZControlId = 0
         Me.cmbRace.ZDataType = Nothing
         Me.cmbRace.ZIsKey = False
