@@ -7,6 +7,7 @@ Public Class SqlServerTests
 
     Private Const ConnectionString As String = "Data Source=127.0.0.1,14330;Initial Catalog=chirowrite;User ID=sa;Password=office;Pooling=false"
     Private Const Provider As String = "9051"
+    Private Const VitalsProvider As String = "9061"
 
     Private Shared Function Open() As SqlConnection
         Dim cn As New SqlConnection(ConnectionString)
@@ -130,6 +131,157 @@ Public Class SqlServerTests
             Assert.Contains("Invalid object name 'no_such_table'", ex.Message)
             ' The connection stays usable.
             Assert.Equal(2, CInt(Rows(cn, "select 1 + 1")(0)(0)))
+        End Using
+    End Sub
+
+    ''' <summary>Rows for the measure batches: visits in 2031 by a provider of the test's own.</summary>
+    Private Shared Function Visit(cn As SqlConnection, patient As Integer, provider As String, day As String, Optional treating As String = Nothing) As Integer
+        Exec(cn, $"insert into cases (patient_id, provider_id) values ({patient}, {provider})")
+        Dim caseId = CInt(Rows(cn, "select scope_identity()")(0)(0))
+        Exec(cn, $"insert into visits (patient_id, case_id, visit_date) values ({patient}, {caseId}, '{day}')")
+        Dim visitId = CInt(Rows(cn, "select scope_identity()")(0)(0))
+        If treating IsNot Nothing Then Exec(cn, $"insert into phys_exam_daily_treatments (visit_id, treating_provider_id) values ({visitId}, {treating})")
+        Return visitId
+    End Function
+
+    <Fact>
+    Public Sub VitalSignsMeasureBatchCountsFromTheRows()
+        Using cn = Open()
+            EnsureTables(cn)
+            Dim adult = Visit(cn, NewPatient(cn, "Vitals", "1/1/1980"), VitalsProvider, "3/3/2031")
+            Exec(cn, $"insert into phy_exam_vital_men_post values ({adult}, '120', '80', '5', '10', '180')")
+            Dim weightOnly = Visit(cn, NewPatient(cn, "Vitals", "1/1/1990"), "9052", "4/4/2031", VitalsProvider)
+            Exec(cn, $"insert into phy_exam_vital_men_post (visit_id, vital_weight) values ({weightOnly}, '150')")
+            Dim infant = Visit(cn, NewPatient(cn, "Vitals", "6/1/2030"), VitalsProvider, "5/5/2031")
+            Exec(cn, $"insert into phy_exam_vital_men_post (visit_id, vital_height_feet, vital_height_inches, vital_weight) values ({infant}, '2', '1', '20')")
+            Visit(cn, NewPatient(cn, "Vitals", "1/1/1980"), "9052", "3/3/2031")
+            Visit(cn, NewPatient(cn, "Vitals", "1/1/1980"), VitalsProvider, "3/3/2030")
+            ' MeaningfulUseStatistics.MEASURE_VitalSigns10A's batch, with the form's values in it.
+            Dim p = VitalsProvider, fromDate = "1/1/2031", toDate = "12/31/2031"
+            Dim sql = "declare @nEligible int, @nPerformanceMet int, @nExcluded int, @nPerformanceNotMet int, @nReportingRate decimal(7,2), @nPerformanceRate decimal(7,2), @nPatientId int, @nCount int, @nHeightCount int, @nWeightCount int, @nBoodPressureCount int, @nTmpEligible decimal(7,2), @nTmpPerformanceMet decimal(7,2)" &
+                "declare @sNotDoingBloodPressure char(1), @sNotDoingHeightWeight char(1), @sVitalsFromAge2 char(1), @nStartAge int, @dtDateOfBirth datetime  " &
+                " select @nEligible = 0, @nPerformanceMet = 0, @nExcluded = 0, @nPerformanceNotMet = 0, @nReportingRate = 100, @nPerformanceRate = 0 " &
+                " select @sNotDoingBloodPressure = no_blood_pressure, @sNotDoingHeightWeight = no_height_weight, @sVitalsFromAge2 = vitals_from_2_years_old from mu_setup " &
+                " if  @sNotDoingBloodPressure is null or @sNotDoingBloodPressure = '' select @sNotDoingBloodPressure = 'N' " &
+                " if  @sNotDoingHeightWeight is null or @sNotDoingHeightWeight = '' select @sNotDoingHeightWeight = 'N' " &
+                " if  @sVitalsFromAge2 is null or @sVitalsFromAge2 = '' select @sVitalsFromAge2 = 'N' " &
+                " if  @sVitalsFromAge2 = 'Y' select @nStartAge = 2 else select @nStartAge = 0" &
+                " IF object_id('tempdb..#vitals_a_den') is not null  BEGIN DROP TABLE #vitals_a_den End " &
+                " create table #vitals_a_den(patient_id int) " &
+                " IF object_id('tempdb..#vitals_a_num') is not null  BEGIN DROP TABLE #vitals_a_num End " &
+                " create table #vitals_a_num(patient_id int) " &
+                " declare nqf cursor for  select distinct a.patient_id, b.date_of_birth  from visits a, patient b, cases c " &
+                " where visit_date between '" & fromDate & "' and '" & toDate & "'" &
+                " and a.patient_id = b.patient_id and a.patient_id = c.patient_id and a.case_id = c.case_id " &
+                " and ((exists (select * from phys_exam_daily_treatments d where visit_id = a.visit_id and d.treating_provider_id = " & p & "))" &
+                " or (exists (select * from phys_exam_daily_treatments d where visit_id = a.visit_id and d.treating_provider_id is null) and c.provider_id = " & p & ") " &
+                " or (not exists (select * from phys_exam_daily_treatments d where visit_id = a.visit_id) and c.provider_id = " & p & ")) " &
+                "   open nqf  fetch next from nqf into @nPatientId, @dtDateOfBirth  while @@FETCH_STATUS = 0  begin " &
+                "   select @nHeightCount = 0, @nWeightCount = 0, @nBoodPressureCount = 0 " &
+                "   select @nBoodPressureCount = count(*)    from visits a, phy_exam_vital_men_post b, cases e    where a.patient_id = @nPatientId and a.visit_id = b.visit_id " &
+                "   and vital_bp_part1 is not null and vital_bp_part1 != '' and vital_bp_part2 is not null and vital_bp_part2 != ''" &
+                "   and a.patient_id = e.patient_id and a.case_id = e.case_id " &
+                "   and ((exists (select * from phys_exam_daily_treatments t where visit_id = a.visit_id and t.treating_provider_id = " & p & "))" &
+                "   or (exists (select * from phys_exam_daily_treatments t where visit_id = a.visit_id and t.treating_provider_id is null) and e.provider_id = " & p & ") " &
+                "   or (not exists (select * from phys_exam_daily_treatments t where visit_id = a.visit_id) and e.provider_id = " & p & ")) " &
+                "   select @nHeightCount = count(*)    from visits a, phy_exam_vital_men_post b, cases e    where a.patient_id = @nPatientId and a.visit_id = b.visit_id " &
+                "   and vital_height_feet is not null and vital_height_feet != '' and vital_height_inches is not null and vital_height_inches != ''" &
+                "   and a.patient_id = e.patient_id and a.case_id = e.case_id " &
+                "   and ((exists (select * from phys_exam_daily_treatments t where visit_id = a.visit_id and t.treating_provider_id = " & p & "))" &
+                "   or (exists (select * from phys_exam_daily_treatments t where visit_id = a.visit_id and t.treating_provider_id is null) and e.provider_id = " & p & ") " &
+                "   or (not exists (select * from phys_exam_daily_treatments t where visit_id = a.visit_id) and e.provider_id = " & p & ")) " &
+                "   select @nWeightCount = count(*)    from visits a, phy_exam_vital_men_post b, cases e    where a.patient_id = @nPatientId and a.visit_id = b.visit_id " &
+                "   and vital_weight is not null and vital_weight != '' " &
+                "   and a.patient_id = e.patient_id and a.case_id = e.case_id " &
+                "   and ((exists (select * from phys_exam_daily_treatments t where visit_id = a.visit_id and t.treating_provider_id = " & p & "))" &
+                "   or (exists (select * from phys_exam_daily_treatments t where visit_id = a.visit_id and t.treating_provider_id is null) and e.provider_id = " & p & ") " &
+                "   or (not exists (select * from phys_exam_daily_treatments t where visit_id = a.visit_id) and e.provider_id = " & p & ")) " &
+                "   if @sVitalsFromAge2 = 'Y'    begin        if @nBoodPressureCount > 0 and @nHeightCount > 0 and @nWeightCount > 0       begin" &
+                "           select @nPerformanceMet = @nPerformanceMet + 1            insert into #vitals_a_num values (@nPatientId)       end    end " &
+                "   else    begin " &
+                "       if @nHeightCount > 0 and @nWeightCount > 0 and ((dbo.GetAge(@dtDateOfBirth, '" & fromDate & "') >= 3 and @nBoodPressureCount > 0) or dbo.GetAge(@dtDateOfBirth, '" & fromDate & "') < 3)" &
+                "       begin            select @nPerformanceMet = @nPerformanceMet + 1            insert into #vitals_a_num values (@nPatientId)       end    end " &
+                "   select @nEligible = @nEligible + 1    insert into #vitals_a_den values (@nPatientId)" &
+                "   fetch next from nqf into @nPatientId, @dtDateOfBirth  end  close nqf deallocate nqf" &
+                " select @nPerformanceNotMet = @nEligible - @nPerformanceMet " &
+                " if @nEligible > 0 and @nPerformanceMet > 0  begin" &
+                "   select @nTmpEligible = @nEligible, @nTmpPerformanceMet = @nPerformanceMet" &
+                "   select @nPerformanceRate = round(@nTmpPerformanceMet / @nTmpEligible,4) * 100  end " &
+                " select @nEligible, @nPerformanceMet, @nPerformanceRate"
+            For run = 1 To 2
+                ' A second run on the same connection reuses the cursor name and the temp tables.
+                Using cmd As New SqlCommand(sql, cn), r = cmd.ExecuteReader()
+                    Assert.True(r.Read())
+                    Assert.Equal(3, r.GetInt32(0))
+                    Assert.Equal(2, r.GetInt32(1))
+                    Assert.Equal(66.67D, r.GetDecimal(2))
+                End Using
+            Next
+            ' The listing SQL reads the temp table the batch left on this connection.
+            Dim listed = Rows(cn, " select distinct first_name, last_name, a.patient_id  from #vitals_a_num a, patient b  where a.patient_id = b.patient_id order by last_name ")
+            Assert.Equal(2, listed.Count)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub QualityMeasurePopulationWithOldOuterJoin()
+        Using cn = Open()
+            EnsureTables(cn)
+            Exec(cn, "if not exists (select * from ethnicity where ethnicity_id = 9051) insert into ethnicity values (9051, 'Not Hispanic or Latino')")
+            Exec(cn, "insert into cpt_codes (cpt_code) values ('T9051')")
+            Dim cpt = CInt(Rows(cn, "select scope_identity()")(0)(0))
+            Exec(cn, "insert into codes..cqm_value_sets (cms_id, value_set_name, code) values (127, 'Office Visit', 'T9051')")
+            Dim charged = Function(patient As Integer, day As String)
+                              Dim v = Visit(cn, patient, Provider, day)
+                              Exec(cn, $"insert into phys_exam_charges (visit_id, cpt_code_id) values ({v}, {cpt})")
+                              Return v
+                          End Function
+            charged(NewPatient(cn, "Pneumo", "2/2/1950", "9051"), "6/1/2031")
+            charged(NewPatient(cn, "Pneumo", "2/2/1955"), "6/2/2031")
+            charged(NewPatient(cn, "Pneumo", "2/2/1990", "9051"), "6/3/2031")
+            Visit(cn, NewPatient(cn, "Pneumo", "2/2/1950", "9051"), Provider, "6/4/2031")
+            ' QualityReporting.CMS127_2014's initial population, as ExecuteAndStratify runs it.
+            Dim p = Provider, fromDate = "1/1/2031", toDate = "12/31/2031", dayBefore = "12/31/2030"
+            Dim population = " select distinct patient.patient_id, sex, race, ethnicity.description ethnicity into #population" &
+                " from visits, patient, cases, ethnicity  where visits.visit_date between '" & fromDate & "' and '" & toDate & "'" &
+                " and visits.patient_id = patient.patient_id  and visits.patient_id = cases.patient_id and visits.case_id = cases.case_id " &
+                " and patient.ethnicity_id *= ethnicity.ethnicity_id  and dbo.GetAge(patient.Date_Of_Birth, '" & dayBefore & "') >= 65  and ( " &
+                " (exists (select * from phys_exam_charges, cpt_codes where phys_exam_charges.visit_id = visits.visit_id and phys_exam_charges.cpt_code_id = cpt_codes.cpt_code_id and cpt_code in (select code from codes..cqm_value_sets where cms_id = 127 and value_set_name in ('Office Visit','Face-to-Face Interaction'))))" &
+                " or (exists (select * from phys_exam_quality_measures where phys_exam_quality_measures.visit_id = visits.visit_id and str(snomed_visit_type_id) in (select code from codes..cqm_value_sets where cms_id = 127 and value_set_name in ('Office Visit','Face-to-Face Interaction'))))  ) " &
+                " and ((exists (select * from phys_exam_daily_treatments t where visit_id = visits.visit_id and t.treating_provider_id = " & p & "))" &
+                " or (exists (select * from phys_exam_daily_treatments t where visit_id = visits.visit_id and t.treating_provider_id is null) and cases.provider_id = " & p & ") " &
+                " or (not exists (select * from phys_exam_daily_treatments t where visit_id = visits.visit_id) and cases.provider_id = " & p & ")) "
+            For run = 1 To 2
+                Exec(cn, "IF object_id('tempdb..#population') is not null  BEGIN DROP TABLE #population End")
+                Exec(cn, population)
+                Assert.Equal(2, CInt(Rows(cn, "select count(*) from #population")(0)(0)))
+            Next
+            Dim byEthnicity = Rows(cn, "select ethnicity, count(*) from #population group by ethnicity")
+            Assert.Equal(2, byEthnicity.Count)
+            Assert.Contains(byEthnicity, Function(r) r(0) Is DBNull.Value AndAlso CInt(r(1)) = 1)
+            Assert.Contains(byEthnicity, Function(r) "Not Hispanic or Latino".Equals(r(0)) AndAlso CInt(r(1)) = 1)
+            ' Another connection has its own session: the temp table is not there.
+            Using other = Open()
+                Assert.Throws(Of SqlException)(Sub() Rows(other, "select count(*) from #population"))
+            End Using
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub RemindersCompletedListKeepsRowsWithoutADecision()
+        Using cn = Open()
+            EnsureTables(cn)
+            Dim id = NewPatient(cn, "Reminded", "1/1/1970")
+            Exec(cn, "if not exists (select * from clinical_decisions where decision_id = 9051) insert into clinical_decisions (decision_id, name, description) values (9051, 'Flu shot', 'Yearly')")
+            Exec(cn, $"insert into patient_reminders_status (patient_id, decision_id, action, communication_dt, communicate_by_preference) values ({id}, 9051, 'Mailed', '7/1/2031', 'Mail'), ({id}, 9059, 'Called', '7/2/2031 10:30', 'Phone'), ({id}, 9051, 'Mailed', '7/1/2032', 'Mail')")
+            ' Reminders' completed list, with the form's dates in it.
+            Dim sql = "SELECT p.patient_id, p.last_name, p.first_name, p.contact_pref, prs.decision_id, prs.action,prs.communication_dt, cd.name, communicate_by_preference FROM patient_reminders_status prs, patient p, clinical_decisions cd" &
+                " WHERE prs.patient_id = p.patient_id and prs.decision_id *= cd.decision_id " & " and prs.communication_dt between '1/1/2031' and '12/31/2031' "
+            Dim mine = Rows(cn, sql).Where(Function(r) CInt(r(0)) = id).OrderBy(Function(r) CDate(r(6))).ToList()
+            Assert.Equal(2, mine.Count)
+            Assert.Equal("Flu shot", mine(0)(7))
+            Assert.Equal(DBNull.Value, mine(1)(7))
+            Assert.Equal(New Date(2031, 7, 2, 10, 30, 0), mine(1)(6))
         End Using
     End Sub
 
