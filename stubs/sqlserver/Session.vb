@@ -165,8 +165,8 @@ Partial Public Class Session
     Public Sub Execute(text As String, params As Dictionary(Of String, (SqlType, Object)), output As IResults)
         LastBatchFailed = False
         results = output
-        Dim script = Parse(text)
         Try
+            Dim script = Parse(text)
             For Each batch In script.Batches
                 vars = New Dictionary(Of String, Variable)(StringComparer.OrdinalIgnoreCase)
                 If params IsNot Nothing Then

@@ -140,7 +140,7 @@ Public Class SqlType
 
     ''' <summary>The SQLite column type a table column of this type is declared with.</summary>
     Public Function Declared() As String
-        Return ToString()
+        Return ToString().Replace("(max)", "(-1)")
     End Function
 End Class
 
