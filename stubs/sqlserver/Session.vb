@@ -264,6 +264,8 @@ Partial Public Class Session
                     Run($"DROP TABLE {t.SqlName}")
                     SchemaChanged()
                 Next
+            Case TypeOf s Is TruncateTableStatement
+                Run($"DELETE FROM {RequireTable(CType(s, TruncateTableStatement).TableName).SqlName}")
             Case TypeOf s Is CreateIndexStatement
                 Dim st = CType(s, CreateIndexStatement)
                 Dim t = RequireTable(st.OnName)

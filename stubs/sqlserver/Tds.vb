@@ -124,7 +124,7 @@ Public Class TokenWriter
             If isNull Then w.Write(CByte(0)) : Return
             Dim d = ToDate(v)
             Dim days = CInt(Math.Floor((d.Date - New Date(1900, 1, 1)).TotalDays))
-            Dim ticks = CUInt(Math.Round(d.TimeOfDay.TotalMilliseconds * 0.3))
+            Dim ticks = CUInt(Math.Min(25919999, Math.Round(d.TimeOfDay.TotalMilliseconds * 0.3)))
             w.Write(CByte(8)) : w.Write(days) : w.Write(ticks)
         ElseIf t.IsBinary OrElse t.IsString Then
             Dim bytes As Byte() = Nothing
