@@ -191,6 +191,7 @@ Partial Public Class Session
             innerOf(c) = OwnerAlias(innerSide, from.TableReferences, aliasOf)
         Next
         Dim innerAliases = innerOf.Values.Distinct(StringComparer.OrdinalIgnoreCase).ToList()
+        Dim firstSource = scope.Sources.Count
         Dim sb As New StringBuilder()
         Dim first = True
         For Each r In from.TableReferences
@@ -219,6 +220,11 @@ Partial Public Class Session
             Next
             sb.Append(" ON ").Append(String.Join(" AND ", onParts))
         Next
+        ' SELECT * lists the tables in the order the FROM names them.
+        Dim order = aliasOf.Values.ToList()
+        Dim added = scope.Sources.Skip(firstSource).OrderBy(Function(x) order.FindIndex(Function(a) a.Equals(x.Alias, StringComparison.OrdinalIgnoreCase))).ToList()
+        scope.Sources.RemoveRange(firstSource, added.Count)
+        scope.Sources.AddRange(added)
         Dim rest = conjuncts.Where(Function(c) Not used.Contains(c)).Select(Function(c) "(" & Bool(c, scope) & ")").ToList()
         Return (sb.ToString(), String.Join(" AND ", rest))
     End Function
