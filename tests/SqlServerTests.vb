@@ -149,7 +149,7 @@ Public Class SqlServerTests
         Using cn = Open()
             EnsureTables(cn)
             Dim adult = Visit(cn, NewPatient(cn, "Vitals", "1/1/1980"), VitalsProvider, "3/3/2031")
-            Exec(cn, $"insert into phy_exam_vital_men_post values ({adult}, '120', '80', '5', '10', '180')")
+            Exec(cn, $"insert into phy_exam_vital_men_post (visit_id, vital_bp_part1, vital_bp_part2, vital_height_feet, vital_height_inches, vital_weight) values ({adult}, '120', '80', '5', '10', '180')")
             Dim weightOnly = Visit(cn, NewPatient(cn, "Vitals", "1/1/1990"), "9052", "4/4/2031", VitalsProvider)
             Exec(cn, $"insert into phy_exam_vital_men_post (visit_id, vital_weight) values ({weightOnly}, '150')")
             Dim infant = Visit(cn, NewPatient(cn, "Vitals", "6/1/2030"), VitalsProvider, "5/5/2031")

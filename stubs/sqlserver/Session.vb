@@ -43,6 +43,7 @@ Partial Public Class Session
 
     Public Shared DataDir As String
     Private Shared ReadOnly Functions As New Dictionary(Of String, UserFunction)(StringComparer.OrdinalIgnoreCase)
+    Private Shared ReadOnly Triggers As New Dictionary(Of String, List(Of CreateTriggerStatement))(StringComparer.OrdinalIgnoreCase)
     Private Shared ddlVersion As Integer
 
     Public ReadOnly Db As SqliteConnection
@@ -272,6 +273,8 @@ Partial Public Class Session
                 Run($"CREATE {If(st.Unique, "UNIQUE ", "")}INDEX {t.Schema}.{Qn(t.Name & "_" & st.Name.Value)} ON {Qn(t.Name)} ({String.Join(", ", st.Columns.Select(Function(c) Qn(c.Column.MultiPartIdentifier.Identifiers.Last().Value)))})")
             Case TypeOf s Is CreateFunctionStatement
                 CreateFunction(CType(s, CreateFunctionStatement))
+            Case TypeOf s Is CreateTriggerStatement
+                CreateTrigger(CType(s, CreateTriggerStatement))
             Case TypeOf s Is DeclareCursorStatement
                 Dim st = CType(s, DeclareCursorStatement)
                 Dim name = st.Name.Value
@@ -478,6 +481,7 @@ Partial Public Class Session
         If target.Identity IsNot Nothing Then lastIdentity = Scalar("SELECT last_insert_rowid()")
         rowCountVar = n
         results.Done(n, True)
+        FireTriggers(target, TriggerActionType.Insert)
     End Sub
 
     Private Sub RunUpdate(spec As UpdateSpecification)
@@ -496,6 +500,7 @@ Partial Public Class Session
         Dim n = Run(sql)
         rowCountVar = n
         results.Done(n, True)
+        FireTriggers(target, TriggerActionType.Update)
     End Sub
 
     Private Function WhereOf(w As WhereClause, scope As Scope) As String
@@ -582,10 +587,47 @@ Partial Public Class Session
         SyncLock Functions
             Functions(s.Name.BaseIdentifier.Value) = f
         End SyncLock
-        ' Kept in the database too, so a server started again on the same folder has it.
+        Keep(s.Name.BaseIdentifier.Value, s)
+    End Sub
+
+    Private Sub CreateTrigger(s As CreateTriggerStatement)
+        If s.TriggerType = TriggerType.InsteadOf Then Throw New TsqlException("INSTEAD OF triggers are not run by this server.")
+        Dim t = RequireTable(s.TriggerObject.Name)
+        SyncLock Triggers
+            Dim list As List(Of CreateTriggerStatement) = Nothing
+            If Not Triggers.TryGetValue(t.SqlName, list) Then list = New List(Of CreateTriggerStatement) : Triggers(t.SqlName) = list
+            list.RemoveAll(Function(x) x.Name.BaseIdentifier.Value.Equals(s.Name.BaseIdentifier.Value, StringComparison.OrdinalIgnoreCase))
+            list.Add(s)
+        End SyncLock
+        Keep(s.Name.BaseIdentifier.Value, s)
+    End Sub
+
+    ''' <summary>Runs a table's AFTER triggers for one statement, as SQL Server does (once per statement;
+    ''' the inserted and deleted tables are not kept).</summary>
+    Private Sub FireTriggers(t As TableInfo, action As TriggerActionType)
+        Dim list As List(Of CreateTriggerStatement) = Nothing
+        SyncLock Triggers
+            If Not Triggers.TryGetValue(t.SqlName, list) Then Return
+            list = list.Where(Function(x) x.TriggerActions.Any(Function(a) a.TriggerActionType = action)).ToList()
+        End SyncLock
+        Dim saved = vars, savedCount = rowCountVar, savedResults = results
+        Try
+            results = New NoResults()
+            For Each trig In list
+                vars = New Dictionary(Of String, Variable)(StringComparer.OrdinalIgnoreCase)
+                RunStatements(trig.StatementList.Statements)
+            Next
+        Finally
+            vars = saved : rowCountVar = savedCount : results = savedResults
+        End Try
+    End Sub
+
+    ''' <summary>Keeps a function's or trigger's definition in the database, so a server started again
+    ''' on the same folder has it.</summary>
+    Private Sub Keep(name As String, s As TSqlFragment)
         Run("CREATE TABLE IF NOT EXISTS main.__functions (name TEXT PRIMARY KEY, definition TEXT)")
         Dim text = String.Join("", s.ScriptTokenStream.Skip(s.FirstTokenIndex).Take(s.LastTokenIndex - s.FirstTokenIndex + 1).Select(Function(t) t.Text))
-        Run($"INSERT OR REPLACE INTO main.__functions VALUES ({Lit(s.Name.BaseIdentifier.Value)}, {Lit(text)})")
+        Run($"INSERT OR REPLACE INTO main.__functions VALUES ({Lit(name)}, {Lit(text)})")
     End Sub
 
     Public Sub LoadFunctions()
