@@ -1,0 +1,54 @@
+Imports System.Net.Sockets
+Imports System.Reflection
+Imports Xunit
+
+''' <summary>What the tests share: the database fact, the program's connections, finding controls, message boxes.</summary>
+Public Module TestSupport
+
+    ''' <summary>A test that needs the SQL Server stand-in: skipped while nothing listens on its port.</summary>
+    Public Class DatabaseFactAttribute
+        Inherits FactAttribute
+
+        Public Sub New()
+            Try
+                Using client As New TcpClient()
+                    client.Connect("127.0.0.1", 14330)
+                End Using
+            Catch ex As SocketException
+                Skip = "The SQL Server stand-in is not running on port 14330."
+            End Try
+        End Sub
+
+    End Class
+
+    Private bConnected As Boolean
+
+    ''' <summary>Opens the program's connections the way the start does, once.</summary>
+    Public Sub Connect()
+        If bConnected Then Return
+        OfficeActivities.Program.Connect()
+        bConnected = True
+    End Sub
+
+    Public Function Find(Of T As Control)(ByVal screen As Form, ByVal name As String) As T
+        Return CType(screen.Controls.Find(name, True)(0), T)
+    End Function
+
+    ''' <summary>Runs the action and returns the texts of the message boxes it showed, closing each one.</summary>
+    Public Function MessagesOf(ByVal action As Action) As List(Of String)
+        Dim shown As New List(Of String)
+        Using timer As New Timer() With {.Interval = 50}
+            AddHandler timer.Tick,
+                Sub()
+                    For Each box As Form In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.GetType().Name = "MessageBoxForm").ToList()
+                        shown.Add(CStr(box.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(box)))
+                        box.Close()
+                    Next
+                End Sub
+            timer.Start()
+            action()
+        End Using
+        Return shown
+    End Function
+
+End Module
