@@ -7,10 +7,6 @@ Imports Melralin.Solutions.swWindowControls
 ''' <summary>db/schema.sql as the screens use it: its combo lists, its functions and its reminder trigger.</summary>
 Public Class SchemaTests
 
-    Private Shared Sub Connect()
-        If swglobals.gDBConnection1 Is Nothing Then OfficeActivities.Program.Connect()
-    End Sub
-
     Private Shared Function Scalar(ByVal sql As String) As Object
         Return dbHelper.ExecuteDataset(swglobals.gDBConnection1, CommandType.Text, sql).Tables(0).Rows(0)(0)
     End Function
@@ -23,7 +19,7 @@ Public Class SchemaTests
         End Using
     End Function
 
-    <FrameworkTests.DatabaseFact>
+    <DatabaseFact>
     Public Sub TheStageAndProviderListsStartBlankSoAScreenCanTellNoChoice()
         Connect()
         dbHelper.ExecuteNonQuery(swglobals.gDBConnection1, CommandType.Text,
@@ -34,7 +30,7 @@ Public Class SchemaTests
         Assert.Contains("Zyler, Ann", providers)
     End Sub
 
-    <FrameworkTests.DatabaseFact>
+    <DatabaseFact>
     Public Sub GetAgeCountsWholeYearsAndOffsetDateMovesByHours()
         Connect()
         Assert.Equal(69, CInt(Scalar("select dbo.GetAge('3/15/1950', '3/14/2020')")))
@@ -42,7 +38,7 @@ Public Class SchemaTests
         Assert.InRange(CInt(Scalar("select datediff(minute, getdate(), dbo.offsetdate(2))")), 119, 121)
     End Sub
 
-    <FrameworkTests.DatabaseFact>
+    <DatabaseFact>
     Public Sub AStatusRowGetsItsNextDateFromTheRulesFrequency()
         Connect()
         dbHelper.ExecuteNonQuery(swglobals.gDBConnection1, CommandType.Text,
