@@ -1,4 +1,5 @@
 Imports PdfSharp.Drawing
+Imports PdfSharp.Fonts
 Imports PdfSharp.Pdf
 Imports PatientWebService
 
@@ -8,8 +9,8 @@ Namespace ChiroIntakeHelpers
     Public Class GeneratePDFReport
 
         ''' <summary>Returns the PDF in a stream; result is "Success", or the error's message.</summary>
-        Public Function CreatePDF(ByVal dto As SubmitDataDTO, ByRef result As String) As IO.MemoryStream
-            Dim ms As New IO.MemoryStream()
+        Public Function CreatePDF(ByVal dto As SubmitDataDTO, ByRef result As String) As System.IO.MemoryStream
+            Dim ms As New System.IO.MemoryStream()
             Dim lines As New List(Of String)
             Dim d As DemographicsDTO = If(dto.Demographics, New DemographicsDTO())
             Try
@@ -22,6 +23,7 @@ Namespace ChiroIntakeHelpers
                 If dto.Insurance IsNot Nothing Then
                     lines.Add("Insurance: " & dto.Insurance.Company & "  Policy: " & dto.Insurance.PolicyNumber)
                 End If
+                If GlobalFontSettings.FontResolver Is Nothing Then GlobalFontSettings.FontResolver = New SystemFontResolver()
                 Using document As New PdfDocument()
                     Dim page As PdfPage = document.AddPage()
                     Using gfx As XGraphics = XGraphics.FromPdfPage(page)
@@ -38,6 +40,22 @@ Namespace ChiroIntakeHelpers
                 result = ex.Message
             End Try
             Return ms
+        End Function
+
+    End Class
+
+    ''' <summary>Gives PDFsharp the machine's DejaVu Sans for every family (Mono has no Windows font folder).</summary>
+    Friend Class SystemFontResolver
+        Implements IFontResolver
+
+        Private Const FontFolder As String = "/usr/share/fonts/truetype/dejavu/"
+
+        Public Function ResolveTypeface(ByVal familyName As String, ByVal bold As Boolean, ByVal italic As Boolean) As FontResolverInfo Implements IFontResolver.ResolveTypeface
+            Return New FontResolverInfo(If(bold, "DejaVuSans-Bold", "DejaVuSans"))
+        End Function
+
+        Public Function GetFont(ByVal faceName As String) As Byte() Implements IFontResolver.GetFont
+            Return System.IO.File.ReadAllBytes(FontFolder & faceName & ".ttf")
         End Function
 
     End Class
