@@ -14,6 +14,7 @@ Public Class MainWindow
         Controls.Add(menu)
         AddScreen("Test Encryption", Function() New melralin.solutions.chirowrite.officeactivities.TestEncryption())
         AddScreen("Hash Validator", Function() New melralin.solutions.chirowrite.officeactivities.HashValidator())
+        AddScreen("Check In/Out", Function() New melralin.solutions.chirowrite.officeactivities.CheckInOut())
     End Sub
 
     ''' <summary>The screens the menu opens, by caption.</summary>

@@ -25,6 +25,8 @@ Public Module Program
         If Not swglobals.gApplicationExeDirectory.EndsWith(IO.Path.DirectorySeparatorChar) Then
             swglobals.gApplicationExeDirectory &= IO.Path.DirectorySeparatorChar
         End If
+        swglobals.gApplicationDirectory = swglobals.gApplicationExeDirectory
+        swglobals.gGetChiroIntakePatientsURLDebug = settings.IntakeServiceURL
     End Sub
 
     Private Function OpenConnection(ByVal connectionString As String) As SqlConnection

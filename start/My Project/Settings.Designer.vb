@@ -56,6 +56,14 @@ Namespace My
                 Return CType(Me("NickNameRule"), String)
             End Get
         End Property
+
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),
+         Global.System.Configuration.DefaultSettingValueAttribute("http://www.chirointake.com/sync/kiosk.asmx/GetChiroIntakePatients")>
+        Public ReadOnly Property IntakeServiceURL() As String
+            Get
+                Return CType(Me("IntakeServiceURL"), String)
+            End Get
+        End Property
     End Class
 End Namespace
 
