@@ -23,6 +23,8 @@ Namespace SchedulerShared
             lbRooms.SetBounds(10, 10, 240, 200)
             btnAssign.Text = "Assign"
             btnAssign.SetBounds(170, 220, 80, 26)
+            lbRooms.Name = "lbRooms"
+            btnAssign.Name = "btnAssign"
             Controls.AddRange(New Control() {lbRooms, btnAssign})
             Using rst As SqlDataReader = dbHelper.ExecuteReader(gDBConnection1, CommandType.Text, "select room_id, room_code from rooms order by room_code")
                 rooms.Load(rst)

@@ -45,6 +45,9 @@ Namespace Melralin.Solutions.chirowrite.patient
             btnDetails.Text = "Details"
             btnDetails.SetBounds(320, 288, 70, 24)
             btnDetails.Visible = False
+            txtLastName.Name = "txtLastName"
+            btnSearch.Name = "btnSearch"
+            btnSelect.Name = "btnSelect"
             Controls.AddRange(New Control() {txtLastName, txtFirstName, btnSearch, lvPatients, btnSelect, btnDetails})
             AcceptButton = btnSearch
         End Sub
