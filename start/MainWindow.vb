@@ -7,6 +7,7 @@ Public Class MainWindow
     Public Sub New()
         Text = "Office Activities"
         IsMdiContainer = True
+        Size = New Size(1200, 850)
         WindowState = FormWindowState.Maximized
         Dim menu As New MenuStrip()
         menu.Items.Add(screensMenu)
