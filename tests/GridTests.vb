@@ -206,7 +206,7 @@ Public Class GridTests
             "<component><section><title>Medications</title><text>None</text></section></component>" &
             "</structuredBody></component></ClinicalDocument>")
         Using screen As New melralin.solutions.chirowrite.officeactivities.ViewCCDA(folder, "summary.xml")
-            Dim grid As C1FlexGrid = CType(screen.Controls.Find("fgSelections", True)(0), C1FlexGrid)
+            Dim grid As C1FlexGrid = Find(Of C1FlexGrid)(screen, "fgSelections")
             Assert.Equal(3, grid.Rows.Count)
             Assert.Equal("Allergies", grid(1, "section"))
             Assert.Contains("Penicillin", CStr(grid(1, "innerxml")))
