@@ -16,6 +16,7 @@ Public Class MainWindow
         AddScreen("Test Encryption", Function() New melralin.solutions.chirowrite.officeactivities.TestEncryption())
         AddScreen("Hash Validator", Function() New melralin.solutions.chirowrite.officeactivities.HashValidator())
         AddScreen("Check In/Out", Function() New melralin.solutions.chirowrite.officeactivities.CheckInOut())
+        AddScreen("Intake Patients", Function() New melralin.solutions.chirowrite.officeactivities.ChiroIntakePatients())
     End Sub
 
     ''' <summary>The screens the menu opens, by caption.</summary>

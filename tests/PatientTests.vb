@@ -6,7 +6,7 @@ Imports melralin.solutions.chirowrite.officeactivities
 
 Public Class PatientTests
 
-    Private Shared Function Scalar(ByVal sSql As String, ByVal ParamArray parameters() As SqlParameter) As Object
+    Friend Shared Function Scalar(ByVal sSql As String, ByVal ParamArray parameters() As SqlParameter) As Object
         Using cmd As New SqlCommand(sSql, swglobals.gDBConnection1)
             cmd.Parameters.AddRange(parameters)
             Return cmd.ExecuteScalar()
@@ -98,6 +98,95 @@ Public Class PatientTests
             Find(Of ListView)(screen, "lvCheckedIn").SelectedItems.Clear()
             Assert.Equal({"Please choose a row before pressing Select"}, MessagesOf(Sub() Find(Of Button)(screen, "pbCheckOut").PerformClick()))
             Assert.Equal({"Please choose a row before pressing Select"}, MessagesOf(Sub() Find(Of Button)(screen, "pbAssignRoom").PerformClick()))
+        End Using
+    End Sub
+
+End Class
+
+Public Class IntakeTests
+
+    Private Shared sServiceURL As String
+    Private Shared sCandidates As String
+
+    ''' <summary>Starts the intake service stand-in once, on a loopback port, serving a fresh candidate folder.</summary>
+    Private Shared Sub StartService()
+        Connect()
+        If sServiceURL Is Nothing Then
+            Dim listener As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+            listener.Start()
+            sServiceURL = "http://127.0.0.1:" & CType(listener.LocalEndpoint, Net.IPEndPoint).Port.ToString & "/"
+            listener.Stop()
+            sCandidates = IO.Path.Combine(IO.Path.GetTempPath(), IO.Path.GetRandomFileName())
+            IO.Directory.CreateDirectory(sCandidates)
+            Dim service As New Threading.Thread(Sub() IntakeService.Main({sServiceURL, sCandidates})) With {.IsBackground = True}
+            service.Start()
+            Threading.Thread.Sleep(300)
+        End If
+        swglobals.gGetChiroIntakePatientsURLDebug = sServiceURL
+        For Each file As String In IO.Directory.GetFiles(sCandidates)
+            IO.File.Delete(file)
+        Next
+        IO.Directory.CreateDirectory(swglobals.gApplicationDirectory & "output")
+    End Sub
+
+    ''' <summary>Writes a candidate created today and returns its id.</summary>
+    Private Shared Function AddCandidate(ByVal sFirst As String, ByVal sLast As String) As Long
+        Dim lId As Long = New Random().Next(100000, 999999999)
+        IO.File.WriteAllText(IO.Path.Combine(sCandidates, lId.ToString & ".json"),
+            "{""CandidateId"": " & lId.ToString & ", ""Name"": """ & sFirst & " " & sLast & """, ""DateOfBirth"": ""1980-02-01"", ""Address"": ""1 Main St"", " &
+            """Phone"": ""555-0100"", ""CreateDate"": """ & Today.ToString("yyyy-MM-dd") & """, ""Data"": {""Demographics"": {""FirstName"": """ & sFirst &
+            """, ""LastName"": """ & sLast & """, ""DateOfBirth"": ""1980-02-01"", ""Sex"": ""F"", ""City"": ""Dayton""}, ""Insurance"": {""Company"": ""Acme""}}}")
+        Return lId
+    End Function
+
+    Private Shared Function Rows(ByVal screen As ChiroIntakePatients) As List(Of C1.Win.C1FlexGrid.Row)
+        Return screen.fgPatientList.Rows.Cast(Of C1.Win.C1FlexGrid.Row)().Skip(1).ToList()
+    End Function
+
+    <DatabaseFact>
+    Public Sub SearchListsTheCandidatesAndHidesDownloadedOnesUnlessAsked()
+        StartService()
+        AddCandidate("Ann", "Able")
+        Dim lDownloaded As Long = AddCandidate("Ben", "Baker")
+        dbHelper.ExecuteNonQuery(swglobals.gDBConnection1, CommandType.Text, "insert into downloaded_candidates (candidate_id, create_dt) values (@id, getdate())", New SqlParameter("@id", lDownloaded))
+        Using screen As New ChiroIntakePatients()
+            screen.Show()
+            Assert.Equal(2, Rows(screen).Count)
+            Assert.Equal({lDownloaded.ToString}, Rows(screen).Where(Function(r) Not r.Visible).Select(Function(r) r("candidate_id").ToString))
+            Assert.Contains(Rows(screen), Function(r) r("Patient").ToString.EndsWith("Ann Able") AndAlso r("Address").ToString = "1 Main St")
+            screen.cbIncludeDownloaded.Checked = True
+            Assert.True(Rows(screen).All(Function(r) r.Visible))
+        End Using
+    End Sub
+
+    <DatabaseFact>
+    Public Sub DownloadCreatesThePatientAndMarksTheCandidate()
+        StartService()
+        Dim sLast As String = "Intake" & Guid.NewGuid().ToString("N").Substring(0, 6)
+        Dim lId As Long = AddCandidate("Cora", sLast)
+        Using screen As New ChiroIntakePatients()
+            screen.Show()
+            Rows(screen).Single()("select") = True
+            Assert.Equal({"Patients have been added to your system."}, MessagesOf(Sub() screen.btnDownloadClients.PerformClick()))
+        End Using
+        Assert.Equal("Cora", PatientTests.Scalar("select first_name from patient where last_name = @last", New SqlParameter("@last", sLast)))
+        Assert.Equal(1, CInt(PatientTests.Scalar("select count(*) from cases c, patient p where c.patient_id = p.patient_id and p.last_name = @last", New SqlParameter("@last", sLast))))
+        Assert.Equal(1, CInt(PatientTests.Scalar("select count(*) from downloaded_candidates where candidate_id = @id", New SqlParameter("@id", lId))))
+    End Sub
+
+    <DatabaseFact>
+    Public Sub GeneratePdfWritesTheCandidatesPdf()
+        StartService()
+        Dim sLast As String = "Pdf" & Guid.NewGuid().ToString("N").Substring(0, 6)
+        AddCandidate("Dora", sLast)
+        Using screen As New ChiroIntakePatients()
+            screen.Show()
+            Rows(screen).Single()("select") = True
+            ' Mono can't hand a document to a viewer (Process.Start of a PDF fails), so the screen shows that error
+            ' after writing the file and counts it as not opened.
+            Assert.StartsWith("PDF(s) Done generating.", MessagesOf(Sub() screen.pbGeneratePDF.PerformClick()).Last())
+            Dim pdf As String = IO.Directory.GetFiles(swglobals.gApplicationDirectory & "output", "*Dora" & sLast & "*.pdf").Single()
+            Assert.StartsWith("%PDF", IO.File.ReadAllText(pdf).Substring(0, 4))
         End Using
     End Sub
 

@@ -9,7 +9,7 @@ Imports System.Net
 Imports Newtonsoft.Json.Linq
 Imports Melralin.Solutions.globals.swglobals
 
-Module IntakeService
+Public Module IntakeService
 
     Sub Main(ByVal args() As String)
         Dim listener As New HttpListener()
