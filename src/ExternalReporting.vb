@@ -404,8 +404,6 @@ Public Class ExternalReporting
         If rbFTP.Checked = True Then
             ftpClient.Initialize()
             a = Trim(txtFile.Text)
-            ' Example: txtPath "out/" and file "reports\x.pdf" give the remote name "out/x.pdf".
-            b = txtPath.Text & IO.Path.GetFileName(a)
             If Len(a) = 0 Then
                 MsgBox("Please enter the file name", MsgBoxStyle.Information)
             End If
@@ -427,6 +425,8 @@ Public Class ExternalReporting
                     txtPath.Text += "/"
                 End If
             End If
+            ' Example: txtPath "out/" and file "reports\x.pdf" give the remote name "out/x.pdf".
+            b = txtPath.Text & IO.Path.GetFileName(a)
 
             ' Options are set only when Secure is checked, with Implicit or Explicit chosen by the
             ' radios.
@@ -440,6 +440,11 @@ Public Class ExternalReporting
 
             Else
                 ftpClient.Secure = False
+            End If
+
+            If Not ftpClient.Connect() Then
+                MsgBox(ftpClient.LastErrorString, MsgBoxStyle.Exclamation)
+                Return False
             End If
 
             If c1Rpt = False Then
