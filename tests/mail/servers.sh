@@ -51,11 +51,11 @@ isolate_network=NO
 vsftpd_log_file=$dir/vsftpd.log
 CONF
 
-dovecot -F -c "$dir/dovecot.conf" >/dev/null 2>&1 &
+/usr/sbin/dovecot -F -c "$dir/dovecot.conf" >/dev/null 2>&1 &
 pids=$!
 /usr/bin/python3 -m aiosmtpd -n -l 127.0.0.1:2525 -c aiosmtpd.handlers.Mailbox "$dir/smtp" >/dev/null 2>&1 &
 pids="$pids $!"
-vsftpd "$dir/vsftpd.conf" >/dev/null 2>&1 &
+/usr/sbin/vsftpd "$dir/vsftpd.conf" >/dev/null 2>&1 &
 pids="$pids $!"
 
 for port in 110 2525 2121; do
