@@ -31,7 +31,7 @@ Public Class MailTests
             Deliver("1", "Alice <alice@example.com>", "Tue, 10 Mar 2026 10:22:05 +0000", "Scans", "multipart/mixed; boundary=b1",
                     "--b1", "Content-Type: text/plain", "", "Scans attached.",
                     "--b1", "Content-Type: application/pdf", "Content-Disposition: attachment; filename=""../scans/xray.pdf""", "Content-Transfer-Encoding: base64", "", "eHJheQ==",
-                    "--b1", "Content-Type: text/plain", "Content-Disposition: attachment; filename="".."""", "", "dots",
+                    "--b1", "Content-Type: text/plain", "Content-Disposition: attachment; filename=""..""", "", "dots",
                     "--b1--")
             Deliver("2", "Bob <bob@example.com>", "Wed, 11 Mar 2026 08:05:00 +0000", "Labs", "multipart/mixed; boundary=b1",
                     "--b1", "Content-Type: multipart/alternative; boundary=b2", "",
@@ -52,11 +52,11 @@ Public Class MailTests
 
     End Class
 
-    Private ReadOnly servers As Servers
+    Private ReadOnly mail As Servers
     Private Shared bConnected As Boolean
 
     Public Sub New(ByVal servers As Servers)
-        Me.servers = servers
+        mail = servers
         SocketTools.Licensing.Installed = True
         If Not bConnected Then OfficeActivities.Program.Connect()
         bConnected = True
@@ -133,7 +133,7 @@ Public Class MailTests
 
     <FrameworkTests.DatabaseFact>
     Public Sub SaveFilesWritesTheAttachmentsUnderTheirBareNamesIntoTheCcrPath()
-        Dim folder As String = Directory.CreateDirectory(Path.Combine(servers.Folder, Path.GetRandomFileName())).FullName
+        Dim folder As String = Directory.CreateDirectory(Path.Combine(mail.Folder, Path.GetRandomFileName())).FullName
         Settings("mu_setup", "ccr_path", folder)
         Using screen As CheckMail = CheckedMail()
             Find(Of C1.Win.C1FlexGrid.C1FlexGrid)(screen, "fgMail").Row = 1
@@ -146,7 +146,7 @@ Public Class MailTests
 
     ''' <summary>Opens External Reporting with a report file chosen; returns the file.</summary>
     Private Function Reporting(ByRef screen As ExternalReporting) As String
-        Dim report As String = Path.Combine(Directory.CreateDirectory(Path.Combine(servers.Folder, Path.GetRandomFileName())).FullName, "referral.pdf")
+        Dim report As String = Path.Combine(Directory.CreateDirectory(Path.Combine(mail.Folder, Path.GetRandomFileName())).FullName, "referral.pdf")
         File.WriteAllText(report, "%PDF-1.4 referral")
         screen = New ExternalReporting()
         screen.Show()
@@ -169,7 +169,7 @@ Public Class MailTests
             Find(Of TextBox)(screen, "txtEMSubject").Text = "Referral for Jane"
             Assert.Equal({"Message sent successfully"}, MessagesOf(Sub() Find(Of Button)(screen, "btnSend").PerformClick()))
         End Using
-        Dim sent As String = Directory.GetFiles(Path.Combine(servers.Folder, "smtp", "new")).Select(Function(f) File.ReadAllText(f)).Single(Function(m) m.Contains("Subject: Referral for Jane"))
+        Dim sent As String = Directory.GetFiles(Path.Combine(mail.Folder, "smtp", "new")).Select(Function(f) File.ReadAllText(f)).Single(Function(m) m.Contains("Subject: Referral for Jane"))
         Assert.Contains("X-RcptTo: dr.smith@example.com", sent)
         Assert.Contains("filename=referral.pdf", sent)
         Assert.Equal(1, Logged("E-Mail: Referral for Jane"))
@@ -186,7 +186,7 @@ Public Class MailTests
             screen.populateFields(801)
             Assert.Equal({"Upload completed successfully"}, MessagesOf(Sub() Find(Of Button)(screen, "btnSend").PerformClick()))
         End Using
-        Assert.Equal("%PDF-1.4 referral", File.ReadAllText(Path.Combine(servers.Folder, "ftp", "incoming", "referral.pdf")))
+        Assert.Equal("%PDF-1.4 referral", File.ReadAllText(Path.Combine(mail.Folder, "ftp", "incoming", "referral.pdf")))
         Assert.Equal(1, Logged("Upload: incoming/"))
     End Sub
 
