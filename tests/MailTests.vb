@@ -53,13 +53,11 @@ Public Class MailTests
     End Class
 
     Private ReadOnly mail As Servers
-    Private Shared bConnected As Boolean
 
     Public Sub New(ByVal servers As Servers)
         mail = servers
         SocketTools.Licensing.Installed = True
-        If Not bConnected Then OfficeActivities.Program.Connect()
-        bConnected = True
+        Connect()
         Settings("system_settings", "mail_server", "127.0.0.1", "mail_receive_username", "office", "mail_receive_password", "office",
                  "mail_username", "office@example.com", "mail_port", 2525, "mail_secure_ssl", "None", "mail_authenticate", "N")
     End Sub
@@ -77,30 +75,9 @@ Public Class MailTests
         End If
     End Sub
 
-    Private Shared Function Find(Of T As Control)(ByVal screen As Form, ByVal name As String) As T
-        Return CType(screen.Controls.Find(name, True)(0), T)
-    End Function
-
     Private Shared Sub RaiseClick(ByVal control As Control)
         GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(control, {EventArgs.Empty})
     End Sub
-
-    ''' <summary>Runs the action and returns the texts of the message boxes it showed, closing each one.</summary>
-    Private Shared Function MessagesOf(ByVal action As Action) As List(Of String)
-        Dim shown As New List(Of String)
-        Using timer As New Timer() With {.Interval = 50}
-            AddHandler timer.Tick,
-                Sub()
-                    For Each box As Form In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.GetType().Name = "MessageBoxForm").ToList()
-                        shown.Add(CStr(box.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(box)))
-                        box.Close()
-                    Next
-                End Sub
-            timer.Start()
-            action()
-        End Using
-        Return shown
-    End Function
 
     Private Shared Function CheckedMail() As CheckMail
         Dim screen As New CheckMail()
@@ -109,7 +86,7 @@ Public Class MailTests
         Return screen
     End Function
 
-    <FrameworkTests.DatabaseFact>
+    <DatabaseFact>
     Public Sub CheckMailListsTheMessagesThatCarryAttachments()
         Using screen As CheckMail = CheckedMail()
             Dim grid = Find(Of C1.Win.C1FlexGrid.C1FlexGrid)(screen, "fgMail")
@@ -121,7 +98,7 @@ Public Class MailTests
         End Using
     End Sub
 
-    <FrameworkTests.DatabaseFact>
+    <DatabaseFact>
     Public Sub CheckMailShowsTheFirstTextOfTheClickedMessage()
         Using screen As CheckMail = CheckedMail()
             Dim grid = Find(Of C1.Win.C1FlexGrid.C1FlexGrid)(screen, "fgMail")
@@ -131,7 +108,7 @@ Public Class MailTests
         End Using
     End Sub
 
-    <FrameworkTests.DatabaseFact>
+    <DatabaseFact>
     Public Sub SaveFilesWritesTheAttachmentsUnderTheirBareNamesIntoTheCcrPath()
         Dim folder As String = Directory.CreateDirectory(Path.Combine(mail.Folder, Path.GetRandomFileName())).FullName
         Settings("mu_setup", "ccr_path", folder)
@@ -159,7 +136,7 @@ Public Class MailTests
                                            New SqlParameter("@d", description)).Tables(0).Rows(0)(0))
     End Function
 
-    <FrameworkTests.DatabaseFact>
+    <DatabaseFact>
     Public Sub ExternalReportingEmailsTheChosenFile()
         Dim screen As ExternalReporting = Nothing
         Reporting(screen)
@@ -175,7 +152,7 @@ Public Class MailTests
         Assert.Equal(1, Logged("E-Mail: Referral for Jane"))
     End Sub
 
-    <FrameworkTests.DatabaseFact>
+    <DatabaseFact>
     Public Sub ExternalReportingUploadsTheChosenFileWithTheFacilitysFtpSettings()
         dbHelper.ExecuteNonQuery(swglobals.gDBConnection1, CommandType.Text,
             "insert into external_entities (facility_id, mail_to, ftp_host, ftp_user, ftp_password, ftp_port, ftp_secure_SSL, ftp_anonymous, ftp_passive, ftp_upload_folder, ftp_prefix) " &
@@ -190,7 +167,7 @@ Public Class MailTests
         Assert.Equal(1, Logged("Upload: incoming/"))
     End Sub
 
-    <FrameworkTests.DatabaseFact>
+    <DatabaseFact>
     Public Sub ExternalReportingRefusesAnInvalidAddress()
         Dim screen As ExternalReporting = Nothing
         Reporting(screen)
@@ -201,7 +178,7 @@ Public Class MailTests
         End Using
     End Sub
 
-    <FrameworkTests.DatabaseFact>
+    <DatabaseFact>
     Public Sub CheckMailWithoutTheLicenceShowsTheComponentsRefusal()
         SocketTools.Licensing.Installed = False
         Using screen As New CheckMail()
