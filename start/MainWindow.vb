@@ -7,6 +7,7 @@ Public Class MainWindow
     Public Sub New()
         Text = "Office Activities"
         IsMdiContainer = True
+        Size = New Size(1200, 850)
         WindowState = FormWindowState.Maximized
         Dim menu As New MenuStrip()
         menu.Items.Add(screensMenu)
@@ -14,6 +15,7 @@ Public Class MainWindow
         Controls.Add(menu)
         AddScreen("Test Encryption", Function() New melralin.solutions.chirowrite.officeactivities.TestEncryption())
         AddScreen("Hash Validator", Function() New melralin.solutions.chirowrite.officeactivities.HashValidator())
+        AddScreen("Check In/Out", Function() New melralin.solutions.chirowrite.officeactivities.CheckInOut())
     End Sub
 
     ''' <summary>The screens the menu opens, by caption.</summary>
