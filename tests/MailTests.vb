@@ -121,14 +121,14 @@ Public Class MailTests
         Assert.Equal("xray", File.ReadAllText(Path.Combine(folder, "xray.pdf")))
     End Sub
 
-    ''' <summary>Opens External Reporting with a report file chosen; returns the file.</summary>
-    Private Function Reporting(ByRef screen As ExternalReporting) As String
+    ''' <summary>Opens External Reporting with the report file referral.pdf chosen.</summary>
+    Private Function Reporting() As ExternalReporting
         Dim report As String = Path.Combine(Directory.CreateDirectory(Path.Combine(mail.Folder, Path.GetRandomFileName())).FullName, "referral.pdf")
         File.WriteAllText(report, "%PDF-1.4 referral")
-        screen = New ExternalReporting()
+        Dim screen As New ExternalReporting()
         screen.Show()
         Find(Of TextBox)(screen, "txtFile").Text = report
-        Return report
+        Return screen
     End Function
 
     Private Shared Function Logged(ByVal description As String) As Integer
@@ -138,9 +138,7 @@ Public Class MailTests
 
     <DatabaseFact>
     Public Sub ExternalReportingEmailsTheChosenFile()
-        Dim screen As ExternalReporting = Nothing
-        Reporting(screen)
-        Using screen
+        Using screen As ExternalReporting = Reporting()
             Find(Of RadioButton)(screen, "rbEmail").Checked = True
             Find(Of TextBox)(screen, "txtEMTo").Text = "dr.smith@example.com"
             Find(Of TextBox)(screen, "txtEMSubject").Text = "Referral for Jane"
@@ -157,9 +155,7 @@ Public Class MailTests
         dbHelper.ExecuteNonQuery(swglobals.gDBConnection1, CommandType.Text,
             "insert into external_entities (facility_id, mail_to, ftp_host, ftp_user, ftp_password, ftp_port, ftp_secure_SSL, ftp_anonymous, ftp_passive, ftp_upload_folder, ftp_prefix) " &
             "values (@id, '', '127.0.0.1', '', 'office@example.com', '2121', 'None', 'Y', 'Y', 'incoming', '')", New SqlParameter("@id", 801))
-        Dim screen As ExternalReporting = Nothing
-        Dim report As String = Reporting(screen)
-        Using screen
+        Using screen As ExternalReporting = Reporting()
             screen.populateFields(801)
             Assert.Equal({"Upload completed successfully"}, MessagesOf(Sub() Find(Of Button)(screen, "btnSend").PerformClick()))
         End Using
@@ -169,9 +165,7 @@ Public Class MailTests
 
     <DatabaseFact>
     Public Sub ExternalReportingRefusesAnInvalidAddress()
-        Dim screen As ExternalReporting = Nothing
-        Reporting(screen)
-        Using screen
+        Using screen As ExternalReporting = Reporting()
             Find(Of RadioButton)(screen, "rbEmail").Checked = True
             Find(Of TextBox)(screen, "txtEMTo").Text = "dr.smith at example"
             Assert.Equal({"Not a valid receiving address"}, MessagesOf(Sub() Find(Of Button)(screen, "btnSend").PerformClick()))
