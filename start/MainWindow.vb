@@ -17,6 +17,8 @@ Public Class MainWindow
         AddScreen("Hash Validator", Function() New melralin.solutions.chirowrite.officeactivities.HashValidator())
         AddScreen("Check In/Out", Function() New melralin.solutions.chirowrite.officeactivities.CheckInOut())
         AddScreen("Intake Patients", Function() New melralin.solutions.chirowrite.officeactivities.ChiroIntakePatients())
+        AddScreen("Check Mail", Function() New melralin.solutions.chirowrite.officeactivities.CheckMail())
+        AddScreen("External Reporting", Function() New melralin.solutions.chirowrite.officeactivities.ExternalReporting())
     End Sub
 
     ''' <summary>The screens the menu opens, by caption.</summary>
