@@ -23,7 +23,8 @@ Namespace ChiroIntakeHelpers
                 If dto.Insurance IsNot Nothing Then
                     lines.Add("Insurance: " & dto.Insurance.Company & "  Policy: " & dto.Insurance.PolicyNumber)
                 End If
-                If GlobalFontSettings.FontResolver Is Nothing Then GlobalFontSettings.FontResolver = New SystemFontResolver()
+                ' PDFsharp finds no fonts of its own under Mono; its bundled ones serve.
+                If GlobalFontSettings.FallbackFontResolver Is Nothing Then GlobalFontSettings.FallbackFontResolver = New PdfSharp.Snippets.Font.FailsafeFontResolver()
                 Using document As New PdfDocument()
                     Dim page As PdfPage = document.AddPage()
                     Using gfx As XGraphics = XGraphics.FromPdfPage(page)
@@ -40,22 +41,6 @@ Namespace ChiroIntakeHelpers
                 result = ex.Message
             End Try
             Return ms
-        End Function
-
-    End Class
-
-    ''' <summary>Gives PDFsharp the machine's DejaVu Sans for every family (Mono has no Windows font folder).</summary>
-    Friend Class SystemFontResolver
-        Implements IFontResolver
-
-        Private Const FontFolder As String = "/usr/share/fonts/truetype/dejavu/"
-
-        Public Function ResolveTypeface(ByVal familyName As String, ByVal bold As Boolean, ByVal italic As Boolean) As FontResolverInfo Implements IFontResolver.ResolveTypeface
-            Return New FontResolverInfo(If(bold, "DejaVuSans-Bold", "DejaVuSans"))
-        End Function
-
-        Public Function GetFont(ByVal faceName As String) As Byte() Implements IFontResolver.GetFont
-            Return System.IO.File.ReadAllBytes(FontFolder & faceName & ".ttf")
         End Function
 
     End Class
