@@ -19,6 +19,7 @@ Public Class MainWindow
         AddScreen("Intake Patients", Function() New melralin.solutions.chirowrite.officeactivities.ChiroIntakePatients())
         AddScreen("Check Mail", Function() New melralin.solutions.chirowrite.officeactivities.CheckMail())
         AddScreen("External Reporting", Function() New melralin.solutions.chirowrite.officeactivities.ExternalReporting())
+        AddScreen("Orders List", Function() New melralin.solutions.chirowrite.officeactivities.GenerateOrdersList())
     End Sub
 
     ''' <summary>The screens the menu opens, by caption.</summary>
