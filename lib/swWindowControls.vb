@@ -58,6 +58,12 @@ Namespace Melralin.Solutions.swWindowControls
 
     Public Class swTabControl
         Inherits TabControl
+
+        ''' <summary>Draws the tab's caption when a screen sets DrawMode to OwnerDrawFixed.</summary>
+        Protected Overrides Sub OnDrawItem(ByVal e As DrawItemEventArgs)
+            MyBase.OnDrawItem(e)
+            TextRenderer.DrawText(e.Graphics, TabPages(e.Index).Text, Font, e.Bounds, ForeColor)
+        End Sub
     End Class
 
     Public Class swTextBox

@@ -38,6 +38,7 @@ Partial Public Class GeneratePatientLists
         dtpToDate.bStayFalse = False
         dtpToDate.Format = DateTimePickerFormat.Short
         dtpToDate.bSkipValueChangedFormating = True
+        Return True
     End Function
 
     Private Function isValid() As Boolean
@@ -355,7 +356,7 @@ Partial Public Class GeneratePatientLists
 #Region " Methods & Functions "
 
     Private Sub DeleteExtraColumns()
-        For Each col As ColumnHeader In lvPatientList.Columns
+        For Each col As ColumnHeader In lvPatientList.Columns.Cast(Of ColumnHeader)().ToArray()
             ' Keeps the first seven columns, index 0 to 6. The three flags are reset only when at
             ' least one column is removed.
             If col.Index > 6 Then

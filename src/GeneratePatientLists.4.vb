@@ -124,7 +124,7 @@ Partial Public Class GeneratePatientLists
 
         Me.lvPatientList.Items.Clear()
         Me.lvLabResultSearch.Items.Clear()
-        Me.fgQueryCodes.Clear(ClearFlags.UserData)
+        Me.fgQueryCodes.Rows.RemoveRange(1, Me.fgQueryCodes.Rows.Count - 1)
 
         Me.txtResultValue.Clear()
         ' All three sex buttons are cleared, so after a reset none of them is selected.

@@ -6,7 +6,7 @@ Imports melralin.solutions.chirowrite.officeactivities
 ''' <summary>The orders list: the range's orders with their details, narrowed by each filter; printing.</summary>
 Public Class OrdersListTests
 
-    Private Shared Function Scalar(ByVal sSql As String, ByVal ParamArray values() As Object) As Object
+    Friend Shared Function Scalar(ByVal sSql As String, ByVal ParamArray values() As Object) As Object
         Connect()
         Using cmd As New SqlCommand(sSql, swglobals.gDBConnection1)
             For i As Integer = 0 To values.Length - 1
@@ -106,6 +106,219 @@ Public Class OrdersListTests
             End Using
             Assert.Same(screen.fgOrders.PrintParameters.PrintDocument, preview.Document)
             Assert.Equal(1, pages)
+        End Using
+    End Sub
+
+End Class
+
+''' <summary>The patient list: each kind of criterion, Clear, the screen's messages and the phone list.</summary>
+Public Class PatientListsTests
+
+    Private Shared Function Scalar(ByVal sSql As String, ByVal ParamArray values() As Object) As Object
+        Return OrdersListTests.Scalar(sSql, values)
+    End Function
+
+    ''' <summary>Adds a patient of the given sex and age (in whole years) and returns its id.</summary>
+    Private Shared Function AddPatient(ByVal sSex As String, ByVal iAge As Integer) As Integer
+        Return CInt(Scalar("insert into patient (last_name, first_name, sex, date_of_birth, address_1, city, state, zip, phone_1) " &
+                           "values ('List', @p0, @p1, @p2, '1 Main St', 'Springfield', 'IL', '62701', '555-0100'); select scope_identity()",
+                           sSex & iAge.ToString, sSex, Date.Today.AddYears(-iAge).AddDays(-10)))
+    End Function
+
+    Private Shared Function NextId(ByVal sTable As String, ByVal sColumn As String) As Integer
+        Return CInt(Scalar("select isnull(max(" & sColumn & "), 0) + 1 from " & sTable))
+    End Function
+
+    ''' <summary>Presses Search and returns which of the given patients the result list shows.</summary>
+    Private Shared Function Search(ByVal screen As GeneratePatientLists, ByVal ParamArray ids() As Integer) As Integer()
+        screen.pbSearch.PerformClick()
+        Return screen.lvPatientList.Items.Cast(Of ListViewItem)().Select(Function(item) CInt(item.Text)).Where(Function(id) ids.Contains(id)).OrderBy(Function(id) id).ToArray()
+    End Function
+
+    Private Shared Function RowOf(ByVal screen As GeneratePatientLists, ByVal id As Integer) As String()
+        Return screen.lvPatientList.Items.Cast(Of ListViewItem)().Single(Function(item) item.Text = id.ToString).SubItems.Cast(Of ListViewItem.ListViewSubItem)().Select(Function(subItem) subItem.Text).ToArray()
+    End Function
+
+    Private Shared Sub SetAge(ByVal screen As GeneratePatientLists, ByVal sType As String, ByVal sBegin As String, Optional ByVal sEnd As String = "")
+        screen.cmbAgeSearchType.SelectedValue = sType
+        screen.txtAgeBegin.Text = sBegin
+        screen.txtAgeEnd.Text = sEnd
+    End Sub
+
+    <DatabaseFact>
+    Public Sub FindsThePatientsOfASexAndAge()
+        Connect()
+        Dim woman40 As Integer = AddPatient("Female", 40), man40 As Integer = AddPatient("Male", 40)
+        Dim woman20 As Integer = AddPatient("Female", 20), woman60 As Integer = AddPatient("Female", 60)
+        Using screen As New GeneratePatientLists()
+            screen.Show()
+            screen.rbFemale.Checked = True
+            SetAge(screen, "Between", "35", "45")
+            Assert.Equal({woman40}, Search(screen, woman40, man40, woman20, woman60))
+            Assert.Equal({woman40.ToString, "List", "Female40", Date.Today.AddYears(-40).AddDays(-10).ToString("yyyy-MM-dd"), "Female", "", "",
+                          "1 Main St" & vbCrLf & "Springfield, IL 62701", "555-0100"}, RowOf(screen, woman40))
+        End Using
+    End Sub
+
+    <DatabaseFact>
+    Public Sub EachAgeSearchType()
+        Connect()
+        Dim ids() As Integer = {AddPatient("Male", 30), AddPatient("Male", 40), AddPatient("Male", 50)}
+        Using screen As New GeneratePatientLists()
+            screen.Show()
+            SetAge(screen, "Between", "35", "45")
+            Assert.Equal({ids(1)}, Search(screen, ids))
+            SetAge(screen, "Greater than or equal to", "40")
+            Assert.Equal({ids(1), ids(2)}, Search(screen, ids))
+            SetAge(screen, "Less than or equal to", "40")
+            Assert.Equal({ids(0), ids(1)}, Search(screen, ids))
+            SetAge(screen, "Equal to", "50")
+            Assert.Equal({ids(2)}, Search(screen, ids))
+        End Using
+    End Sub
+
+    <DatabaseFact>
+    Public Sub FindsThePatientsWithAChosenDiagnosis()
+        Connect()
+        Dim sick As Integer = AddPatient("Male", 33), other As Integer = AddPatient("Male", 33)
+        Dim iCategory As Integer = NextId("categories", "category_id"), iCode As Integer = NextId("diagnostic_codes", "diagnostic_id")
+        Dim sDescription As String = "Sprain " & iCode.ToString
+        Scalar("insert into categories (category_id, description, cat_type, sequence_no) values (@p0, @p1, 'Diagnosis', 1)", iCategory, "Spine " & iCategory.ToString)
+        Scalar("insert into diagnostic_codes (diagnostic_id, code, description, status) values (@p0, 'S33.5', @p1, 'Active'), (@p2, 'M54.5', 'Low back pain', 'Active')",
+               iCode, sDescription, iCode + 1)
+        Scalar("insert into categories_mapping (category_id, mapped_id, cat_type, sequence_no) values (@p0, @p1, 'Diagnosis', 1), (@p0, @p2, 'Diagnosis', 2)", iCategory, iCode, iCode + 1)
+        For Each pair In {({sick, iCode}), ({other, iCode + 1})}
+            Dim iVisit As Integer = CInt(Scalar("insert into visits (patient_id, visit_date) values (@p0, getdate()); select scope_identity()", pair(0)))
+            Scalar("insert into phys_exam_diagnosis (visit_id, diagnostic_id) values (@p0, @p1)", iVisit, pair(1))
+        Next
+        Using screen As New GeneratePatientLists()
+            screen.Show()
+            screen.tbGeneratePatientList.SelectedIndex = 2
+            screen.cmbCategories.SelectedIndex = screen.cmbCategories.FindStringExact("Spine " & iCategory.ToString)
+            Assert.Equal({"S33.5", "M54.5"}, Enumerable.Range(1, screen.fgAvailableCodes.Rows.Count - 1).Select(Function(r) CStr(screen.fgAvailableCodes(r, 1))))
+            screen.fgAvailableCodes.RowSel = 1
+            screen.btnAdd.PerformClick()
+            Assert.Equal(sDescription, screen.fgQueryCodes(1, 2))
+            Assert.Equal({sick}, Search(screen, sick, other))
+            Assert.Equal("(ICD9: S33.5) " & sDescription, RowOf(screen, sick)(9))
+        End Using
+    End Sub
+
+    <DatabaseFact>
+    Public Sub FindsThePatientsWhoHadAMedicationOrNot()
+        Connect()
+        Dim taking As Integer = AddPatient("Female", 50), notTaking As Integer = AddPatient("Female", 50)
+        Dim sMedication As String = "Testamol " & taking.ToString
+        Scalar("insert into patient_medications (patient_id, medication, strength_value, strength_unit) values (@p0, @p1, '500', 'mg')", taking, sMedication)
+        Using screen As New GeneratePatientLists()
+            screen.Show()
+            screen.cmbMedications.SelectedValue = sMedication
+            screen.rbHas.Checked = True
+            Assert.Equal({taking}, Search(screen, taking, notTaking))
+            Assert.Equal({sMedication, "500 mg"}, RowOf(screen, taking).Skip(9))
+            screen.rbHasNot.Checked = True
+            Assert.Equal({notTaking}, Search(screen, taking, notTaking))
+        End Using
+    End Sub
+
+    <DatabaseFact>
+    Public Sub FindsThePatientsByLabValuesWithAndAndWithOr()
+        Connect()
+        Dim both As Integer = AddPatient("Male", 60), sugarOnly As Integer = AddPatient("Male", 60)
+        Dim a1cOnly As Integer = AddPatient("Male", 60), neither As Integer = AddPatient("Male", 60)
+        Dim sSugar As String = "Glucose " & both.ToString, sA1c As String = "A1c " & both.ToString
+        For Each result In {({both, 150, 8}), ({sugarOnly, 150, 5}), ({a1cOnly, 90, 8}), ({neither, 90, 5})}
+            Dim iResult As Integer = NextId("patient_lab_results", "lab_result_id")
+            Scalar("insert into patient_lab_results (lab_result_id, patient_id, test_name, test_result_value, test_unit_measure, numeric_result) values (@p0, @p1, @p2, @p3, 'mg/dL', 'Y'), (@p4, @p1, @p5, @p6, '%', 'Y')",
+                   iResult, result(0), sSugar, result(1).ToString, iResult + 1, sA1c, result(2).ToString)
+        Next
+        Using screen As New GeneratePatientLists()
+            screen.Show()
+            screen.tbGeneratePatientList.SelectedIndex = 3
+            For Each criterion In {({sSugar, "100"}), ({sA1c, "7"})}
+                screen.cmbTestName.SelectedValue = criterion(0)
+                screen.cmbLogicalValueExpression.SelectedItem = ">"
+                screen.txtResultValue.Text = criterion(1)
+                screen.pbAdd.PerformClick()
+            Next
+            Assert.Equal(2, screen.lvLabResultSearch.Items.Count)
+            Dim patients() As Integer = {both, sugarOnly, a1cOnly, neither}
+            Assert.Equal({both}, Search(screen, patients))
+            Assert.Equal({sSugar, "150 mg/dL", sA1c, "8 %"}, RowOf(screen, both).Skip(9))
+            screen.tbGeneratePatientList.SelectedIndex = 3
+            screen.rbOr.Checked = True
+            Assert.Equal({both, sugarOnly, a1cOnly}, Search(screen, patients))
+        End Using
+    End Sub
+
+    <DatabaseFact>
+    Public Sub ClearEmptiesEveryCriterion()
+        Connect()
+        Dim iCode As Integer = NextId("diagnostic_codes", "diagnostic_id")
+        Scalar("insert into diagnostic_codes (diagnostic_id, code, description, status) values (@p0, '000', @p1, 'Active')", iCode, "Cleared " & iCode.ToString)
+        Using screen As New GeneratePatientLists()
+            screen.Show()
+            screen.rbMale.Checked = True
+            SetAge(screen, "Between", "1", "99")
+            screen.cmbEthnicity.SelectedIndex = screen.cmbEthnicity.Items.Count - 1
+            screen.tbGeneratePatientList.SelectedIndex = 2
+            screen.txtContains.Text = "Cleared"
+            screen.txtIcdCode.Text = "000"
+            screen.fgAvailableCodes.RowSel = 1
+            screen.btnAdd.PerformClick()
+            screen.tbGeneratePatientList.SelectedIndex = 3
+            screen.lvLabResultSearch.Items.Add("Glucose").SubItems.AddRange({">", "100"})
+            screen.rbOr.Checked = True
+            screen.rbHas.Checked = True
+            screen.txtResultValue.Text = "5"
+            Assert.Equal(2, screen.fgQueryCodes.Rows.Count)
+            screen.pbClearSearch.PerformClick()
+            Assert.Equal({False, False, False, False, False, False, True},
+                         {screen.rbMale.Checked, screen.rbFemale.Checked, screen.rbAll.Checked, screen.rbHas.Checked, screen.rbHasNot.Checked, screen.rbOr.Checked, screen.rbAnd.Checked})
+            Assert.Equal({"", "", "", "", "", "", "", "", "", "", ""},
+                         {screen.cmbAgeSearchType.Text, screen.txtAgeBegin.Text, screen.txtAgeEnd.Text, screen.cmbRace.Text, screen.cmbEthnicity.Text, screen.cmbLanguage.Text,
+                          screen.cmbMedications.Text, screen.cmbTestName.Text, screen.txtContains.Text, screen.txtIcdCode.Text, screen.txtResultValue.Text})
+            Assert.Equal(0, screen.lvLabResultSearch.Items.Count)
+            Assert.Equal(1, screen.fgQueryCodes.Rows.Count)
+        End Using
+    End Sub
+
+    <DatabaseFact>
+    Public Sub AnAgeRangeEndingBelowItsStartIsRefused()
+        Connect()
+        Using screen As New GeneratePatientLists()
+            screen.Show()
+            SetAge(screen, "Between", "50", "30")
+            Assert.Equal({"The ending age range can not be less than the beginning age range."}, MessagesOf(Sub() screen.pbSearch.PerformClick()))
+            SetAge(screen, "Between", "50")
+            Assert.Equal({"Please enter an ending age for the age range."}, MessagesOf(Sub() screen.pbSearch.PerformClick()))
+        End Using
+    End Sub
+
+    <DatabaseFact>
+    Public Sub ASearchThatFindsNobodySaysSo()
+        Connect()
+        Using screen As New GeneratePatientLists()
+            screen.Show()
+            SetAge(screen, "Equal to", "150")
+            Assert.Equal({"Zero records found! No patients meet this criteria."}, MessagesOf(Sub() screen.pbSearch.PerformClick()))
+            Assert.Equal({"Search result field has no entries!"}, MessagesOf(Sub() screen.pbPrint.PerformClick()))
+        End Using
+    End Sub
+
+    <DatabaseFact>
+    Public Sub PrintShowsThePhoneList()
+        Connect()
+        Dim iPatient As Integer = AddPatient("Female", 71)
+        Using screen As New GeneratePatientLists()
+            screen.Show()
+            SetAge(screen, "Equal to", "71")
+            Search(screen, iPatient)
+            screen.pbPrint.PerformClick()
+            Dim viewer As SchedulerShared.ReportViewer = Application.OpenForms.OfType(Of SchedulerShared.ReportViewer)().Last()
+            Using viewer
+                Assert.Contains(viewer.Rows.Cast(Of String())(), Function(row) row.SequenceEqual({iPatient.ToString, "List", "Female71", Date.Today.AddYears(-71).AddDays(-10).ToString("yyyy-MM-dd"), "Female", "1 Main St" & vbCrLf & "Springfield, IL 62701", "555-0100"}))
+            End Using
         End Using
     End Sub
 
