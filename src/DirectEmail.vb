@@ -59,8 +59,8 @@ Public Class DirectEmail
         ElseIf dtDirectEmail.SelectedIndex = 1 Then
             If fgOutbox.Row > 0 Then
                 frmOpensend = New frmOpenDirectEmail(fgOutbox(fgOutbox.Row, "direct_email_id").ToString, _
-                                                     fgOutbox(fgOutbox.Row, "to_email").ToString, _
                                                      user, _
+                                                     fgOutbox(fgOutbox.Row, "to_email").ToString, _
                                                      fgOutbox(fgOutbox.Row, "date").ToString, _
                                                      fgOutbox(fgOutbox.Row, "subject").ToString, _
                                                      fgOutbox(fgOutbox.Row, "message").ToString)

@@ -88,7 +88,7 @@ Public Class frmOpenDirectEmail
                 oSR.Close()
                 If x.IndexOf("ContinuityOfCareRecord") > 0 Then
                     hdr = "CCR"
-                ElseIf x.IndexOf("ClinicalDocument") <> 0 Then
+                ElseIf x.IndexOf("ClinicalDocument") > 0 Then
                     hdr = "CDA"
                 End If
 
