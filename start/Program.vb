@@ -25,6 +25,7 @@ Public Module Program
         If Not swglobals.gApplicationExeDirectory.EndsWith(IO.Path.DirectorySeparatorChar) Then
             swglobals.gApplicationExeDirectory &= IO.Path.DirectorySeparatorChar
         End If
+        If settings.DirectMailboxFolder <> "" Then EMRDirect.phiMail.PhiMailConnector.MailboxFolder = settings.DirectMailboxFolder
     End Sub
 
     Private Function OpenConnection(ByVal connectionString As String) As SqlConnection

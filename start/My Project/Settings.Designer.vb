@@ -56,6 +56,14 @@ Namespace My
                 Return CType(Me("NickNameRule"), String)
             End Get
         End Property
+
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),
+         Global.System.Configuration.DefaultSettingValueAttribute("")>
+        Public ReadOnly Property DirectMailboxFolder() As String
+            Get
+                Return CType(Me("DirectMailboxFolder"), String)
+            End Get
+        End Property
     End Class
 End Namespace
 
