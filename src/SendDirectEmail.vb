@@ -270,8 +270,8 @@ Public Class SendDirectEmail
             Dim strDir As New DirectoryInfo(path)
             For Each objFile As FileInfo In strDir.GetFiles
                 Dim newRow As Row = fgAttachment.Rows.Add
-                fgAttachment(newRow.Index, "fileName") = objFile.ToString()
-                fgAttachment(newRow.Index, "attachment") = path & "\" & objFile.ToString()
+                fgAttachment(newRow.Index, "fileName") = objFile.Name
+                fgAttachment(newRow.Index, "attachment") = path & "\" & objFile.Name
             Next
         End If
     End Sub

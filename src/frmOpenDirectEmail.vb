@@ -52,7 +52,7 @@ Public Class frmOpenDirectEmail
             Dim crntRow As C1.Win.C1FlexGrid.Row
             For Each f In crntFiles
                 crntRow = fgAttachement.Rows.Add
-                fgAttachement.Item(crntRow.Index, "attachment") = f.ToString
+                fgAttachement.Item(crntRow.Index, "attachment") = f.Name
             Next
 
         End If
