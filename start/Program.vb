@@ -26,6 +26,8 @@ Public Module Program
             swglobals.gApplicationExeDirectory &= IO.Path.DirectorySeparatorChar
         End If
         If settings.DirectMailboxFolder <> "" Then EMRDirect.phiMail.PhiMailConnector.MailboxFolder = settings.DirectMailboxFolder
+        swglobals.gApplicationDirectory = swglobals.gApplicationExeDirectory
+        swglobals.gGetChiroIntakePatientsURLDebug = settings.IntakeServiceURL
     End Sub
 
     Private Function OpenConnection(ByVal connectionString As String) As SqlConnection
