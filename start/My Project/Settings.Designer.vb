@@ -58,17 +58,18 @@ Namespace My
         End Property
 
         <Global.System.Configuration.ApplicationScopedSettingAttribute(),
-<<<<<<< HEAD
          Global.System.Configuration.DefaultSettingValueAttribute("")>
         Public ReadOnly Property DirectMailboxFolder() As String
             Get
                 Return CType(Me("DirectMailboxFolder"), String)
-=======
+            End Get
+        End Property
+
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),
          Global.System.Configuration.DefaultSettingValueAttribute("http://www.chirointake.com/sync/kiosk.asmx/GetChiroIntakePatients")>
         Public ReadOnly Property IntakeServiceURL() As String
             Get
                 Return CType(Me("IntakeServiceURL"), String)
->>>>>>> main
             End Get
         End Property
     End Class
