@@ -122,6 +122,7 @@ Public Class Reminders
                 lvListView2 = New System.Windows.Forms.ListView
                 lvListView1 = New System.Windows.Forms.ListView
                 arrAllergies = New ArrayList
+                strIncludeDates = Nothing
 
                 'Initialize arraylist for the patients that were dismissed
                 strSQL = "SELECT status_id, decision_id, patient_id, dismissed from clinical_decisions_status where patient_id = " & gnCurrentPatientId.ToString
