@@ -635,7 +635,7 @@ Public Class Reminders
             strTo = dtpToDate.Value.ToString
         End If
 
-        rep = New ShowReportViewer(fgReminderList, Nothing, strFrom, strTo, Nothing, Nothing, ShowReportViewer.PrintReportsType.Reminders)
+        rep = New ShowReportViewer(fgReminderList, Nothing, strFrom, strTo, Nothing, Nothing, 4)
         CenterMdiWindow(rep)
         rep.Show()
 

@@ -92,7 +92,7 @@ Public Class ShowReportViewer
             End If
 
         Next
-        AddChiroLogo()
+        AddChiroLogo(meaningfulUseTable)
         fromDateParam.Value = fromDate
         toDateParam.Value = toDate
         providerNameParam.Value = provider
@@ -218,13 +218,13 @@ Public Class ShowReportViewer
                 While sr.Read
                     newRow = reminders.remindersTable.NewRow()
                     newRow("patientId") = r(2)
-                    newRow("lastName") = r(5)
-                    newRow("firstName") = r(6)
-                    newRow("contactPref") = r(7)
+                    newRow("lastName") = r(7)
+                    newRow("firstName") = r(8)
+                    newRow("contactPref") = r(5)
                     ' Null parts become empty but their separators stay. For example, with only
                     ' address_1 = "12 Main St" the result is "12 Main St, , , ".
                     newRow("address") = sNullToEmpty(sr("address_1")) & ", " & sNullToEmpty(sr("city")) & ", " & sNullToEmpty(sr("state")) & ", " & sNullToEmpty(sr("zip"))
-                    newRow("reason") = r(8)
+                    newRow("reason") = r(9)
                     newRow("phone") = sNullToEmpty(sr("phone_1"))
                     reminders.remindersTable.AddremindersTableRow(newRow)
                 End While
@@ -265,8 +265,13 @@ Public Class ShowReportViewer
         End If
     End Sub
 
-    Private Sub AddChiroLogo()
-
+    Private Sub AddChiroLogo(ByVal report As MeaningfulUse)
+        ' The logo is a blank placeholder image.
+        Dim logo As New IO.MemoryStream
+        Using image As New Bitmap(160, 60)
+            image.Save(logo, Imaging.ImageFormat.Png)
+        End Using
+        report.ChiroLogo.Rows.Add(logo.ToArray())
     End Sub
 
 End Class

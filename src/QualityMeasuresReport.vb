@@ -1,0 +1,29 @@
+Option Strict Off
+Option Explicit On
+
+Imports CrystalDecisions.CrystalReports.Engine
+
+''' <summary>
+''' Report class of the quality measure statistics.
+''' Parameters @OfficeName, @FromDate, @ToDate and @Provider; data set MeaningfulUse.
+''' </summary>
+Public Class QualityMeasuresReport
+    Inherits ReportClass
+
+    Public Sub New()
+        MyBase.New()
+    End Sub
+
+    ''' <summary>
+    ''' The name is fixed to the embedded report file and any value set is ignored.
+    ''' </summary>
+    Public Overrides Property ResourceName() As String
+        Get
+            Return "QualityMeasuresReport.rpt"
+        End Get
+        Set(ByVal Value As String)
+            ' Do nothing
+        End Set
+    End Property
+
+End Class

@@ -1,0 +1,68 @@
+' Stands in for CrystalDecisions.Windows.Forms.CrystalReportViewer (Crystal Reports): instead of
+' rendering a .rpt layout it shows the report's name and parameter values, then each table of the
+' data set handed to SetDataSource that has rows, as a grid, so a user sees what would print.
+Imports CrystalDecisions.CrystalReports.Engine
+Imports CrystalDecisions.Shared
+
+Namespace CrystalDecisions.Windows.Forms
+
+    Public Class CrystalReportViewer
+        Inherits UserControl
+
+        Private ReadOnly pages As New FlowLayoutPanel With {.Dock = DockStyle.Fill, .AutoScroll = True}
+        Private _reportSource As Object
+
+        ' Settings the form designer sets; this viewer has no group tree, drill-down or toolbar.
+        Public Property ActiveViewIndex As Integer
+        Public Property DisplayGroupTree As Boolean
+        Public Property EnableDrillDown As Boolean
+        Public Property ShowCloseButton As Boolean
+        Public Property ShowRefreshButton As Boolean
+        Public Property ShowTextSearchButton As Boolean
+        Public Property ShowGroupTreeButton As Boolean
+
+        Public Sub New()
+            Controls.Add(pages)
+        End Sub
+
+        ''' <summary>The report shown; setting it shows the report.</summary>
+        Public Property ReportSource As Object
+            Get
+                Return _reportSource
+            End Get
+            Set(ByVal value As Object)
+                _reportSource = value
+                ShowReport()
+            End Set
+        End Property
+
+        Private Sub ShowReport()
+            pages.Controls.Clear()
+            Dim report As ReportDocument = TryCast(_reportSource, ReportDocument)
+            If report Is Nothing Then Return
+
+            Dim heading As New Label With {.AutoSize = True, .Font = New Font(Font.FontFamily, 11), .Text = report.GetType().Name}
+            For Each field As ParameterFieldDefinition In report.DataDefinition.ParameterFields
+                Dim values As New List(Of String)
+                For Each value As ParameterDiscreteValue In field.CurrentValues
+                    values.Add(Convert.ToString(value.Value))
+                Next
+                heading.Text &= vbCrLf & field.Name & ": " & String.Join(", ", values)
+            Next
+            pages.Controls.Add(heading)
+            pages.SetFlowBreak(heading, True)
+
+            If report.DataSource Is Nothing Then Return
+            For Each table As DataTable In report.DataSource.Tables
+                If table.Rows.Count > 0 Then
+                    Dim box As New GroupBox With {.Text = table.TableName, .Width = 20 + 150 * table.Columns.Count, .Height = 50 + 22 * (table.Rows.Count + 1)}
+                    box.Controls.Add(New DataGridView With {.Dock = DockStyle.Fill, .DataSource = table, .ReadOnly = True, .AllowUserToAddRows = False,
+                                                            .RowHeadersVisible = False, .AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.Fill})
+                    pages.Controls.Add(box)
+                End If
+            Next
+        End Sub
+
+    End Class
+
+End Namespace
