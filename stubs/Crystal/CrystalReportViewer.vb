@@ -55,7 +55,7 @@ Namespace CrystalDecisions.Windows.Forms
             If report.DataSource Is Nothing Then Return
             For Each table As DataTable In report.DataSource.Tables
                 If table.Rows.Count > 0 Then
-                    Dim box As New GroupBox With {.Text = table.TableName, .Width = 20 + 150 * table.Columns.Count, .Height = 50 + 22 * (table.Rows.Count + 1)}
+                    Dim box As New GroupBox With {.Text = table.TableName, .Width = 20 + 125 * table.Columns.Count, .Height = 30 + 22 * (table.Rows.Count + 1)}
                     box.Controls.Add(New DataGridView With {.Dock = DockStyle.Fill, .DataSource = table, .ReadOnly = True, .AllowUserToAddRows = False,
                                                             .RowHeadersVisible = False, .AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.Fill})
                     pages.Controls.Add(box)
