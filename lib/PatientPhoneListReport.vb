@@ -1,3 +1,4 @@
+' Stands in for the maker's patient phone list report class (SchedulerShared.PatientPhoneListReport).
 Imports CrystalDecisions.CrystalReports.Engine
 
 Namespace SchedulerShared

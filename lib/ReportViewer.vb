@@ -1,3 +1,5 @@
+' Stands in for the maker's scheduler report viewer (SchedulerShared.ReportViewer): a window that shows
+' the patient phone list report through the report viewer.
 Imports CrystalDecisions.CrystalReports.Engine
 Imports CrystalDecisions.Shared
 Imports CrystalDecisions.Windows.Forms
