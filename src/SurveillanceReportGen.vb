@@ -2,7 +2,6 @@ Imports System.Data.SqlClient
 Imports Melralin.Solutions.globals.swglobals
 Imports Melralin.Solutions.swdbhelper
 Imports System.IO
-Imports System.String
 ''' <summary>
 ''' Lists matching visits for the chosen diagnoses and dates, and exports one visit as a
 ''' surveillance HL7 message. Rows are loaded in LoadComplete; the export runs from pbExport.
@@ -149,16 +148,15 @@ Public Class SurveillanceReportGen
             ' Each row adds a complete MSH to DG1 block. A visit with two matching diagnoses gives
             ' two messages in msg.
             While (drResult.Read) 'will return just one row
-                ' "hh" is the 12-hour clock, so 14:05 is written as "0205". The control ID is Now
-                ' in the current culture.
+                ' The control ID is Now in the current culture.
                 msg += MakeMSH(sNullToEmpty(drResult("pr_first_name")) + sNullToEmpty(drResult("pr_last_name")), _
-                                intNullToEmpty(drResult("provider_id")).ToString, (Format(messageDT, "yyyyMMddhhmm")).ToString, _
-               Now.ToString) + MakeEVN((Format(messageDT, "yyyyMMddhhmm")).ToString, _
+                                intNullToEmpty(drResult("provider_id")).ToString, (Format(messageDT, "yyyyMMddHHmm")).ToString, _
+               Now.ToString) + MakeEVN((Format(messageDT, "yyyyMMddHHmm")).ToString, _
                                 sNullToEmpty(drResult("pr_first_name")) + sNullToEmpty(drResult("pr_last_name")), _
                                 intNullToEmpty(drResult("provider_id")).ToString) + MakePID(intNullToEmpty(drResult("patient_id")).ToString, _
                                 sNullToEmpty(drResult("sex")), sNullToEmpty(drResult("race")), sNullToEmpty(drResult("zip")), _
                                 sNullToEmpty(drResult("county_code")), intNullToEmpty(drResult("ethnicity_id"))) + MakePV1(intNullToEmpty(drResult("visit_id")).ToString, _
-                                (Format(dtNullToEmpty(drResult("visit_date")), "yyyyMMddhhmm")).ToString) + MakeOBX1() + MakeOBX2("") + MakeOBX3("") + MakeDG1(intNullToEmpty(drResult("diagnostic_id")).ToString, _
+                                (Format(dtNullToEmpty(drResult("visit_date")), "yyyyMMddHHmm")).ToString) + MakeOBX1() + MakeOBX2("") + MakeOBX3("") + MakeDG1(intNullToEmpty(drResult("diagnostic_id")).ToString, _
                                 sNullToEmpty(drResult("dc_description")), sNullToEmpty(drResult("is_icd10")))
             End While
             drResult.Close()
@@ -359,18 +357,14 @@ Public Class SurveillanceReportGen
             DiagnosisList.Add(diag)
         End Sub
     End Class
-    ''' <summary>
-    ''' The constructor takes an Integer, so the code column must convert to a whole number or the
-    ''' conversion throws.
-    ''' </summary>
     Class Diagnosis
 
-        Sub New(ByVal code As Integer)  'Constructor with parameter
+        Sub New(ByVal code As String)  'Constructor with parameter
             MyBase.New()
             icdCode = code
         End Sub
 
-        Private icdCode As Integer
+        Private icdCode As String
         Private icdText As String
         Private icdDescription As String
         Public Sub setCode(ByVal code As String)

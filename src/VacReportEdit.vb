@@ -418,7 +418,7 @@ Public Class VacReportEdit
                 If seg_count = 0 Then
                     'Utilize external entities as message recipient
                     'MSH
-                    Message251 &= MakeMSH(sNullToEmpty(reader.Item("Name")), sNullToEmpty(reader.Item("facility_app")), sNullToEmpty(reader.Item("facility_name")), Format(messageDT, "yyyyMMddhhmm").ToString, Format(messageDT, "yyyyMMddhhmm").ToString & seg_count.ToString)
+                    Message251 &= MakeMSH(sNullToEmpty(reader.Item("Name")), sNullToEmpty(reader.Item("facility_app")), sNullToEmpty(reader.Item("facility_name")), Format(messageDT, "yyyyMMddHHmm").ToString, Format(messageDT, "yyyyMMddHHmm").ToString & seg_count.ToString)
 
                     'PIDrow
                     Message251 &= MakePID(intNullToEmpty(reader.Item("patient_id")).ToString, _
@@ -640,8 +640,8 @@ Public Class VacReportEdit
                 NK1row = NK1template
                 ORCrow = ORCtemplate
 
-                MSHrow = MSHrow.Replace("<messageDT>", Format(messageDT, "yyyyMMddhhmm"))
-                MSHrow = MSHrow.Replace("<messageID>", "NIST-" & Format(messageDT, "yyyyMMddhhmm").ToString & idCount.ToString)
+                MSHrow = MSHrow.Replace("<messageDT>", Format(messageDT, "yyyyMMddHHmm"))
+                MSHrow = MSHrow.Replace("<messageID>", "NIST-" & Format(messageDT, "yyyyMMddHHmm").ToString & idCount.ToString)
                 MSHrow = MSHrow.Replace("<sendingFacility>", report.sendingFacilityName)
                 MSHrow = MSHrow.Replace("<receivingApp>", report.receivingApp)
                 MSHrow = MSHrow.Replace("<receivingFacility>", report.receivingFacility)
@@ -714,8 +714,8 @@ Public Class VacReportEdit
                     Dim RXArow, RXRrow As String
                     RXArow = RXAtemplate
                     RXRrow = RXRtemplate
-                    RXArow = RXArow.Replace("<startDT>", Format(vac.startDT, "yyyyMMddhhmm"))
-                    RXArow = RXArow.Replace("<endDT>", Format(vac.endDT, "yyyyMMddhhmm"))
+                    RXArow = RXArow.Replace("<startDT>", Format(vac.startDT, "yyyyMMddHHmm"))
+                    RXArow = RXArow.Replace("<endDT>", Format(vac.endDT, "yyyyMMddHHmm"))
                     RXArow = RXArow.Replace("<cvxCode>", vac.cvxCode.ToString)
                     RXArow = RXArow.Replace("<vaccination>", vac.vaccination)
                     RXArow = RXArow.Replace("<vaccination>", vac.vaccination)
@@ -1029,7 +1029,7 @@ Public Class VacReportEdit
                 If disease_immunity = "" Then
                     ' This funding OBX is always set ID 1, which is why CreatePublicationOBX
                     ' numbers its rows from 2.
-                    OBXrow = vbCrLf & "OBX|1|" & "CE|64994-7^vaccine funding program eligibility category^LN|1|" & code_value & "^" & financial_class & "^HL70064||||||F|||" & startDT & "|||VXC40^Eligibility captured at the immunization level^CDCPHINVS" & CreatePublicationOBX(vaccination_id, uncertain_formulation_cvx)
+                    OBXrow = vbCrLf & "OBX|1|" & "CE|64994-7^vaccine funding program eligibility category^LN|1|" & code_value & "^" & financial_class & "^HL70064||||||F|||" & startDT & "|||VXC40^Eligibility captured at the immunization level^CDCPHINVS" & CreatePublicationOBX(vaccination_id, Val(uncertain_formulation_cvx))
                 Else
                     OBXrow = vbCrLf & "OBX|1|CE|59784-9^Disease with presumed immunity^LN|1|38907003^Varicella infection^SCT||||||F"
                 End If
