@@ -149,7 +149,7 @@ Public Class SurveillanceReportGen
             ' two messages in msg.
             While (drResult.Read) 'will return just one row
                 ' The control ID is Now in the current culture.
-                msg += MakeMSH(sNullToEmpty(drResult("pr_first_name")) + sNullToEmpty(drResult("pr_last_name")), _
+                msg += If(msg = "", "", ControlChars.NewLine) + MakeMSH(sNullToEmpty(drResult("pr_first_name")) + sNullToEmpty(drResult("pr_last_name")), _
                                 intNullToEmpty(drResult("provider_id")).ToString, (Format(messageDT, "yyyyMMddHHmm")).ToString, _
                Now.ToString) + MakeEVN((Format(messageDT, "yyyyMMddHHmm")).ToString, _
                                 sNullToEmpty(drResult("pr_first_name")) + sNullToEmpty(drResult("pr_last_name")), _
