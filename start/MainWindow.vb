@@ -14,6 +14,8 @@ Public Class MainWindow
         Controls.Add(menu)
         AddScreen("Test Encryption", Function() New melralin.solutions.chirowrite.officeactivities.TestEncryption())
         AddScreen("Hash Validator", Function() New melralin.solutions.chirowrite.officeactivities.HashValidator())
+        AddScreen("Health Surveillance", Function() New melralin.solutions.chirowrite.officeactivities.HealthSurveillance())
+        AddScreen("Vaccination Reports", Function() New melralin.solutions.chirowrite.officeactivities.VacReport())
     End Sub
 
     ''' <summary>The screens the menu opens, by caption.</summary>
