@@ -24,7 +24,7 @@ Public Class HealthTests
     ''' <summary>Connects once and inserts the rows of both exports, each folder setting pointing at a fresh folder.</summary>
     Private Shared Sub Seed()
         If bSeeded Then Return
-        OfficeActivities.Program.Connect()
+        Connect()
         Dim folder As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName()) & Path.DirectorySeparatorChar
         Directory.CreateDirectory(folder)
         If dbHelper.ExecuteNonQuery(swglobals.gDBConnection1, CommandType.Text, "update mu_setup set surveillance_path = @p0, immunization_path = @p0", New SqlParameter("@p0", folder)) = 0 Then
@@ -75,10 +75,6 @@ Public Class HealthTests
         Return CStr(New SqlCommand("select surveillance_path from mu_setup", swglobals.gDBConnection1).ExecuteScalar())
     End Function
 
-    Private Shared Function Find(Of T As Control)(ByVal screen As Form, ByVal name As String) As T
-        Return CType(screen.Controls.Find(name, True)(0), T)
-    End Function
-
     Private Shared Function Opened(Of T As Form)() As T
         Return Application.OpenForms.OfType(Of T)().Last()
     End Function
@@ -87,23 +83,6 @@ Public Class HealthTests
     Private Shared Sub SetExportTime(ByVal screen As Form)
         screen.GetType().GetField("messageDT", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(screen, ExportTime)
     End Sub
-
-    ''' <summary>Runs the action and returns the texts of the message boxes it showed, closing each one.</summary>
-    Private Shared Function MessagesOf(ByVal action As Action) As List(Of String)
-        Dim shown As New List(Of String)
-        Using timer As New Timer() With {.Interval = 50}
-            AddHandler timer.Tick,
-                Sub()
-                    For Each box As Form In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.GetType().Name = "MessageBoxForm").ToList()
-                        shown.Add(CStr(box.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(box)))
-                        box.Close()
-                    Next
-                End Sub
-            timer.Start()
-            action()
-        End Using
-        Return shown
-    End Function
 
     Private Shared Function Cells(ByVal grid As C1FlexGrid, ByVal row As Integer, ByVal ParamArray cols As Object()) As String()
         Return cols.Select(Function(col) CStr(If(TypeOf col Is String, grid(row, CStr(col)), grid(row, CInt(col))))).ToArray()
@@ -130,7 +109,7 @@ Public Class HealthTests
         Return Opened(Of SurveillanceReportGen)()
     End Function
 
-    <FrameworkTests.DatabaseFact>
+    <DatabaseFact>
     Public Sub SurveillanceListsThePastExportsOfTheDateRange()
         Seed()
         Exec("insert into surveillance_reports (surveillance_report_id, run_dt, description, report_filename, diagnosis_codes) values " &
@@ -148,7 +127,7 @@ Public Class HealthTests
         End Using
     End Sub
 
-    <FrameworkTests.DatabaseFact>
+    <DatabaseFact>
     Public Sub SurveillanceExportWritesAnAdtA01OfTheVisitAndListsIt()
         Seed()
         Using list As New HealthSurveillance()
@@ -196,7 +175,7 @@ Public Class HealthTests
         End Using
     End Sub
 
-    <FrameworkTests.DatabaseFact>
+    <DatabaseFact>
     Public Sub SurveillanceAsksForADiagnosisAndADescription()
         Seed()
         Using report As New HealthSurveillanceReport()
@@ -211,7 +190,7 @@ Public Class HealthTests
         End Using
     End Sub
 
-    <FrameworkTests.DatabaseFact>
+    <DatabaseFact>
     Public Sub VaccinationListsThePastExportsOfTheDateRange()
         Seed()
         Exec("insert into vaccination_reports (report_id, run_dt, report_filename, from_dt, to_dt) values (1511, @p0, '\vac_a.hl7', @p1, @p0), (1512, @p2, '\vac_b.hl7', @p2, @p2)",
@@ -226,7 +205,7 @@ Public Class HealthTests
         End Using
     End Sub
 
-    <FrameworkTests.DatabaseFact>
+    <DatabaseFact>
     Public Sub VaccinationExportWritesAVxuV04OfThePatientAndListsIt()
         Seed()
         Using list As New VacReport()
