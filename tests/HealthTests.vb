@@ -33,22 +33,22 @@ Public Class HealthTests
         ' Surveillance: patient 1501 has a visit with J10.1 and R50.9, patient 1502 one with R50.9 and one with M54.5.
         Exec("insert into offices (office_id, name) values (1501, 'Lakeside Office')")
         Exec("insert into providers (provider_id, first_name, last_name, initial, upin, npi) values (1501, 'Carl', 'Diaz', 'M', 'U1501', '1234567893'), (1502, 'Ada', 'Baker', 'C', null, null)")
-        Exec("insert into cases (case_id, office_id, provider_id) values (1501, 1501, 1501), (1502, 1501, 1501)")
-        Exec("insert into ethnicity (ethnicity_id, description) values (1501, 'Not Hispanic or Latino'), (2, 'Hispanic or Latino')")
-        Exec("insert into patient (patient_id, first_name, last_name, date_of_birth, sex, race, ethnicity_id, zip, state, county_code) values " &
+        Exec("set identity_insert cases on; insert into cases (case_id, patient_id, office_id, provider_id) values (1501, 1501, 1501, 1501), (1502, 1502, 1501, 1501); set identity_insert cases off")
+        Exec("set identity_insert patient on; insert into patient (patient_id, first_name, last_name, date_of_birth, sex, race, ethnicity_id, zip, state, county_code) values " &
              "(1501, 'Tom', 'Hale', '1980-05-06', 'Male', 'Black or African American', 2, '70112', 'LA', '071'), " &
-             "(1502, 'Una', 'Park', '1990-01-02', 'Female', 'Asian', 1501, '70115', 'LA', '071')")
+             "(1502, 'Una', 'Park', '1990-01-02', 'Female', 'Asian', 1, '70115', 'LA', '071'); set identity_insert patient off")
         Exec("insert into diagnostic_codes (diagnostic_id, code, description, status, is_icd10) values " &
              "(1501, 'J10.1', 'Influenza with respiratory manifestations', 'Active', 'Y'), (1502, 'R50.9', 'Fever, unspecified', 'Active', 'Y'), (1503, 'M54.5', 'Low back pain', 'Active', 'Y')")
-        Exec("insert into visits (visit_id, patient_id, case_id, visit_date) values (1501, 1501, 1501, @p0), (1502, 1502, 1502, @p1), (1503, 1502, 1502, @p1)", VisitTime, VisitTime.AddDays(1))
+        Exec("set identity_insert visits on; insert into visits (visit_id, patient_id, case_id, visit_date) values (1501, 1501, 1501, @p0), (1502, 1502, 1502, @p1), (1503, 1502, 1502, @p1); set identity_insert visits off",
+             VisitTime, VisitTime.AddDays(1))
         Exec("insert into phys_exam_diagnosis (visit_id, diagnostic_id) values (1501, 1501), (1501, 1502), (1502, 1502), (1503, 1503)")
         ' Immunizations: patient 1511 had flu (CVX 141, uncertain formulation 88, with its information statement) and hepatitis B (CVX 8).
         Exec("insert into external_entities (facility_id, facility_name, facility_code, facility_app) values (1511, 'State Registry', 'SR1511', 'IIS')")
         Exec("insert into relationship_codeset (relationship_codeset_id, code_value, description) values (1511, 'MTH', 'Mother')")
-        Exec("insert into patient (patient_id, first_name, last_name, date_of_birth, sex, race, ethnicity_id, address_1, city, state, zip, phone_1, " &
+        Exec("set identity_insert patient on; insert into patient (patient_id, first_name, last_name, date_of_birth, sex, race, ethnicity_id, address_1, city, state, zip, phone_1, " &
              "kin_first_name, kin_last_name, kin_relationship, kin_address, kin_city, kin_state, kin_zip_code, kin_area_code, kin_local_number) values " &
-             "(1511, 'Lia', 'Moss', '2015-07-08', 'Female', 'White', 1501, '12 Elm St', 'Metairie', 'LA', '70001', '(504) 555-0142', " &
-             "'Eve', 'Moss', 1511, '12 Elm St', 'Metairie', 'LA', '70001', '504', '5550142')")
+             "(1511, 'Lia', 'Moss', '2015-07-08', 'Female', 'White', 1, '12 Elm St', 'Metairie', 'LA', '70001', '(504) 555-0142', " &
+             "'Eve', 'Moss', 1511, '12 Elm St', 'Metairie', 'LA', '70001', '504', '5550142'); set identity_insert patient off")
         Exec("insert into vaccine_codes (vaccine_id, short_description, cvx_code, uncertain_formulation_cvx) values " &
              "(1511, 'Influenza, injectable, quadrivalent', '150', 88), (1512, 'Hep B, adolescent or pediatric', '8', null), (1513, 'Influenza, unspecified formulation', '88', null)")
         Exec("insert into vaccine_group_name (uncertain_formulation_cvx, description) values (88, 'Influenza')")
@@ -65,7 +65,7 @@ Public Class HealthTests
                  "administering_provider_id, administering_pr_authority, ordering_pr_authority, entering_pr_authority, assigning_authority, order_control, filler_order_number, " &
                  "immunization_registry_status, immunization_registry_status_effective_date, publicity_code_effective_date, substance_expiration_date, reminder_pref, completion_status, historical_record) " &
                  "values (@p0, 1511, @p1, 1501, @p2, @p2, @p3, '0.5', 'mL', 'mL', @p4, @p5, @p6, 1511, 1511, 1511, 1511, 1501, 1502, 'NIST-AA-1', 'NIST-AA-1', 'NIST-AA-1', 'NIST MPI', 'RE', @p7, " &
-                 "'Active', '2015-07-08', '2015-07-08', '2026-12-31', 'Reminder/Recall - any method', 'Completed', 'N')",
+                 "'Active', '2015-07-08', '2015-07-08', '2026-12-31', 'Reminder/Recall', 'Completed', 'N')",
                  shot(0), shot(1), ShotTime, shot(2), shot(3), shot(4), shot(5), "V" & shot(0) & "^CW")
         Next
         bSeeded = True
@@ -230,7 +230,7 @@ Public Class HealthTests
             Dim lines = File.ReadAllText(Folder() & fileName.Substring(1)).Split({vbCrLf}, StringSplitOptions.None)
             Assert.Equal({"MSH|^~\&|CHIROWRITE|Lakeside Office|IIS|State Registry|" & stamp & "||VXU^V04^VXU_V04|" & stamp & "0|P|2.5.1|||AL|ER",
                           "PID|1||1511^^^NIST MPI^MR||Moss^Lia^^^^^L|^|20150708|F||2106-3^White^HL70005|12 Elm St^^Metairie^LA^70001^USA^L||^PRN^PH^^^504^5550142|||||||||2186-5^Not Hispanic or Latino^CDCREC|",
-                          "PD1|||||||||||02^Reminder/Recall - any method^HL70215|||||A|20150708|20150708|",
+                          "PD1|||||||||||02^Reminder/Recall^HL70215|||||A|20150708|20150708|",
                           "NK1|1|Eve^Moss^^^^^L|MTH^Mother^HL70063|12 Elm St^^Metairie^LA^70001^USA^L|^PRN^PH^^^504^5550142|"}, lines.Take(4))
             ' Each vaccination: ORC, RXA, RXR and its funding OBX; the flu shot adds its information statement (uncertain formulation 88).
             Dim rxa As String = "RXA|0|1|" & shot & "|" & shot & "|{0}|0.5|mL^mL^UCUM||00^New immunization record^NIP001|1502^Baker^Ada^C^^^^^NIST-AA-1|^^^Lakeside Office||||{1}|20261231|{2}^MVX|||CP|A|"
