@@ -3,10 +3,13 @@ Imports Xunit
 Public Class StartTests
 
     <Fact>
-    Public Sub MainWindowIsAnMdiContainerWithTheScreensMenu()
+    Public Sub AMenuEntryOpensItsScreenAsAnMdiChild()
         Using window As New OfficeActivities.MainWindow()
-            Assert.True(window.IsMdiContainer)
-            Assert.NotNull(window.Screens)
+            window.Show()
+            window.Screens.Cast(Of ToolStripItem)().First(Function(item) item.Text = "Test Encryption").PerformClick()
+            Dim child As Form = window.MdiChildren.Single()
+            Assert.IsType(Of melralin.solutions.chirowrite.officeactivities.TestEncryption)(child)
+            Assert.True(child.Visible)
         End Using
     End Sub
 
