@@ -16,6 +16,11 @@ Public Class MainWindow
         AddScreen("Test Encryption", Function() New melralin.solutions.chirowrite.officeactivities.TestEncryption())
         AddScreen("Hash Validator", Function() New melralin.solutions.chirowrite.officeactivities.HashValidator())
         AddScreen("Check In/Out", Function() New melralin.solutions.chirowrite.officeactivities.CheckInOut())
+        AddScreen("Intake Patients", Function() New melralin.solutions.chirowrite.officeactivities.ChiroIntakePatients())
+        AddScreen("Check Mail", Function() New melralin.solutions.chirowrite.officeactivities.CheckMail())
+        AddScreen("External Reporting", Function() New melralin.solutions.chirowrite.officeactivities.ExternalReporting())
+        AddScreen("Health Surveillance", Function() New melralin.solutions.chirowrite.officeactivities.HealthSurveillance())
+        AddScreen("Vaccination Reports", Function() New melralin.solutions.chirowrite.officeactivities.VacReport())
     End Sub
 
     ''' <summary>The screens the menu opens, by caption.</summary>

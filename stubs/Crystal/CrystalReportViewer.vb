@@ -55,9 +55,23 @@ Namespace CrystalDecisions.Windows.Forms
             If report.DataSource Is Nothing Then Return
             For Each table As DataTable In report.DataSource.Tables
                 If table.Rows.Count > 0 Then
-                    Dim box As New GroupBox With {.Text = table.TableName, .Width = 20 + 125 * table.Columns.Count, .Height = 30 + 22 * (table.Rows.Count + 1)}
-                    box.Controls.Add(New DataGridView With {.Dock = DockStyle.Fill, .DataSource = table, .ReadOnly = True, .AllowUserToAddRows = False,
-                                                            .RowHeadersVisible = False, .AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.Fill})
+                    Dim grid As New DataGridView With {.Dock = DockStyle.Fill, .ReadOnly = True, .AllowUserToAddRows = False,
+                                                       .RowHeadersVisible = False, .AutoGenerateColumns = False}
+                    For Each column As DataColumn In table.Columns
+                        Dim shown As DataGridViewColumn = If(column.DataType Is GetType(Byte()), New DataGridViewImageColumn, New DataGridViewTextBoxColumn)
+                        shown.HeaderText = column.ColumnName
+                        shown.DataPropertyName = column.ColumnName
+                        shown.Width = TextRenderer.MeasureText(column.ColumnName, grid.Font).Width + 12
+                        For Each row As DataRow In table.Rows
+                            shown.Width = Math.Max(shown.Width, TextRenderer.MeasureText(Convert.ToString(row(column)), grid.Font).Width + 12)
+                        Next
+                        grid.Columns.Add(shown)
+                    Next
+                    grid.DataSource = table
+                    Dim box As New GroupBox With {.Text = table.TableName, .Height = 30 + 22 * (table.Rows.Count + 1),
+                                                  .Width = Math.Max(TextRenderer.MeasureText(table.TableName, Font).Width + 24,
+                                                                    8 + SystemInformation.VerticalScrollBarWidth + grid.Columns.Cast(Of DataGridViewColumn).Sum(Function(c) c.Width))}
+                    box.Controls.Add(grid)
                     pages.Controls.Add(box)
                 End If
             Next
