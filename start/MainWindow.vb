@@ -21,6 +21,9 @@ Public Class MainWindow
         AddScreen("External Reporting", Function() New melralin.solutions.chirowrite.officeactivities.ExternalReporting())
         AddScreen("Health Surveillance", Function() New melralin.solutions.chirowrite.officeactivities.HealthSurveillance())
         AddScreen("Vaccination Reports", Function() New melralin.solutions.chirowrite.officeactivities.VacReport())
+        AddScreen("Meaningful Use Statistics", Function() New melralin.solutions.chirowrite.officeactivities.MeaningfulUseStatistics())
+        AddScreen("Reminders", Function() New melralin.solutions.chirowrite.officeactivities.Reminders())
+        AddScreen("Patient Lists", Function() New melralin.solutions.chirowrite.officeactivities.GeneratePatientLists())
     End Sub
 
     ''' <summary>The screens the menu opens, by caption.</summary>

@@ -53,6 +53,10 @@ Namespace CrystalDecisions.Windows.Forms
             pages.SetFlowBreak(heading, True)
 
             If report.DataSource Is Nothing Then Return
+            ' Every row is as tall as the tallest cell, so text of several lines shows whole and the rows
+            ' of tables read side by side stay level.
+            Dim rowHeight As Integer = 8 + report.DataSource.Tables.Cast(Of DataTable)().SelectMany(Function(t) t.Rows.Cast(Of DataRow)()).
+                SelectMany(Function(r) r.ItemArray).Select(Function(v) TextRenderer.MeasureText(Convert.ToString(v), DefaultFont).Height).DefaultIfEmpty(0).Max()
             For Each table As DataTable In report.DataSource.Tables
                 If table.Rows.Count > 0 Then
                     Dim grid As New DataGridView With {.Dock = DockStyle.Fill, .ReadOnly = True, .AllowUserToAddRows = False,
@@ -61,14 +65,15 @@ Namespace CrystalDecisions.Windows.Forms
                         Dim shown As DataGridViewColumn = If(column.DataType Is GetType(Byte()), New DataGridViewImageColumn, New DataGridViewTextBoxColumn)
                         shown.HeaderText = column.ColumnName
                         shown.DataPropertyName = column.ColumnName
-                        shown.Width = TextRenderer.MeasureText(column.ColumnName, grid.Font).Width + 12
+                        shown.Width = TextRenderer.MeasureText(column.ColumnName, DefaultFont).Width + 12
                         For Each row As DataRow In table.Rows
-                            shown.Width = Math.Max(shown.Width, TextRenderer.MeasureText(Convert.ToString(row(column)), grid.Font).Width + 12)
+                            shown.Width = Math.Max(shown.Width, TextRenderer.MeasureText(Convert.ToString(row(column)), DefaultFont).Width + 12)
                         Next
                         grid.Columns.Add(shown)
                     Next
+                    grid.RowTemplate.Height = rowHeight
                     grid.DataSource = table
-                    Dim box As New GroupBox With {.Text = table.TableName, .Height = 30 + 22 * (table.Rows.Count + 1),
+                    Dim box As New GroupBox With {.Text = table.TableName, .Height = 56 + rowHeight * table.Rows.Count,
                                                   .Width = Math.Max(TextRenderer.MeasureText(table.TableName, Font).Width + 24,
                                                                     8 + SystemInformation.VerticalScrollBarWidth + grid.Columns.Cast(Of DataGridViewColumn).Sum(Function(c) c.Width))}
                     box.Controls.Add(grid)
