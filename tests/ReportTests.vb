@@ -95,7 +95,7 @@ Public Class ReportTests
                 Assert.Equal("RemindersReport|@reportingDate: ", Heading(report))
                 Assert.Equal({"1701|Ames|Iris|Phone|12 Main St, Springfield, IL, 62701|Report test recall|555-0171",
                               "1702|Bray|Otto|Email|9 Oak Ave, , , |Report test recall|"},
-                             Shown(report, "remindersTable").Where(Function(r) r.StartsWith("1701|") Or r.StartsWith("1702|")).OrderBy(Function(r) r))
+                             Shown(report, "remindersTable").Where(Function(r) r.StartsWith("170") And r.Contains("|Report test recall|")).OrderBy(Function(r) r))
             End Using
         End Using
     End Sub
