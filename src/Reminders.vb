@@ -122,6 +122,7 @@ Public Class Reminders
                 lvListView2 = New System.Windows.Forms.ListView
                 lvListView1 = New System.Windows.Forms.ListView
                 arrAllergies = New ArrayList
+                strIncludeDates = Nothing
 
                 'Initialize arraylist for the patients that were dismissed
                 strSQL = "SELECT status_id, decision_id, patient_id, dismissed from clinical_decisions_status where patient_id = " & gnCurrentPatientId.ToString
@@ -635,7 +636,7 @@ Public Class Reminders
             strTo = dtpToDate.Value.ToString
         End If
 
-        rep = New ShowReportViewer(fgReminderList, Nothing, strFrom, strTo, Nothing, Nothing, ShowReportViewer.PrintReportsType.Reminders)
+        rep = New ShowReportViewer(fgReminderList, Nothing, strFrom, strTo, Nothing, Nothing, 4)
         CenterMdiWindow(rep)
         rep.Show()
 
