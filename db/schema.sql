@@ -782,7 +782,7 @@ INSERT INTO combo_box_items (combo_box_id, item_value, item_text, sort_order) VA
 INSERT INTO combo_box_items (combo_box_id, item_value, item_text, sort_order) VALUES (-67, '', '', 0)
 INSERT INTO combo_box_items (combo_box_id, item_value, item_text, sort_order) VALUES (-67, 'Pending', 'Pending', 1)
 INSERT INTO combo_box_items (combo_box_id, item_value, item_text, sort_order) VALUES (-67, 'Completed', 'Completed', 2)
--- -70 Meaningful Use stage
-INSERT INTO combo_box_items (combo_box_id, item_value, item_text, sort_order) VALUES (-70, '', '', 0)
+-- -70 Meaningful Use stage: Stage 1 first, so Meaningful Use opens on it; the blank entry last lets Reminders go back to its rules
+INSERT INTO combo_box_items (combo_box_id, item_value, item_text, sort_order) VALUES (-70, '', '', 3)
 INSERT INTO combo_box_items (combo_box_id, item_value, item_text, sort_order) VALUES (-70, '1', 'Stage 1', 1)
 INSERT INTO combo_box_items (combo_box_id, item_value, item_text, sort_order) VALUES (-70, '2', 'Stage 2', 2)

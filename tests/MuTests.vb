@@ -216,10 +216,7 @@ Public Class MuTests
             screen.Show()
             Dim grid = Find(Of C1FlexGrid)(screen, "fgMeaningfulUse")
             Dim cmbStage = Find(Of ComboBox)(screen, "cmbStage")
-            ' The stage list starts blank (Reminders lists by rule then), and any stage but Stage 1 has the Stage 2 rows.
-            Assert.Equal("", cmbStage.Text)
-            Assert.Equal(23, grid.Rows.Count)
-            cmbStage.SelectedIndex = cmbStage.FindStringExact("Stage 1")
+            Assert.Equal("Stage 1", cmbStage.Text)
             Assert.Equal(19, grid.Rows.Count)
             Assert.Equal({"Problem List", "> 80%"}, {grid(1, 0), grid(1, 4)})
             Assert.Equal("Summary of Care/Referrals Out", grid(18, 0))

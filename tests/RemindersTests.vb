@@ -40,7 +40,8 @@ Public Class RemindersTests
         Return iId
     End Function
 
-    Private Shared Sub Choose(ByVal combo As ComboBox, ByVal sText As String)
+    ''' <summary>Chooses the entry with that text; the blank stage lists by rule.</summary>
+    Friend Shared Sub Choose(ByVal combo As ComboBox, ByVal sText As String)
         combo.SelectedIndex = combo.Items.Cast(Of Object)().ToList().FindIndex(Function(item) item.ToString() = sText)
     End Sub
 
@@ -107,6 +108,7 @@ Public Class RemindersTests
 
         Using screen As New Reminders()
             screen.Show()
+            Choose(screen.cmbStage, "")
             ' No rule chosen: every rule's patients, each with its rule's name.
             Assert.Equal({iOlga & " Flu shot " & sTag, iBob & " Spine check " & sTag},
                          screen.fgReminderList.Rows.Cast(Of Row)().Where(Function(r) CStr(r(9)).EndsWith(sTag)).Select(Function(r) CStr(r(2) & " " & r(9))).OrderBy(Function(t) t.Substring(t.IndexOf(" "c))))
@@ -151,6 +153,7 @@ Public Class RemindersTests
 
         Using screen As New Reminders()
             screen.Show()
+            Choose(screen.cmbStage, "")
             For Each rule As KeyValuePair(Of String, String()) In rules
                 Choose(screen.cmbReminder, rule.Key & " " & sTag)
                 Assert.Equal(rule.Value, Names(screen))
@@ -192,6 +195,7 @@ Public Class RemindersTests
 
         Using screen As New Reminders()
             screen.Show()
+            Choose(screen.cmbStage, "")
             Choose(screen.cmbReminder, "Flu shot " & sTag)
             Mark(screen, iOlga, "Done", True)
             Mark(screen, iWill, "Ignore", False)
@@ -216,6 +220,7 @@ Public Class RemindersTests
 
         Using screen As New Reminders()
             screen.Show()
+            Choose(screen.cmbStage, "")
             Choose(screen.cmbReminder, "Flu shot " & sTag)
             Assert.Equal({"Please apply an action to a reminder before proceeding."}, MessagesOf(AddressOf screen.pbApply.PerformClick))
             Mark(screen, iOlga, "Done", False)
@@ -234,6 +239,7 @@ Public Class RemindersTests
 
         Using screen As New Reminders()
             screen.Show()
+            Choose(screen.cmbStage, "")
             screen.cbViewCompleted.Checked = True
             Dim mine As Func(Of String()) = Function() screen.fgReminderList.Rows.Cast(Of Row)().Where(Function(r) CStr(r(7)) = "Rem" & sTag).Select(Function(r) String.Join(" ", r(8), r(3), r(4), CDate(r(6)).ToString("yyyy-MM-dd"), r(9))).OrderBy(Function(t) t).ToArray()
             Assert.True(screen.fgReminderList.Cols("date").Visible)
@@ -252,6 +258,7 @@ Public Class RemindersTests
 
         Using screen As New Reminders()
             screen.Show()
+            Choose(screen.cmbStage, "")
             Choose(screen.cmbReminder, "Flu shot " & sTag)
             screen.fgReminderList.Row = RowOf(screen, iOlga)
             screen.pbViewDetails.PerformClick()

@@ -90,6 +90,7 @@ Public Class ReportTests
         Exec("insert into clinical_decisions (decision_id, name, rule_type, status, freq_count, freq_period) values (1701, 'Report test recall', 'Reminder', 'Active', 1, 'Year')")
         Using screen As New Reminders()
             screen.Show()
+            RemindersTests.Choose(screen.cmbStage, "")
             Find(Of Button)(screen, "pbPrint").PerformClick()
             Using report = Application.OpenForms.OfType(Of ShowReportViewer)().Last()
                 Assert.Equal("RemindersReport|@reportingDate: ", Heading(report))

@@ -20,11 +20,11 @@ Public Class SchemaTests
     End Function
 
     <DatabaseFact>
-    Public Sub TheStageAndProviderListsStartBlankSoAScreenCanTellNoChoice()
+    Public Sub TheStageListEndsAndTheProviderListStartsBlankSoAScreenCanTellNoChoice()
         Connect()
         dbHelper.ExecuteNonQuery(swglobals.gDBConnection1, CommandType.Text,
             "insert into providers (provider_id, first_name, last_name) values (9101, 'Ann', 'Zyler')")
-        Assert.Equal({"", "Stage 1", "Stage 2"}, Texts(-70))
+        Assert.Equal({"Stage 1", "Stage 2", ""}, Texts(-70))
         Dim providers As String() = Texts(5)
         Assert.Equal("", providers(0))
         Assert.Contains("Zyler, Ann", providers)
