@@ -232,9 +232,9 @@ Partial Public Class QualityReporting
             Case QDACreator.ObservationPopulationInclusion.DenominatorPopulation
                 popCode = "5"
             Case QDACreator.ObservationPopulationInclusion.DenominatorExclusion
-                popCode = "4"
-            Case QDACreator.ObservationPopulationInclusion.DenominatorException
                 popCode = "3"
+            Case QDACreator.ObservationPopulationInclusion.DenominatorException
+                popCode = "4"
             Case QDACreator.ObservationPopulationInclusion.NumeratorPopulation
                 popCode = "1"
             Case QDACreator.ObservationPopulationInclusion.NumeratorExclusion

@@ -339,6 +339,7 @@ Partial Public Class QualityReporting
                                            Diagnosis.Description, Diagnosis.ValueSet)
                         Stats.PatientDataSection.Add(Diagnosis)
                     End If
+                    Counter += 1
                 End While
                 dr.Close()
 

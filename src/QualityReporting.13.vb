@@ -335,6 +335,7 @@ Partial Public Class QualityReporting
 
                     End If
 
+                    count += 1
                 End While
 
                 rdr.Close()

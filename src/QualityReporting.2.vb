@@ -343,6 +343,7 @@ Partial Public Class QualityReporting
         ' earlier date range does not carry over.
         sql = "truncate table cqm_qrda1_list"
         ExecuteNonQuery(gDBConnection1, CommandType.Text, sql)
+        QualityMeasures.Clear()
         ' Row 0 is the header and is kept; when only the header exists the count is zero and
         ' nothing is removed.
         fgQualityMetrics.Rows.RemoveRange(1, fgQualityMetrics.Rows.Count - 1)
