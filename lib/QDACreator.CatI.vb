@@ -150,6 +150,12 @@ Namespace Melralin.Solutions.chirowrite.qrdabuilder
             Return Item.GetType.Name
         End Function
 
+        ''' <summary>An entry's narrative: its kind and, when it has one, its description.</summary>
+        Private Shared Function EntryText(ByVal Item As Object) As String
+            If Field(Item, "Description") = "" Then Return EntryLabel(Item)
+            Return EntryLabel(Item) & ": " & Field(Item, "Description")
+        End Function
+
         ''' <summary>Starts an entry's act: class and mood codes, templates and a new id.</summary>
         Private Function AddAct(ByVal Parent As XmlElement, ByVal Name As String, ByVal ClassCode As String, ByVal MoodCode As String, ByVal ParamArray Templates() As String) As XmlElement
             Dim el As XmlElement = Add(Parent, Name, "classCode", ClassCode, "moodCode", MoodCode)
@@ -179,7 +185,7 @@ Namespace Melralin.Solutions.chirowrite.qrdabuilder
         ''' <summary>The common body: code, text, status and dates.</summary>
         Private Sub AddEntryBody(ByVal El As XmlElement, ByVal Item As Object, ByVal Status As String)
             AddEntryCode(El, "code", Item)
-            AddText(El, "text", EntryLabel(Item) & ": " & Field(Item, "Description"))
+            AddText(El, "text", EntryText(Item))
             Add(El, "statusCode", "code", Status)
             AddEntryTime(El, Item)
         End Sub
@@ -232,7 +238,7 @@ Namespace Melralin.Solutions.chirowrite.qrdabuilder
                 Case "DiagnosisActiveStruct"
                     el = AddAct(entry, "observation", "OBS", "EVN", "2.16.840.1.113883.10.20.22.4.4", "2.16.840.1.113883.10.20.24.3.11")
                     Add(el, "code", "code", "282291009", "codeSystem", OidSnomed, "displayName", "diagnosis")
-                    AddText(el, "text", EntryLabel(Item) & ": " & Field(Item, "Description"))
+                    AddText(el, "text", EntryText(Item))
                     Add(el, "statusCode", "code", "completed")
                     AddEntryTime(el, Item)
                     AddEntryCode(el, "value", Item)
@@ -247,7 +253,7 @@ Namespace Melralin.Solutions.chirowrite.qrdabuilder
                 Case "MedicationAdministeredStruct"
                     el = AddAct(entry, "act", "ACT", "EVN", "2.16.840.1.113883.10.20.24.3.42")
                     Add(el, "code", "code", "416118004", "codeSystem", OidSnomed, "displayName", "Administration")
-                    AddText(el, "text", EntryLabel(Item) & ": " & Field(Item, "Description"))
+                    AddText(el, "text", EntryText(Item))
                     Add(el, "statusCode", "code", "completed")
                     AddEntryTime(el, Item)
                     inner = AddAct(Add(el, "entryRelationship", "typeCode", "COMP"), "substanceAdministration", "SBADM", "EVN", "2.16.840.1.113883.10.20.22.4.16")
@@ -256,7 +262,7 @@ Namespace Melralin.Solutions.chirowrite.qrdabuilder
                     AddConsumable(inner, Item)
                 Case "MedicationOrderStruct"
                     el = AddAct(entry, "substanceAdministration", "SBADM", "RQO", "2.16.840.1.113883.10.20.22.4.42", "2.16.840.1.113883.10.20.24.3.47")
-                    AddText(el, "text", EntryLabel(Item) & ": " & Field(Item, "Description"))
+                    AddText(el, "text", EntryText(Item))
                     Add(el, "statusCode", "code", "new")
                     AddEntryTime(el, Item)
                     AddConsumable(el, Item)
@@ -264,7 +270,7 @@ Namespace Melralin.Solutions.chirowrite.qrdabuilder
                 Case "PatientCharacterObsStruct"
                     el = AddAct(entry, "observation", "OBS", "EVN", "2.16.840.1.113883.10.20.24.3.103")
                     Add(el, "code", "code", "ASSERTION", "codeSystem", OidActCode, "codeSystemName", "ActCode")
-                    AddText(el, "text", EntryLabel(Item) & ": " & Field(Item, "Description"))
+                    AddText(el, "text", EntryText(Item))
                     Add(el, "statusCode", "code", "completed")
                     AddEntryTime(el, Item)
                     AddEntryCode(el, "value", Item)
