@@ -24,6 +24,7 @@ Public Class MainWindow
         AddScreen("Meaningful Use Statistics", Function() New melralin.solutions.chirowrite.officeactivities.MeaningfulUseStatistics())
         AddScreen("Reminders", Function() New melralin.solutions.chirowrite.officeactivities.Reminders())
         AddScreen("Patient Lists", Function() New melralin.solutions.chirowrite.officeactivities.GeneratePatientLists())
+        AddScreen("Quality Reporting", Function() New melralin.solutions.chirowrite.officeactivities.QualityReporting())
     End Sub
 
     ''' <summary>The screens the menu opens, by caption.</summary>
