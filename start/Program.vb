@@ -7,6 +7,8 @@ Public Module Program
     Public Sub Main()
         Application.EnableVisualStyles()
         Application.SetCompatibleTextRenderingDefault(False)
+        ' As on Windows, an error in a screen is shown and the program goes on (Mono would end it).
+        AddHandler Application.ThreadException, Sub(sender, e) MessageBox.Show(e.Exception.Message, "Office Activities", MessageBoxButtons.OK, MessageBoxIcon.Error)
         Connect()
         Application.Run(New MainWindow())
     End Sub
