@@ -29,6 +29,8 @@ Namespace Melralin.Solutions.chirowrite.patient
             lvEntries.Columns.Add("Code", 90)
             btnIncorporate.Text = "Incorporate"
             btnIncorporate.SetBounds(410, 320, 100, 28)
+            lvEntries.Name = "lvEntries"
+            btnIncorporate.Name = "btnIncorporate"
             Controls.AddRange(New Control() {lvEntries, btnIncorporate})
             ShowEntries(CdaXml)
         End Sub

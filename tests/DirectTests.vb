@@ -20,6 +20,15 @@ Public Class DirectTests
     Private Const Ccr As String = "<?xml version=""1.0"" encoding=""UTF-8""?><ContinuityOfCareRecord xmlns=""urn:astm-org:CCR""><Body><Problems>" &
         "<Problem><Description><Text>Asthma</Text></Description><Status><Text>Active</Text></Status></Problem></Problems></Body></ContinuityOfCareRecord>"
 
+    Private Const CodedCda As String = "<ClinicalDocument xmlns=""urn:hl7-org:v3""><component><structuredBody>" &
+        "<component><section><code code=""10160-0""/><entry><substanceAdministration><consumable><manufacturedProduct><manufacturedMaterial>" &
+        "<code code=""197361"" displayName=""Amlodipine 5 MG""/></manufacturedMaterial></manufacturedProduct></consumable></substanceAdministration></entry></section></component>" &
+        "<component><section><code code=""11450-4""/><entry><act><entryRelationship><observation><value code=""279039007"" displayName=""Low back pain""/>" &
+        "</observation></entryRelationship></act></entry></section></component>" &
+        "<component><section><code code=""48765-2""/><entry><act><entryRelationship><observation><participant><participantRole><playingEntity>" &
+        "<code code=""7980"" displayName=""Penicillin G""/></playingEntity></participantRole></participant></observation></entryRelationship></act></entry></section></component>" &
+        "</structuredBody></component></ClinicalDocument>"
+
     Private ReadOnly folder As String = Path.Combine(Path.GetTempPath(), "direct-" & Guid.NewGuid().ToString("N"))
 
     Public Sub New()
@@ -152,6 +161,32 @@ Public Class DirectTests
             Assert.Single(Application.OpenForms.OfType(Of ViewCCDA)())
             Assert.Contains("<patients>", File.ReadAllText(Path.Combine(files, "viewingTmp.xml")))
         End Using
+    End Sub
+
+    <DatabaseFact>
+    Public Sub IncorporateAddsTheCdasEntriesToTheChosenPatient()
+        SendReferral()
+        Dim id As String = Scalar("SELECT direct_email_id FROM direct_email").ToString()
+        File.WriteAllText(Path.Combine(folder, "Attachments", id, "coded.xml"), CodedCda)
+        Dim sLast As String = "Cda" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Dim iPatientId As Integer = CInt(Scalar("INSERT INTO patient (last_name, first_name) VALUES ('" & sLast & "', 'Ida'); SELECT scope_identity()"))
+        Execute("INSERT INTO cases (patient_id) VALUES (@p0)", iPatientId)
+        Using message As New frmOpenDirectEmail(id, Office, Doctor, "", "Referral", "")
+            message.Show()
+            message.fgAttachement.Row = Attachments(message).ToList().IndexOf("coded.xml") + 1
+            message.btnIncorporate.PerformClick()
+            Dim search As Form = Application.OpenForms.OfType(Of melralin.solutions.chirowrite.patient.PatientSearch)().Single()
+            Find(Of TextBox)(search, "txtLastName").Text = sLast
+            Find(Of Button)(search, "btnSearch").PerformClick()
+            Find(Of Button)(search, "btnSelect").PerformClick()
+            Dim incorporate As Form = Application.OpenForms.OfType(Of melralin.solutions.chirowrite.patient.IncorporateCDA)().Single()
+            Assert.Equal({"Medication Amlodipine 5 MG", "Problem Low back pain", "Allergy Penicillin G"},
+                         Find(Of ListView)(incorporate, "lvEntries").Items.Cast(Of ListViewItem)().Select(Function(li) li.Text & " " & li.SubItems(1).Text))
+            Assert.Equal({"3 entries were added to the patient's chart."}, MessagesOf(Sub() Find(Of Button)(incorporate, "btnIncorporate").PerformClick()))
+        End Using
+        Assert.Equal("Amlodipine 5 MG", Scalar("SELECT medication FROM patient_medications WHERE status = 'Active' AND patient_id = " & iPatientId))
+        Assert.Equal("Penicillin G", Scalar("SELECT medication FROM patient_medication_allergy WHERE status = 'Active' AND patient_id = " & iPatientId))
+        Assert.Equal(279039007L, CLng(Scalar("SELECT m.snomed_ct_id FROM medicalhistory m, cases c WHERE m.case_id = c.case_id AND c.patient_id = " & iPatientId)))
     End Sub
 
     <DatabaseFact>
