@@ -28,22 +28,14 @@ Public Class MainWindow
         AddScreen("Quality Reporting", Function() New melralin.solutions.chirowrite.officeactivities.QualityReporting())
     End Sub
 
-    ''' <summary>The screens the menu opens, by caption.</summary>
-    Public ReadOnly Property Screens As ToolStripItemCollection
-        Get
-            Return screensMenu.DropDownItems
-        End Get
-    End Property
-
-    ''' <summary>Opens a screen as an MDI child of this window.</summary>
-    Public Function OpenScreen(ByVal screen As Form) As Form
-        screen.MdiParent = Me
-        screen.Show()
-        Return screen
-    End Function
-
+    ''' <summary>Adds a menu entry that opens the screen as an MDI child of this window.</summary>
     Private Sub AddScreen(ByVal caption As String, ByVal create As Func(Of Form))
-        screensMenu.DropDownItems.Add(caption, Nothing, Sub() OpenScreen(create()))
+        screensMenu.DropDownItems.Add(caption, Nothing,
+            Sub()
+                Dim screen As Form = create()
+                screen.MdiParent = Me
+                screen.Show()
+            End Sub)
     End Sub
 
 End Class

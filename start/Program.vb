@@ -30,6 +30,7 @@ Public Module Program
         If settings.DirectMailboxFolder <> "" Then EMRDirect.phiMail.PhiMailConnector.MailboxFolder = settings.DirectMailboxFolder
         swglobals.gApplicationDirectory = swglobals.gApplicationExeDirectory
         swglobals.gGetChiroIntakePatientsURLDebug = settings.IntakeServiceURL
+        swglobals.gEncryptionKey = settings.EncryptionKey
     End Sub
 
     Private Function OpenConnection(ByVal connectionString As String) As SqlConnection

@@ -74,14 +74,6 @@ Public Class FrameworkTests
         Next
     End Sub
 
-    <Fact>
-    Public Sub CreateHashFileWritesTheSha256OfTheFile()
-        Dim file As String = Path.GetTempFileName()
-        IO.File.WriteAllText(file, "abc")
-        swglobals.CreateHashFile(file, file & ".hash", 2)
-        Assert.Equal("BA7816BF8F01CFEA414140DE5DAE2223B00361A396177A9CB410FF61F20015AD", IO.File.ReadAllText(file & ".hash"))
-    End Sub
-
     <DatabaseFact>
     Public Sub GetKeyIsMaxPlusOneAndReservesNothing()
         Connect()

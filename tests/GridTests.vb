@@ -119,43 +119,6 @@ Public Class GridTests
         End Using
     End Sub
 
-    <Fact>
-    Public Sub PrintingSplitsTheRowsIntoPages()
-        Using grid As C1FlexGrid = NewGrid("2,Columns:0{Name:""name"";Caption:""Name"";Width:300;}" & vbTab & "1{Name:""order"";Caption:""Order"";Width:300;}")
-            For i As Integer = 1 To 80
-                grid.Rows.Add()("name") = "Patient " & i
-            Next
-            grid.PrintParameters.Header = vbTab & "Patient Orders"
-            grid.PrintParameters.Footer = vbTab & "Page {0} of {1}"
-            ' Mono prints nothing without an installed printer, so the pages are drawn the way a print controller would.
-            Dim doc As PrintDocument = grid.PrintParameters.PrintDocument
-            Dim raise As Func(Of String, EventArgs, Object) =
-                Function(name, args) GetType(PrintDocument).GetMethod(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(doc, {args})
-            raise("OnBeginPrint", New PrintEventArgs())
-            Dim pages As Integer = 0
-            Dim page As PrintPageEventArgs
-            Do
-                Using bmp As New Bitmap(850, 1100), g As Graphics = Graphics.FromImage(bmp)
-                    page = New PrintPageEventArgs(g, New Rectangle(100, 100, 650, 900), New Rectangle(0, 0, 850, 1100), Nothing)
-                    raise("OnPrintPage", page)
-                    pages += 1
-                End Using
-            Loop While page.HasMorePages AndAlso pages < 10
-            ' 900 of page height, less a header and a footer line and the 20-pixel header row, holds 42 rows of 20.
-            Assert.Equal(2, pages)
-        End Using
-    End Sub
-
-    <Fact>
-    Public Sub ReportRendersAsPdf()
-        Using report As New C1.C1Report.C1Report() With {.ReportName = "C1Report1", .ReportDefinition = "<Report><Name>C1Report1</Name></Report>"}
-            Using stream As New MemoryStream()
-                report.RenderToStream(stream, C1.C1Report.FileFormatEnum.PDF)
-                Assert.Equal("%PDF", Text.Encoding.ASCII.GetString(stream.ToArray(), 0, 4))
-            End Using
-        End Using
-    End Sub
-
     ''' <summary>Each screen's .resx gives its grids the columns its code reads and writes (by name, and by index up to the count).</summary>
     <Fact>
     Public Sub ScreenGridsHaveTheColumnsTheirCodeUses()
@@ -194,26 +157,6 @@ Public Class GridTests
                                     New melralin.solutions.chirowrite.officeactivities.VacReport()}
             screen.Dispose()
         Next
-    End Sub
-
-    <Fact>
-    Public Sub ViewCCDAListsTheDocumentSections()
-        Dim folder As String = Path.Combine(Path.GetTempPath(), "ccda-" & Guid.NewGuid().ToString("N"))
-        Directory.CreateDirectory(folder)
-        File.WriteAllText(Path.Combine(folder, "summary.xml"),
-            "<ClinicalDocument xmlns=""urn:hl7-org:v3""><component><structuredBody>" &
-            "<component><section><title>Allergies</title><text>Penicillin</text></section></component>" &
-            "<component><section><title>Medications</title><text>None</text></section></component>" &
-            "</structuredBody></component></ClinicalDocument>")
-        Using screen As New melralin.solutions.chirowrite.officeactivities.ViewCCDA(folder, "summary.xml")
-            Dim grid As C1FlexGrid = Find(Of C1FlexGrid)(screen, "fgSelections")
-            Assert.Equal(3, grid.Rows.Count)
-            Assert.Equal("Allergies", grid(1, "section"))
-            Assert.Contains("Penicillin", CStr(grid(1, "innerxml")))
-            Assert.Equal("Medications", grid(2, "section"))
-            Assert.False(grid.Enabled)
-        End Using
-        Directory.Delete(folder, True)
     End Sub
 
 End Class

@@ -6,7 +6,7 @@ Public Class StartTests
     Public Sub AMenuEntryOpensItsScreenAsAnMdiChild()
         Using window As New OfficeActivities.MainWindow()
             window.Show()
-            window.Screens.Cast(Of ToolStripItem)().First(Function(item) item.Text = "Test Encryption").PerformClick()
+            CType(window.MainMenuStrip.Items(0), ToolStripMenuItem).DropDownItems.Cast(Of ToolStripItem)().First(Function(item) item.Text = "Test Encryption").PerformClick()
             Dim child As Form = window.MdiChildren.Single()
             Assert.IsType(Of melralin.solutions.chirowrite.officeactivities.TestEncryption)(child)
             Assert.True(child.Visible)

@@ -72,6 +72,14 @@ Namespace My
                 Return CType(Me("IntakeServiceURL"), String)
             End Get
         End Property
+
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),
+         Global.System.Configuration.DefaultSettingValueAttribute("Melralin.Solutions")>
+        Public ReadOnly Property EncryptionKey() As String
+            Get
+                Return CType(Me("EncryptionKey"), String)
+            End Get
+        End Property
     End Class
 End Namespace
 

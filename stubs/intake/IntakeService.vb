@@ -2,7 +2,8 @@
 ' server on loopback that answers the screen's POST (clientId, start_dt, end_dt) from candidate files in a
 ' folder, in the reply format the screen parses, with the fields encrypted by the program's own EncryptionAES.
 '
-' Usage: intake.exe PREFIX FOLDER      e.g. intake.exe http://127.0.0.1:8731/ /tmp/candidates
+' Usage: intake.exe PREFIX FOLDER [KEY]   e.g. intake.exe http://127.0.0.1:8731/ /tmp/candidates
+' KEY is the program's EncryptionKey setting when it isn't the default.
 ' Each candidate is a FOLDER/*.json file: {"CandidateId": 12, "Name": "Ann Smith", "DateOfBirth": "1980-02-01",
 ' "Address": "1 Main St", "Phone": "555-0100", "CreateDate": "2026-12-01", "Data": { SubmitDataDTO }}.
 Imports System.Net
@@ -12,6 +13,7 @@ Imports Melralin.Solutions.globals.swglobals
 Public Module IntakeService
 
     Sub Main(ByVal args() As String)
+        If args.Length > 2 Then gEncryptionKey = args(2)
         Dim listener As New HttpListener()
         listener.Prefixes.Add(args(0))
         listener.Start()
