@@ -52,7 +52,7 @@ Public Class frmOpenDirectEmail
             Dim crntRow As C1.Win.C1FlexGrid.Row
             For Each f In crntFiles
                 crntRow = fgAttachement.Rows.Add
-                fgAttachement.Item(crntRow.Index, "attachment") = f.ToString
+                fgAttachement.Item(crntRow.Index, "attachment") = f.Name
             Next
 
         End If
@@ -88,7 +88,7 @@ Public Class frmOpenDirectEmail
                 oSR.Close()
                 If x.IndexOf("ContinuityOfCareRecord") > 0 Then
                     hdr = "CCR"
-                ElseIf x.IndexOf("ClinicalDocument") <> 0 Then
+                ElseIf x.IndexOf("ClinicalDocument") > 0 Then
                     hdr = "CDA"
                 End If
 

@@ -7,6 +7,8 @@ Public Module Program
     Public Sub Main()
         Application.EnableVisualStyles()
         Application.SetCompatibleTextRenderingDefault(False)
+        ' As on Windows, an error in a screen is shown and the program goes on (Mono would end it).
+        AddHandler Application.ThreadException, Sub(sender, e) MessageBox.Show(e.Exception.Message, "Office Activities", MessageBoxButtons.OK, MessageBoxIcon.Error)
         Connect()
         Application.Run(New MainWindow())
     End Sub
@@ -25,8 +27,10 @@ Public Module Program
         If Not swglobals.gApplicationExeDirectory.EndsWith(IO.Path.DirectorySeparatorChar) Then
             swglobals.gApplicationExeDirectory &= IO.Path.DirectorySeparatorChar
         End If
+        If settings.DirectMailboxFolder <> "" Then EMRDirect.phiMail.PhiMailConnector.MailboxFolder = settings.DirectMailboxFolder
         swglobals.gApplicationDirectory = swglobals.gApplicationExeDirectory
         swglobals.gGetChiroIntakePatientsURLDebug = settings.IntakeServiceURL
+        swglobals.gEncryptionKey = settings.EncryptionKey
     End Sub
 
     Private Function OpenConnection(ByVal connectionString As String) As SqlConnection

@@ -58,10 +58,26 @@ Namespace My
         End Property
 
         <Global.System.Configuration.ApplicationScopedSettingAttribute(),
+         Global.System.Configuration.DefaultSettingValueAttribute("")>
+        Public ReadOnly Property DirectMailboxFolder() As String
+            Get
+                Return CType(Me("DirectMailboxFolder"), String)
+            End Get
+        End Property
+
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),
          Global.System.Configuration.DefaultSettingValueAttribute("http://www.chirointake.com/sync/kiosk.asmx/GetChiroIntakePatients")>
         Public ReadOnly Property IntakeServiceURL() As String
             Get
                 Return CType(Me("IntakeServiceURL"), String)
+            End Get
+        End Property
+
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),
+         Global.System.Configuration.DefaultSettingValueAttribute("Melralin.Solutions")>
+        Public ReadOnly Property EncryptionKey() As String
+            Get
+                Return CType(Me("EncryptionKey"), String)
             End Get
         End Property
     End Class
