@@ -111,7 +111,7 @@ Public Class OrdersListTests
 
 End Class
 
-''' <summary>The patient list: each kind of criterion, Clear, the screen's messages and the phone list.</summary>
+''' <summary>The patient list: each kind of criterion, Clear and the screen's messages (its phone list: ReportTests).</summary>
 Public Class PatientListsTests
 
     Private Shared Function Scalar(ByVal sSql As String, ByVal ParamArray values() As Object) As Object
@@ -303,22 +303,6 @@ Public Class PatientListsTests
             SetAge(screen, "Equal to", "150")
             Assert.Equal({"Zero records found! No patients meet this criteria."}, MessagesOf(Sub() screen.pbSearch.PerformClick()))
             Assert.Equal({"Search result field has no entries!"}, MessagesOf(Sub() screen.pbPrint.PerformClick()))
-        End Using
-    End Sub
-
-    <DatabaseFact>
-    Public Sub PrintShowsThePhoneList()
-        Connect()
-        Dim iPatient As Integer = AddPatient("Female", 71)
-        Using screen As New GeneratePatientLists()
-            screen.Show()
-            SetAge(screen, "Equal to", "71")
-            Search(screen, iPatient)
-            screen.pbPrint.PerformClick()
-            Dim viewer As SchedulerShared.ReportViewer = Application.OpenForms.OfType(Of SchedulerShared.ReportViewer)().Last()
-            Using viewer
-                Assert.Contains(viewer.Rows.Cast(Of String())(), Function(row) row.SequenceEqual({iPatient.ToString, "List", "Female71", Date.Today.AddYears(-71).AddDays(-10).ToString("yyyy-MM-dd"), "Female", "1 Main St" & vbCrLf & "Springfield, IL 62701", "555-0100"}))
-            End Using
         End Using
     End Sub
 
