@@ -46,7 +46,7 @@ Public Class DirectTests
         Directory.Delete(folder, True)
     End Sub
 
-    <DatabaseFact>
+    <Fact>
     Public Sub SendWithTwoAttachmentsListsItInTheOutboxAndInTheOtherInboxWithAPaperclip()
         SendReferral()
 
@@ -77,7 +77,7 @@ Public Class DirectTests
         End Using
     End Sub
 
-    <DatabaseFact>
+    <Fact>
     Public Sub SendingToWhatIsNotADirectAddressFailsAndKeepsTheMessageOpen()
         Using compose As New SendDirectEmail()
             compose.Show()
@@ -90,7 +90,7 @@ Public Class DirectTests
         Assert.False(Directory.Exists(PhiMailConnector.MailboxFolder))
     End Sub
 
-    <DatabaseFact>
+    <Fact>
     Public Sub OpeningAMessageShowsItsBodyAndAttachmentsAndReplyAndForwardSend()
         SendReferral()
         UseAddress(Doctor)
@@ -118,7 +118,7 @@ Public Class DirectTests
         Assert.Equal({"notes.txt", "summary.xml"}, Directory.GetFiles(Path.Combine(Waiting("kim@direct.rehab.example"), "attachments")).Select(AddressOf Path.GetFileName).OrderBy(Function(n) n))
     End Sub
 
-    <DatabaseFact>
+    <Fact>
     Public Sub ACdaAttachmentOpensInViewCcdaWhichShowsAllOrTheCheckedSections()
         Dim files As String = Path.Combine(folder, "Attachments", "7")
         Directory.CreateDirectory(files)
@@ -142,7 +142,7 @@ Public Class DirectTests
         End Using
     End Sub
 
-    <DatabaseFact>
+    <Fact>
     Public Sub EachXmlAttachmentGoesToItsViewer()
         SendReferral()
         Dim id As String = Scalar("SELECT direct_email_id FROM direct_email").ToString()
@@ -163,7 +163,7 @@ Public Class DirectTests
         End Using
     End Sub
 
-    <DatabaseFact>
+    <Fact>
     Public Sub IncorporateAddsTheCdasEntriesToTheChosenPatient()
         SendReferral()
         Dim id As String = Scalar("SELECT direct_email_id FROM direct_email").ToString()
@@ -189,7 +189,7 @@ Public Class DirectTests
         Assert.Equal(279039007L, CLng(Scalar("SELECT m.snomed_ct_id FROM medicalhistory m, cases c WHERE m.case_id = c.case_id AND c.patient_id = " & iPatientId)))
     End Sub
 
-    <DatabaseFact>
+    <Fact>
     Public Sub RemoveMovesTheMessageToDeleted()
         SendReferral()
         UseAddress(Doctor)
@@ -202,7 +202,7 @@ Public Class DirectTests
         End Using
     End Sub
 
-    <DatabaseFact>
+    <Fact>
     Public Sub PrintAsksAndSendsTheMessageToThePrinter()
         Using message As New frmOpenDirectEmail("1", Office, Doctor, "2026-01-02", "Referral", "Please see the attached.")
             message.Show()

@@ -53,12 +53,12 @@ Public Class FrameworkTests
         End Using
     End Function
 
-    <DatabaseFact>
+    <Fact>
     Public Sub HashValidatorMatchesTheFileItsHashWasMadeFrom()
         Assert.Equal({"The supplied hash file matches the original file."}, Validate(HashedRecord()))
     End Sub
 
-    <DatabaseFact>
+    <Fact>
     Public Sub HashValidatorRejectsAnEditedFile()
         Dim folder As String = HashedRecord()
         File.AppendAllText(Path.Combine(folder, "record.txt"), " and massage")
@@ -74,7 +74,7 @@ Public Class FrameworkTests
         Next
     End Sub
 
-    <DatabaseFact>
+    <Fact>
     Public Sub GetKeyIsMaxPlusOneAndReservesNothing()
         Connect()
         dbHelper.ExecuteNonQuery(swglobals.gDBConnection1, CommandType.Text, "create table framework_keys (key_id int)")
@@ -88,7 +88,7 @@ Public Class FrameworkTests
         End Try
     End Sub
 
-    <DatabaseFact>
+    <Fact>
     Public Sub LoadComboBoxRunsTheQueryOfAPositiveId()
         Connect()
         dbHelper.ExecuteNonQuery(swglobals.gDBConnection1, CommandType.Text,
@@ -104,7 +104,7 @@ Public Class FrameworkTests
         End Using
     End Sub
 
-    <DatabaseFact>
+    <Fact>
     Public Sub LoadComboBoxListsTheItemsOfANegativeIdInOrder()
         Connect()
         For Each item In {({"B", "Between", "2"}), ({"E", "Equal to", "1"})}

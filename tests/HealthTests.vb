@@ -109,7 +109,7 @@ Public Class HealthTests
         Return Opened(Of SurveillanceReportGen)()
     End Function
 
-    <DatabaseFact>
+    <Fact>
     Public Sub SurveillanceListsThePastExportsOfTheDateRange()
         Seed()
         Exec("insert into surveillance_reports (surveillance_report_id, run_dt, description, report_filename, diagnosis_codes) values " &
@@ -127,7 +127,7 @@ Public Class HealthTests
         End Using
     End Sub
 
-    <DatabaseFact>
+    <Fact>
     Public Sub SurveillanceExportWritesAnAdtA01OfTheVisitAndListsIt()
         Seed()
         Using list As New HealthSurveillance()
@@ -175,7 +175,7 @@ Public Class HealthTests
         End Using
     End Sub
 
-    <DatabaseFact>
+    <Fact>
     Public Sub SurveillanceAsksForADiagnosisAndADescription()
         Seed()
         Using report As New HealthSurveillanceReport()
@@ -190,7 +190,7 @@ Public Class HealthTests
         End Using
     End Sub
 
-    <DatabaseFact>
+    <Fact>
     Public Sub VaccinationListsThePastExportsOfTheDateRange()
         Seed()
         Exec("insert into vaccination_reports (report_id, run_dt, report_filename, from_dt, to_dt) values (1511, @p0, '\vac_a.hl7', @p1, @p0), (1512, @p2, '\vac_b.hl7', @p2, @p2)",
@@ -205,7 +205,7 @@ Public Class HealthTests
         End Using
     End Sub
 
-    <DatabaseFact>
+    <Fact>
     Public Sub VaccinationExportWritesAVxuV04OfThePatientAndListsIt()
         Seed()
         Using list As New VacReport()

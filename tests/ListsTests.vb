@@ -42,7 +42,7 @@ Public Class OrdersListTests
         Return Listed(screen, ids).Select(Function(s) CInt(s.Split(":"c)(0))).ToArray()
     End Function
 
-    <DatabaseFact>
+    <Fact>
     Public Sub ListsTheRangesOrdersWithDetailsNarrowedByEachFilter()
         Connect()
         Dim iProvider As Integer = CInt(Scalar("select isnull(max(provider_id), 0) + 1 from providers"))
@@ -85,7 +85,7 @@ Public Class OrdersListTests
     End Sub
 
     ''' <summary>Print opens the print preview of the grid (under Mono it needs an installed printer: tests/run adds one).</summary>
-    <DatabaseFact>
+    <Fact>
     Public Sub PrintOpensThePreviewOfTheGrid()
         Connect()
         Using screen As New GenerateOrdersList()
@@ -145,7 +145,7 @@ Public Class PatientListsTests
         screen.txtAgeEnd.Text = sEnd
     End Sub
 
-    <DatabaseFact>
+    <Fact>
     Public Sub FindsThePatientsOfASexAndAge()
         Connect()
         Dim woman40 As Integer = AddPatient("Female", 40), man40 As Integer = AddPatient("Male", 40)
@@ -160,7 +160,7 @@ Public Class PatientListsTests
         End Using
     End Sub
 
-    <DatabaseFact>
+    <Fact>
     Public Sub EachAgeSearchType()
         Connect()
         Dim ids() As Integer = {AddPatient("Male", 30), AddPatient("Male", 40), AddPatient("Male", 50)}
@@ -177,7 +177,7 @@ Public Class PatientListsTests
         End Using
     End Sub
 
-    <DatabaseFact>
+    <Fact>
     Public Sub FindsThePatientsWithAChosenDiagnosis()
         Connect()
         Dim sick As Integer = AddPatient("Male", 33), other As Integer = AddPatient("Male", 33)
@@ -204,7 +204,7 @@ Public Class PatientListsTests
         End Using
     End Sub
 
-    <DatabaseFact>
+    <Fact>
     Public Sub FindsThePatientsWhoHadAMedicationOrNot()
         Connect()
         Dim taking As Integer = AddPatient("Female", 50), notTaking As Integer = AddPatient("Female", 50)
@@ -221,7 +221,7 @@ Public Class PatientListsTests
         End Using
     End Sub
 
-    <DatabaseFact>
+    <Fact>
     Public Sub FindsThePatientsByLabValuesWithAndAndWithOr()
         Connect()
         Dim both As Integer = AddPatient("Male", 60), sugarOnly As Integer = AddPatient("Male", 60)
@@ -251,7 +251,7 @@ Public Class PatientListsTests
         End Using
     End Sub
 
-    <DatabaseFact>
+    <Fact>
     Public Sub ClearEmptiesEveryCriterion()
         Connect()
         Dim iCode As Integer = NextId("diagnostic_codes", "diagnostic_id")
@@ -283,7 +283,7 @@ Public Class PatientListsTests
         End Using
     End Sub
 
-    <DatabaseFact>
+    <Fact>
     Public Sub AnAgeRangeEndingBelowItsStartIsRefused()
         Connect()
         Using screen As New GeneratePatientLists()
@@ -295,7 +295,7 @@ Public Class PatientListsTests
         End Using
     End Sub
 
-    <DatabaseFact>
+    <Fact>
     Public Sub ASearchThatFindsNobodySaysSo()
         Connect()
         Using screen As New GeneratePatientLists()

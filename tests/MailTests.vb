@@ -86,7 +86,7 @@ Public Class MailTests
         Return screen
     End Function
 
-    <DatabaseFact>
+    <Fact>
     Public Sub CheckMailListsTheMessagesThatCarryAttachments()
         Using screen As CheckMail = CheckedMail()
             Dim grid = Find(Of C1.Win.C1FlexGrid.C1FlexGrid)(screen, "fgMail")
@@ -98,7 +98,7 @@ Public Class MailTests
         End Using
     End Sub
 
-    <DatabaseFact>
+    <Fact>
     Public Sub CheckMailShowsTheFirstTextOfTheClickedMessage()
         Using screen As CheckMail = CheckedMail()
             Dim grid = Find(Of C1.Win.C1FlexGrid.C1FlexGrid)(screen, "fgMail")
@@ -108,7 +108,7 @@ Public Class MailTests
         End Using
     End Sub
 
-    <DatabaseFact>
+    <Fact>
     Public Sub SaveFilesWritesTheAttachmentsUnderTheirBareNamesIntoTheCcrPath()
         Dim folder As String = Directory.CreateDirectory(Path.Combine(mail.Folder, Path.GetRandomFileName())).FullName
         Settings("mu_setup", "ccr_path", folder)
@@ -136,7 +136,7 @@ Public Class MailTests
                                            New SqlParameter("@d", description)).Tables(0).Rows(0)(0))
     End Function
 
-    <DatabaseFact>
+    <Fact>
     Public Sub ExternalReportingEmailsTheChosenFile()
         Using screen As ExternalReporting = Reporting()
             Find(Of RadioButton)(screen, "rbEmail").Checked = True
@@ -150,7 +150,7 @@ Public Class MailTests
         Assert.Equal(1, Logged("E-Mail: Referral for Jane"))
     End Sub
 
-    <DatabaseFact>
+    <Fact>
     Public Sub ExternalReportingUploadsTheChosenFileWithTheFacilitysFtpSettings()
         dbHelper.ExecuteNonQuery(swglobals.gDBConnection1, CommandType.Text,
             "insert into external_entities (facility_id, mail_to, ftp_host, ftp_user, ftp_password, ftp_port, ftp_secure_SSL, ftp_anonymous, ftp_passive, ftp_upload_folder, ftp_prefix) " &
@@ -163,7 +163,7 @@ Public Class MailTests
         Assert.Equal(1, Logged("Upload: incoming/"))
     End Sub
 
-    <DatabaseFact>
+    <Fact>
     Public Sub ExternalReportingRefusesAnInvalidAddress()
         Using screen As ExternalReporting = Reporting()
             Find(Of RadioButton)(screen, "rbEmail").Checked = True
@@ -172,7 +172,7 @@ Public Class MailTests
         End Using
     End Sub
 
-    <DatabaseFact>
+    <Fact>
     Public Sub CheckMailWithoutTheLicenceShowsTheComponentsRefusal()
         SocketTools.Licensing.Installed = False
         Using screen As New CheckMail()

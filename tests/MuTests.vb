@@ -170,7 +170,7 @@ Public Class MuTests
         Return Enumerable.Range(1, grid.Rows.Count - 1).Select(Function(r) $"{grid(r, 1)} {grid(r, 2)} {CDec(grid(r, 3)):0.00}").ToArray()
     End Function
 
-    <DatabaseFact>
+    <Fact>
     Public Sub Stage1GetStatsCountsTheChosenProvidersPatients()
         Using screen = Open("Stage 1", ProviderA)
             Dim stats = GetStats(screen)
@@ -191,7 +191,7 @@ Public Class MuTests
         End Using
     End Sub
 
-    <DatabaseFact>
+    <Fact>
     Public Sub Stage2GetStatsCountsTheChosenProvidersPatients()
         Using screen = Open("Stage 2", ProviderA)
             Dim stats = GetStats(screen)
@@ -209,7 +209,7 @@ Public Class MuTests
         End Using
     End Sub
 
-    <DatabaseFact>
+    <Fact>
     Public Sub OpensWithTheRowsOfTheStageShownAndSwitchingTheStageRebuildsThem()
         Seed()
         Using screen As New MeaningfulUseStatistics()
@@ -236,7 +236,7 @@ Public Class MuTests
         End Using
     End Function
 
-    <DatabaseFact>
+    <Fact>
     Public Sub DenAndNumButtonsListThePatientsCounted()
         Using screen = Open("Stage 1", ProviderA)
             GetStats(screen)
@@ -251,7 +251,7 @@ Public Class MuTests
         End Using
     End Sub
 
-    <DatabaseFact>
+    <Fact>
     Public Sub AProviderWithNoVisitsGetsZeros()
         Using screen = Open("Stage 1", ProviderC)
             Dim stats = GetStats(screen)

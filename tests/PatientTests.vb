@@ -33,7 +33,7 @@ Public Class PatientTests
         Find(Of Button)(search, "btnSelect").PerformClick()
     End Sub
 
-    <DatabaseFact>
+    <Fact>
     Public Sub CheckInListsThePatientOnceWithTheNicknameAndChecksOut()
         Dim sLast As String = "Checkin" & Guid.NewGuid().ToString("N").Substring(0, 8)
         Dim iPatientId As Integer = AddPatient(sLast, "Robert", "Bob")
@@ -54,7 +54,7 @@ Public Class PatientTests
         End Using
     End Sub
 
-    <DatabaseFact>
+    <Fact>
     Public Sub AssignStoresTheRoomAndTheListShowsIt()
         Dim sLast As String = "Room" & Guid.NewGuid().ToString("N").Substring(0, 8)
         Dim iPatientId As Integer = AddPatient(sLast, "Ann", "")
@@ -74,7 +74,7 @@ Public Class PatientTests
         End Using
     End Sub
 
-    <DatabaseFact>
+    <Fact>
     Public Sub TheTimerRefreshesTheListUnlessStopped()
         Dim iPatientId As Integer = AddPatient("Timer" & Guid.NewGuid().ToString("N").Substring(0, 8), "Tom", "")
         Using screen As New CheckInOut()
@@ -90,7 +90,7 @@ Public Class PatientTests
         End Using
     End Sub
 
-    <DatabaseFact>
+    <Fact>
     Public Sub OutAndAssignWithNoRowSelectedAskForARow()
         Connect()
         Using screen As New CheckInOut()
@@ -143,7 +143,7 @@ Public Class IntakeTests
         Return screen.fgPatientList.Rows.Cast(Of C1.Win.C1FlexGrid.Row)().Skip(1).ToList()
     End Function
 
-    <DatabaseFact>
+    <Fact>
     Public Sub SearchListsTheCandidatesAndHidesDownloadedOnesUnlessAsked()
         StartService()
         AddCandidate("Ann", "Able")
@@ -159,7 +159,7 @@ Public Class IntakeTests
         End Using
     End Sub
 
-    <DatabaseFact>
+    <Fact>
     Public Sub DownloadCreatesThePatientAndMarksTheCandidate()
         StartService()
         Dim sLast As String = "Intake" & Guid.NewGuid().ToString("N").Substring(0, 6)
@@ -174,7 +174,7 @@ Public Class IntakeTests
         Assert.Equal(1, CInt(PatientTests.Scalar("select count(*) from downloaded_candidates where candidate_id = @id", New SqlParameter("@id", lId))))
     End Sub
 
-    <DatabaseFact>
+    <Fact>
     Public Sub GeneratePdfWritesTheCandidatesPdf()
         StartService()
         Dim sLast As String = "Pdf" & Guid.NewGuid().ToString("N").Substring(0, 6)

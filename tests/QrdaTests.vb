@@ -168,7 +168,7 @@ Public Class QrdaTests
     Private Const CMS127 As String = "40280381-3d61-56a7-013e-66a79d4a4a23"
     Private Const CMS139 As String = "40280381-3d61-56a7-013e-62684f542b66"
 
-    <DatabaseFact>
+    <Fact>
     Public Sub GetMetricsCountsTheMeasuresAndWritesTheQrdaFiles()
         MakeRows()
         Dim folder As String = ReportFolder()
@@ -215,7 +215,7 @@ Public Class QrdaTests
         Assert.Equal(0, LoadedDoc.SelectNodes("//h:observation[h:value/@code='89520']", ns).Count)
     End Sub
 
-    <DatabaseFact>
+    <Fact>
     Public Sub EmptyRangeGivesZeroCountsAndExportWritesNoFile()
         MakeRows()
         Dim folder As String = ReportFolder()

@@ -92,7 +92,7 @@ Public Class RemindersTests
         Return screen.fgReminderList.Rows.Cast(Of Row)().Where(Function(r) r.Index > 0).Select(Function(r) CStr(r(8))).OrderBy(Function(n) n).ToArray()
     End Function
 
-    <DatabaseFact>
+    <Fact>
     Public Sub ChoosingARuleListsExactlyThePatientsItCatches()
         Dim iFlu As Integer = AddRule("Flu shot")
         Sql("update clinical_decisions set sex = 'Female', age_condition = 'Greater than or equal to', age_begin = 65, race = @p1 where decision_id = @p0", iFlu, "Race" & sTag)
@@ -120,7 +120,7 @@ Public Class RemindersTests
         End Using
     End Sub
 
-    <DatabaseFact>
+    <Fact>
     Public Sub EachKindOfCriterionNarrowsTheList()
         Dim sRace As String = "Race" & sTag
         Dim iAda As Integer = AddPatient("Ada", "Female", 3, sRace)
@@ -164,7 +164,7 @@ Public Class RemindersTests
         End Using
     End Sub
 
-    <DatabaseFact>
+    <Fact>
     Public Sub StageOneAndTwoListThePatientsDue()
         Dim iCody As Integer = AddPatient("Cody", "Male", 3)
         AddPatient("Adam", "Male", 40)
@@ -184,7 +184,7 @@ Public Class RemindersTests
         End Using
     End Sub
 
-    <DatabaseFact>
+    <Fact>
     Public Sub ApplyRecordsTheDoneAndIgnoredRemindersAndTheDoneOneLeavesTheList()
         Dim iRule As Integer = AddRule("Flu shot")
         Sql("update clinical_decisions set race = @p1 where decision_id = @p0", iRule, "Race" & sTag)
@@ -212,7 +212,7 @@ Public Class RemindersTests
         End Using
     End Sub
 
-    <DatabaseFact>
+    <Fact>
     Public Sub ApplyWithNothingMarkedOrNoProviderSaysSo()
         Dim iRule As Integer = AddRule("Flu shot")
         Sql("update clinical_decisions set race = @p1 where decision_id = @p0", iRule, "Race" & sTag)
@@ -229,7 +229,7 @@ Public Class RemindersTests
         End Using
     End Sub
 
-    <DatabaseFact>
+    <Fact>
     Public Sub ViewCompletedListsTheStatusesBetweenTheDates()
         Dim iRule As Integer = AddRule("Flu shot")
         Dim iOlga As Integer = AddPatient("Olga", "Female", 70)
@@ -249,7 +249,7 @@ Public Class RemindersTests
         End Using
     End Sub
 
-    <DatabaseFact>
+    <Fact>
     Public Sub ViewDetailsShowsTheAddressPhoneAndRule()
         Dim iRule As Integer = AddRule("Flu shot")
         Sql("update clinical_decisions set race = @p1 where decision_id = @p0", iRule, "Race" & sTag)

@@ -34,7 +34,7 @@ Public Class ReportTests
         Return Viewer(window).Controls(0).Controls.OfType(Of GroupBox)().Select(Function(b) b.Text).ToArray()
     End Function
 
-    <DatabaseFact>
+    <Fact>
     Public Sub MeaningfulUsePrintStatsHandsTheGridRowsTheSelectionAndTheLogo()
         Connect()
         Exec("insert into providers (provider_id, first_name, last_name) values (1701, 'Rita', 'Reed')")
@@ -81,7 +81,7 @@ Public Class ReportTests
         End Using
     End Sub
 
-    <DatabaseFact>
+    <Fact>
     Public Sub RemindersPrintTakesNamesFromTheGridAndContactDetailsFromThePatient()
         Connect()
         Exec("set identity_insert patient on; insert into patient (patient_id, last_name, first_name, contact_pref, address_1, city, state, zip, phone_1) values " &
@@ -101,7 +101,7 @@ Public Class ReportTests
         End Using
     End Sub
 
-    <DatabaseFact>
+    <Fact>
     Public Sub PhoneListPrintHandsTheListedPatientsAndThePeriod()
         Connect()
         Exec("set identity_insert patient on; insert into patient (patient_id, last_name, first_name, sex, date_of_birth, address_1, city, state, zip, phone_1) values " &

@@ -19,7 +19,7 @@ Public Class SchemaTests
         End Using
     End Function
 
-    <DatabaseFact>
+    <Fact>
     Public Sub TheStageListEndsAndTheProviderListStartsBlankSoAScreenCanTellNoChoice()
         Connect()
         dbHelper.ExecuteNonQuery(swglobals.gDBConnection1, CommandType.Text,
@@ -30,7 +30,7 @@ Public Class SchemaTests
         Assert.Contains("Zyler, Ann", providers)
     End Sub
 
-    <DatabaseFact>
+    <Fact>
     Public Sub GetAgeCountsWholeYearsAndOffsetDateMovesByHours()
         Connect()
         Assert.Equal(69, CInt(Scalar("select dbo.GetAge('3/15/1950', '3/14/2020')")))
@@ -38,7 +38,7 @@ Public Class SchemaTests
         Assert.InRange(CInt(Scalar("select datediff(minute, getdate(), dbo.offsetdate(2))")), 119, 121)
     End Sub
 
-    <DatabaseFact>
+    <Fact>
     Public Sub AStatusRowGetsItsNextDateFromTheRulesFrequency()
         Connect()
         dbHelper.ExecuteNonQuery(swglobals.gDBConnection1, CommandType.Text,

@@ -1,25 +1,8 @@
-Imports System.Net.Sockets
 Imports System.Reflection
 Imports Xunit
 
-''' <summary>What the tests share: the database fact, the program's connections, finding controls, message boxes.</summary>
+''' <summary>What the tests share: the program's connections, finding controls, message boxes.</summary>
 Public Module TestSupport
-
-    ''' <summary>A test that needs the SQL Server stand-in: skipped while nothing listens on its port.</summary>
-    Public Class DatabaseFactAttribute
-        Inherits FactAttribute
-
-        Public Sub New()
-            Try
-                Using client As New TcpClient()
-                    client.Connect("127.0.0.1", 14330)
-                End Using
-            Catch ex As SocketException
-                Skip = "The SQL Server stand-in is not running on port 14330."
-            End Try
-        End Sub
-
-    End Class
 
     Private bConnected As Boolean
 
