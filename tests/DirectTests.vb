@@ -145,7 +145,7 @@ Public Class DirectTests
     <Fact>
     Public Sub EachXmlAttachmentGoesToItsViewer()
         SendReferral()
-        Dim id As String = Scalar("SELECT direct_email_id FROM direct_email").ToString()
+        Dim id As String = Sql("SELECT direct_email_id FROM direct_email").ToString()
         Dim files As String = Path.Combine(folder, "Attachments", id)
         File.WriteAllText(Path.Combine(files, "record.xml"), Ccr)
         File.WriteAllText(Path.Combine(files, "list.xml"), "<?xml version=""1.0""?><patients><patient>Lee</patient></patients>")
@@ -166,10 +166,10 @@ Public Class DirectTests
     <Fact>
     Public Sub IncorporateAddsTheCdasEntriesToTheChosenPatient()
         SendReferral()
-        Dim id As String = Scalar("SELECT direct_email_id FROM direct_email").ToString()
+        Dim id As String = Sql("SELECT direct_email_id FROM direct_email").ToString()
         File.WriteAllText(Path.Combine(folder, "Attachments", id, "coded.xml"), CodedCda)
         Dim sLast As String = "Cda" & Guid.NewGuid().ToString("N").Substring(0, 8)
-        Dim iPatientId As Integer = CInt(Scalar("INSERT INTO patient (last_name, first_name) VALUES ('" & sLast & "', 'Ida'); SELECT scope_identity()"))
+        Dim iPatientId As Integer = CInt(Sql("INSERT INTO patient (last_name, first_name) VALUES ('" & sLast & "', 'Ida'); SELECT scope_identity()"))
         Execute("INSERT INTO cases (patient_id) VALUES (@p0)", iPatientId)
         Using message As New frmOpenDirectEmail(id, Office, Doctor, "", "Referral", "")
             message.Show()
@@ -184,9 +184,9 @@ Public Class DirectTests
                          Find(Of ListView)(incorporate, "lvEntries").Items.Cast(Of ListViewItem)().Select(Function(li) li.Text & " " & li.SubItems(1).Text))
             Assert.Equal({"3 entries were added to the patient's chart."}, MessagesOf(Sub() Find(Of Button)(incorporate, "btnIncorporate").PerformClick()))
         End Using
-        Assert.Equal("Amlodipine 5 MG", Scalar("SELECT medication FROM patient_medications WHERE status = 'Active' AND patient_id = " & iPatientId))
-        Assert.Equal("Penicillin G", Scalar("SELECT medication FROM patient_medication_allergy WHERE status = 'Active' AND patient_id = " & iPatientId))
-        Assert.Equal(279039007L, CLng(Scalar("SELECT m.snomed_ct_id FROM medicalhistory m, cases c WHERE m.case_id = c.case_id AND c.patient_id = " & iPatientId)))
+        Assert.Equal("Amlodipine 5 MG", Sql("SELECT medication FROM patient_medications WHERE status = 'Active' AND patient_id = " & iPatientId))
+        Assert.Equal("Penicillin G", Sql("SELECT medication FROM patient_medication_allergy WHERE status = 'Active' AND patient_id = " & iPatientId))
+        Assert.Equal(279039007L, CLng(Sql("SELECT m.snomed_ct_id FROM medicalhistory m, cases c WHERE m.case_id = c.case_id AND c.patient_id = " & iPatientId)))
     End Sub
 
     <Fact>
@@ -322,12 +322,6 @@ Public Class DirectTests
                 command.Parameters.AddWithValue("@p" & i, values(i))
             Next
             Return command.ExecuteNonQuery()
-        End Using
-    End Function
-
-    Private Shared Function Scalar(ByVal sql As String) As Object
-        Using command As New SqlCommand(sql, swglobals.gDBConnection1)
-            Return command.ExecuteScalar()
         End Using
     End Function
 

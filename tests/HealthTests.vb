@@ -16,11 +16,6 @@ Public Class HealthTests
     Private Shared ReadOnly VisitTime As Date = Today.AddDays(-2).AddHours(14).AddMinutes(30)
     Private Shared ReadOnly ShotTime As Date = Today.AddDays(-3).AddHours(10)
 
-    Private Shared Sub Exec(ByVal sql As String, ByVal ParamArray values As Object())
-        Dim parameters = values.Select(Function(v, i) New SqlParameter("@p" & i, If(v, DBNull.Value))).ToArray()
-        dbHelper.ExecuteNonQuery(swglobals.gDBConnection1, CommandType.Text, sql, parameters)
-    End Sub
-
     ''' <summary>Connects once and inserts the rows of both exports, each folder setting pointing at a fresh folder.</summary>
     Private Shared Sub Seed()
         If bSeeded Then Return
@@ -28,39 +23,39 @@ Public Class HealthTests
         Dim folder As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName()) & Path.DirectorySeparatorChar
         Directory.CreateDirectory(folder)
         If dbHelper.ExecuteNonQuery(swglobals.gDBConnection1, CommandType.Text, "update mu_setup set surveillance_path = @p0, immunization_path = @p0", New SqlParameter("@p0", folder)) = 0 Then
-            Exec("insert into mu_setup (surveillance_path, immunization_path) values (@p0, @p0)", folder)
+            Sql("insert into mu_setup (surveillance_path, immunization_path) values (@p0, @p0)", folder)
         End If
         ' Surveillance: patient 1501 has a visit with J10.1 and R50.9, patient 1502 one with R50.9 and one with M54.5.
-        Exec("insert into offices (office_id, name) values (1501, 'Lakeside Office')")
-        Exec("insert into providers (provider_id, first_name, last_name, initial, upin, npi) values (1501, 'Carl', 'Diaz', 'M', 'U1501', '1234567893'), (1502, 'Ada', 'Baker', 'C', null, null)")
-        Exec("set identity_insert cases on; insert into cases (case_id, patient_id, office_id, provider_id) values (1501, 1501, 1501, 1501), (1502, 1502, 1501, 1501); set identity_insert cases off")
-        Exec("set identity_insert patient on; insert into patient (patient_id, first_name, last_name, date_of_birth, sex, race, ethnicity_id, zip, state, county_code) values " &
+        Sql("insert into offices (office_id, name) values (1501, 'Lakeside Office')")
+        Sql("insert into providers (provider_id, first_name, last_name, initial, upin, npi) values (1501, 'Carl', 'Diaz', 'M', 'U1501', '1234567893'), (1502, 'Ada', 'Baker', 'C', null, null)")
+        Sql("set identity_insert cases on; insert into cases (case_id, patient_id, office_id, provider_id) values (1501, 1501, 1501, 1501), (1502, 1502, 1501, 1501); set identity_insert cases off")
+        Sql("set identity_insert patient on; insert into patient (patient_id, first_name, last_name, date_of_birth, sex, race, ethnicity_id, zip, state, county_code) values " &
              "(1501, 'Tom', 'Hale', '1980-05-06', 'Male', 'Black or African American', 2, '70112', 'LA', '071'), " &
              "(1502, 'Una', 'Park', '1990-01-02', 'Female', 'Asian', 1, '70115', 'LA', '071'); set identity_insert patient off")
-        Exec("insert into diagnostic_codes (diagnostic_id, code, description, status, is_icd10) values " &
+        Sql("insert into diagnostic_codes (diagnostic_id, code, description, status, is_icd10) values " &
              "(1501, 'J10.1', 'Influenza with respiratory manifestations', 'Active', 'Y'), (1502, 'R50.9', 'Fever, unspecified', 'Active', 'Y'), (1503, 'M54.5', 'Low back pain', 'Active', 'Y')")
-        Exec("set identity_insert visits on; insert into visits (visit_id, patient_id, case_id, visit_date) values (1501, 1501, 1501, @p0), (1502, 1502, 1502, @p1), (1503, 1502, 1502, @p1); set identity_insert visits off",
+        Sql("set identity_insert visits on; insert into visits (visit_id, patient_id, case_id, visit_date) values (1501, 1501, 1501, @p0), (1502, 1502, 1502, @p1), (1503, 1502, 1502, @p1); set identity_insert visits off",
              VisitTime, VisitTime.AddDays(1))
-        Exec("insert into phys_exam_diagnosis (visit_id, diagnostic_id) values (1501, 1501), (1501, 1502), (1502, 1502), (1503, 1503)")
+        Sql("insert into phys_exam_diagnosis (visit_id, diagnostic_id) values (1501, 1501), (1501, 1502), (1502, 1502), (1503, 1503)")
         ' Immunizations: patient 1511 had flu (CVX 141, uncertain formulation 88, with its information statement) and hepatitis B (CVX 8).
-        Exec("insert into external_entities (facility_id, facility_name, facility_code, facility_app) values (1511, 'State Registry', 'SR1511', 'IIS')")
-        Exec("insert into relationship_codeset (relationship_codeset_id, code_value, description) values (1511, 'MTH', 'Mother')")
-        Exec("set identity_insert patient on; insert into patient (patient_id, first_name, last_name, date_of_birth, sex, race, ethnicity_id, address_1, city, state, zip, phone_1, " &
+        Sql("insert into external_entities (facility_id, facility_name, facility_code, facility_app) values (1511, 'State Registry', 'SR1511', 'IIS')")
+        Sql("insert into relationship_codeset (relationship_codeset_id, code_value, description) values (1511, 'MTH', 'Mother')")
+        Sql("set identity_insert patient on; insert into patient (patient_id, first_name, last_name, date_of_birth, sex, race, ethnicity_id, address_1, city, state, zip, phone_1, " &
              "kin_first_name, kin_last_name, kin_relationship, kin_address, kin_city, kin_state, kin_zip_code, kin_area_code, kin_local_number) values " &
              "(1511, 'Lia', 'Moss', '2015-07-08', 'Female', 'White', 1, '12 Elm St', 'Metairie', 'LA', '70001', '(504) 555-0142', " &
              "'Eve', 'Moss', 1511, '12 Elm St', 'Metairie', 'LA', '70001', '504', '5550142'); set identity_insert patient off")
-        Exec("insert into vaccine_codes (vaccine_id, short_description, cvx_code, uncertain_formulation_cvx) values " &
+        Sql("insert into vaccine_codes (vaccine_id, short_description, cvx_code, uncertain_formulation_cvx) values " &
              "(1511, 'Influenza, injectable, quadrivalent', '150', 88), (1512, 'Hep B, adolescent or pediatric', '8', null), (1513, 'Influenza, unspecified formulation', '88', null)")
-        Exec("insert into vaccine_group_name (uncertain_formulation_cvx, description) values (88, 'Influenza')")
-        Exec("insert into VISBarcodes (vis_barcodes_id, edition_date) values (1511, '2023-08-06')")
-        Exec("insert into publication_presented (vis_barcodes_id, vaccination_id, date_presented, vaccine_group_name, uncertain_formulation_cvx) values (1511, 1511, @p0, 'Influenza', 88)", ShotTime)
-        Exec("insert into body_site (body_site_id, code_value, description) values (1511, 'LA', 'Left Arm'), (1512, 'RT', 'Right Thigh')")
-        Exec("insert into route_code_set (route_code_set_id, code_value, description) values (1511, 'C28161', 'Intramuscular')")
-        Exec("insert into financial_class_codeset (financial_class_codeset_id, code_value, description) values (1511, 'V02', 'VFC eligible - Medicaid/Medicaid Managed Care')")
-        Exec("insert into immunization_information_source (immunization_information_source_id, code_value, description) values (1511, '00', 'New immunization record')")
-        Exec("insert into employees (employee_id, first_name, last_name) values (1511, 'Nora', 'Reyes')")
+        Sql("insert into vaccine_group_name (uncertain_formulation_cvx, description) values (88, 'Influenza')")
+        Sql("insert into VISBarcodes (vis_barcodes_id, edition_date) values (1511, '2023-08-06')")
+        Sql("insert into publication_presented (vis_barcodes_id, vaccination_id, date_presented, vaccine_group_name, uncertain_formulation_cvx) values (1511, 1511, @p0, 'Influenza', 88)", ShotTime)
+        Sql("insert into body_site (body_site_id, code_value, description) values (1511, 'LA', 'Left Arm'), (1512, 'RT', 'Right Thigh')")
+        Sql("insert into route_code_set (route_code_set_id, code_value, description) values (1511, 'C28161', 'Intramuscular')")
+        Sql("insert into financial_class_codeset (financial_class_codeset_id, code_value, description) values (1511, 'V02', 'VFC eligible - Medicaid/Medicaid Managed Care')")
+        Sql("insert into immunization_information_source (immunization_information_source_id, code_value, description) values (1511, '00', 'New immunization record')")
+        Sql("insert into employees (employee_id, first_name, last_name) values (1511, 'Nora', 'Reyes')")
         For Each shot In {({1511, 1511, "FL123", "Sanofi Pasteur", "PMC", 1511}), ({1512, 1512, "HB456", "Merck and Co., Inc.", "MSD", 1512})}
-            Exec("insert into patient_vaccinations (vaccination_id, patient_id, vaccine_id, office_id, start_dt, end_dt, vaccination_lot, injection_amount, injection_units, injection_units_type, " &
+            Sql("insert into patient_vaccinations (vaccination_id, patient_id, vaccine_id, office_id, start_dt, end_dt, vaccination_lot, injection_amount, injection_units, injection_units_type, " &
                  "vaccine_manufacturer, vaccine_manufacturer_id, injection_site_text, injection_route_text, financial_class, immunization_information_source_id, employee_id, provider_id, " &
                  "administering_provider_id, administering_pr_authority, ordering_pr_authority, entering_pr_authority, assigning_authority, order_control, filler_order_number, " &
                  "immunization_registry_status, immunization_registry_status_effective_date, publicity_code_effective_date, substance_expiration_date, reminder_pref, completion_status, historical_record) " &
@@ -112,7 +107,7 @@ Public Class HealthTests
     <Fact>
     Public Sub SurveillanceListsThePastExportsOfTheDateRange()
         Seed()
-        Exec("insert into surveillance_reports (surveillance_report_id, run_dt, description, report_filename, diagnosis_codes) values " &
+        Sql("insert into surveillance_reports (surveillance_report_id, run_dt, description, report_filename, diagnosis_codes) values " &
              "(1501, @p0, 'Flu week', 'sur_a.hl7', 'J10.1'), (1502, @p1, 'Old', 'sur_b.hl7', 'R50.9')", Today.AddDays(-30).AddHours(9), Today.AddYears(-2))
         Using list As New HealthSurveillance()
             list.Show()
@@ -193,7 +188,7 @@ Public Class HealthTests
     <Fact>
     Public Sub VaccinationListsThePastExportsOfTheDateRange()
         Seed()
-        Exec("insert into vaccination_reports (report_id, run_dt, report_filename, from_dt, to_dt) values (1511, @p0, '\vac_a.hl7', @p1, @p0), (1512, @p2, '\vac_b.hl7', @p2, @p2)",
+        Sql("insert into vaccination_reports (report_id, run_dt, report_filename, from_dt, to_dt) values (1511, @p0, '\vac_a.hl7', @p1, @p0), (1512, @p2, '\vac_b.hl7', @p2, @p2)",
              Today.AddDays(-10).AddHours(16), Today.AddDays(-40), Today.AddYears(-2))
         Using list As New VacReport()
             list.Show()

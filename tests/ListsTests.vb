@@ -6,26 +6,16 @@ Imports melralin.solutions.chirowrite.officeactivities
 ''' <summary>The orders list: the range's orders with their details, narrowed by each filter; printing.</summary>
 Public Class OrdersListTests
 
-    Friend Shared Function Scalar(ByVal sSql As String, ByVal ParamArray values() As Object) As Object
-        Connect()
-        Using cmd As New SqlCommand(sSql, swglobals.gDBConnection1)
-            For i As Integer = 0 To values.Length - 1
-                cmd.Parameters.AddWithValue("@p" & i.ToString, If(values(i), DBNull.Value))
-            Next
-            Return cmd.ExecuteScalar()
-        End Using
-    End Function
-
     ''' <summary>Adds an order (with one detail line) for a new patient and returns the order's id.</summary>
     Private Shared Function AddOrder(ByVal sLast As String, ByVal sType As String, ByVal testDate As Object, ByVal sStatus As String,
                                      ByVal iProvider As Integer, ByVal iOffice As Integer, ByVal sDetail As String) As Integer
-        Dim iPatient As Integer = CInt(Scalar("insert into patient (last_name, first_name) values (@p0, 'Ann'); select scope_identity()", sLast))
-        Dim iOrder As Integer = CInt(Scalar("select isnull(max(patient_order_id), 0) + 1 from patient_orders"))
-        Dim iDetail As Integer = CInt(Scalar("select isnull(max(order_id), 0) + 1 from orders"))
-        Scalar("insert into patient_orders (patient_order_id, patient_id, order_type, status, test_dt, provider_id, office_id) values (@p0, @p1, @p2, @p3, @p4, @p5, @p6)",
+        Dim iPatient As Integer = CInt(Sql("insert into patient (last_name, first_name) values (@p0, 'Ann'); select scope_identity()", sLast))
+        Dim iOrder As Integer = CInt(Sql("select isnull(max(patient_order_id), 0) + 1 from patient_orders"))
+        Dim iDetail As Integer = CInt(Sql("select isnull(max(order_id), 0) + 1 from orders"))
+        Sql("insert into patient_orders (patient_order_id, patient_id, order_type, status, test_dt, provider_id, office_id) values (@p0, @p1, @p2, @p3, @p4, @p5, @p6)",
                iOrder, iPatient, sType, sStatus, testDate, iProvider, iOffice)
-        Scalar("insert into orders (order_id, description) values (@p0, @p1)", iDetail, sDetail)
-        Scalar("insert into patient_orders_detail (patient_id, patient_order_id, order_id, option_description, indication) values (@p0, @p1, @p2, 'Two views', 'Pain')",
+        Sql("insert into orders (order_id, description) values (@p0, @p1)", iDetail, sDetail)
+        Sql("insert into patient_orders_detail (patient_id, patient_order_id, order_id, option_description, indication) values (@p0, @p1, @p2, 'Two views', 'Pain')",
                iPatient, iOrder, iDetail)
         Return iOrder
     End Function
@@ -45,10 +35,10 @@ Public Class OrdersListTests
     <Fact>
     Public Sub ListsTheRangesOrdersWithDetailsNarrowedByEachFilter()
         Connect()
-        Dim iProvider As Integer = CInt(Scalar("select isnull(max(provider_id), 0) + 1 from providers"))
-        Scalar("insert into providers (provider_id, last_name, first_name) values (@p0, 'Orderly', 'Pat')", iProvider)
-        Dim iOffice As Integer = CInt(Scalar("select isnull(max(office_id), 0) + 1 from offices"))
-        Scalar("insert into offices (office_id, name) values (@p0, 'Orders Office')", iOffice)
+        Dim iProvider As Integer = CInt(Sql("select isnull(max(provider_id), 0) + 1 from providers"))
+        Sql("insert into providers (provider_id, last_name, first_name) values (@p0, 'Orderly', 'Pat')", iProvider)
+        Dim iOffice As Integer = CInt(Sql("select isnull(max(office_id), 0) + 1 from offices"))
+        Sql("insert into offices (office_id, name) values (@p0, 'Orders Office')", iOffice)
         Dim day As New Date(2031, 3, 10)
         Dim xray As Integer = AddOrder("Xray", "XRay", day, "Completed", iProvider, iOffice, "Lumbar spine")
         Dim mri As Integer = AddOrder("Mri", "MRI", day.AddDays(1), Nothing, 0, iOffice, "Knee")
@@ -114,19 +104,15 @@ End Class
 ''' <summary>The patient list: each kind of criterion, Clear and the screen's messages (its phone list: ReportTests).</summary>
 Public Class PatientListsTests
 
-    Private Shared Function Scalar(ByVal sSql As String, ByVal ParamArray values() As Object) As Object
-        Return OrdersListTests.Scalar(sSql, values)
-    End Function
-
     ''' <summary>Adds a patient of the given sex and age (in whole years) and returns its id.</summary>
     Private Shared Function AddPatient(ByVal sSex As String, ByVal iAge As Integer) As Integer
-        Return CInt(Scalar("insert into patient (last_name, first_name, sex, date_of_birth, address_1, city, state, zip, phone_1) " &
+        Return CInt(Sql("insert into patient (last_name, first_name, sex, date_of_birth, address_1, city, state, zip, phone_1) " &
                            "values ('List', @p0, @p1, @p2, '1 Main St', 'Springfield', 'IL', '62701', '555-0100'); select scope_identity()",
                            sSex & iAge.ToString, sSex, Date.Today.AddYears(-iAge).AddDays(-10)))
     End Function
 
     Private Shared Function NextId(ByVal sTable As String, ByVal sColumn As String) As Integer
-        Return CInt(Scalar("select isnull(max(" & sColumn & "), 0) + 1 from " & sTable))
+        Return CInt(Sql("select isnull(max(" & sColumn & "), 0) + 1 from " & sTable))
     End Function
 
     ''' <summary>Presses Search and returns which of the given patients the result list shows.</summary>
@@ -183,13 +169,13 @@ Public Class PatientListsTests
         Dim sick As Integer = AddPatient("Male", 33), other As Integer = AddPatient("Male", 33)
         Dim iCategory As Integer = NextId("categories", "category_id"), iCode As Integer = NextId("diagnostic_codes", "diagnostic_id")
         Dim sDescription As String = "Sprain " & iCode.ToString
-        Scalar("insert into categories (category_id, description, cat_type, sequence_no) values (@p0, @p1, 'Diagnosis', 1)", iCategory, "Spine " & iCategory.ToString)
-        Scalar("insert into diagnostic_codes (diagnostic_id, code, description, status) values (@p0, 'S33.5', @p1, 'Active'), (@p2, 'M54.5', 'Low back pain', 'Active')",
+        Sql("insert into categories (category_id, description, cat_type, sequence_no) values (@p0, @p1, 'Diagnosis', 1)", iCategory, "Spine " & iCategory.ToString)
+        Sql("insert into diagnostic_codes (diagnostic_id, code, description, status) values (@p0, 'S33.5', @p1, 'Active'), (@p2, 'M54.5', 'Low back pain', 'Active')",
                iCode, sDescription, iCode + 1)
-        Scalar("insert into categories_mapping (category_id, mapped_id, cat_type, sequence_no) values (@p0, @p1, 'Diagnosis', 1), (@p0, @p2, 'Diagnosis', 2)", iCategory, iCode, iCode + 1)
+        Sql("insert into categories_mapping (category_id, mapped_id, cat_type, sequence_no) values (@p0, @p1, 'Diagnosis', 1), (@p0, @p2, 'Diagnosis', 2)", iCategory, iCode, iCode + 1)
         For Each pair In {({sick, iCode}), ({other, iCode + 1})}
-            Dim iVisit As Integer = CInt(Scalar("insert into visits (patient_id, visit_date) values (@p0, getdate()); select scope_identity()", pair(0)))
-            Scalar("insert into phys_exam_diagnosis (visit_id, diagnostic_id) values (@p0, @p1)", iVisit, pair(1))
+            Dim iVisit As Integer = CInt(Sql("insert into visits (patient_id, visit_date) values (@p0, getdate()); select scope_identity()", pair(0)))
+            Sql("insert into phys_exam_diagnosis (visit_id, diagnostic_id) values (@p0, @p1)", iVisit, pair(1))
         Next
         Using screen As New GeneratePatientLists()
             screen.Show()
@@ -209,7 +195,7 @@ Public Class PatientListsTests
         Connect()
         Dim taking As Integer = AddPatient("Female", 50), notTaking As Integer = AddPatient("Female", 50)
         Dim sMedication As String = "Testamol " & taking.ToString
-        Scalar("insert into patient_medications (patient_id, medication, strength_value, strength_unit) values (@p0, @p1, '500', 'mg')", taking, sMedication)
+        Sql("insert into patient_medications (patient_id, medication, strength_value, strength_unit) values (@p0, @p1, '500', 'mg')", taking, sMedication)
         Using screen As New GeneratePatientLists()
             screen.Show()
             screen.cmbMedications.SelectedValue = sMedication
@@ -229,7 +215,7 @@ Public Class PatientListsTests
         Dim sSugar As String = "Glucose " & both.ToString, sA1c As String = "A1c " & both.ToString
         For Each result In {({both, 150, 8}), ({sugarOnly, 150, 5}), ({a1cOnly, 90, 8}), ({neither, 90, 5})}
             Dim iResult As Integer = NextId("patient_lab_results", "lab_result_id")
-            Scalar("insert into patient_lab_results (lab_result_id, patient_id, test_name, test_result_value, test_unit_measure, numeric_result) values (@p0, @p1, @p2, @p3, 'mg/dL', 'Y'), (@p4, @p1, @p5, @p6, '%', 'Y')",
+            Sql("insert into patient_lab_results (lab_result_id, patient_id, test_name, test_result_value, test_unit_measure, numeric_result) values (@p0, @p1, @p2, @p3, 'mg/dL', 'Y'), (@p4, @p1, @p5, @p6, '%', 'Y')",
                    iResult, result(0), sSugar, result(1).ToString, iResult + 1, sA1c, result(2).ToString)
         Next
         Using screen As New GeneratePatientLists()
@@ -255,7 +241,7 @@ Public Class PatientListsTests
     Public Sub ClearEmptiesEveryCriterion()
         Connect()
         Dim iCode As Integer = NextId("diagnostic_codes", "diagnostic_id")
-        Scalar("insert into diagnostic_codes (diagnostic_id, code, description, status) values (@p0, '000', @p1, 'Active')", iCode, "Cleared " & iCode.ToString)
+        Sql("insert into diagnostic_codes (diagnostic_id, code, description, status) values (@p0, '000', @p1, 'Active')", iCode, "Cleared " & iCode.ToString)
         Using screen As New GeneratePatientLists()
             screen.Show()
             screen.rbMale.Checked = True

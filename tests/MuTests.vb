@@ -16,43 +16,34 @@ Public Class MuTests
     Private Const ProviderA As Integer = 9201, ProviderB As Integer = 9202, ProviderC As Integer = 9203
     Private Shared bSeeded As Boolean
 
-    Private Shared Function Exec(ByVal sql As String, ParamArray values As Object()) As Object
-        Using cmd As New SqlCommand(sql, swglobals.gDBConnection1)
-            For i As Integer = 0 To values.Length - 1
-                cmd.Parameters.AddWithValue("@p" & i, If(values(i), DBNull.Value))
-            Next
-            Return cmd.ExecuteScalar()
-        End Using
-    End Function
-
     ''' <summary>Runs the insert once for each row of values.</summary>
-    Private Shared Sub Insert(ByVal sql As String, ParamArray rows As Object()())
+    Private Shared Sub Insert(ByVal text As String, ParamArray rows As Object()())
         For Each values In rows
-            Exec(sql, values)
+            Sql(text, values)
         Next
     End Sub
 
     Private Shared Function Patient(ByVal last As String, ByVal first As String, ByVal born As Date, ByVal race As String, ByVal ethnicity As Integer,
                                     ByVal language As Integer, Optional ByVal direct As String = Nothing, Optional ByVal rep As String = Nothing) As Integer
-        Return CInt(Exec("insert into patient (last_name, first_name, date_of_birth, sex, race, ethnicity_id, language_id, direct_email, rep_email_address, status) " &
+        Return CInt(Sql("insert into patient (last_name, first_name, date_of_birth, sex, race, ethnicity_id, language_id, direct_email, rep_email_address, status) " &
                          "values (@p0, @p1, @p2, 'F', @p3, @p4, @p5, @p6, @p7, 'Active') select scope_identity()", last, first, born, race, ethnicity, language, direct, rep))
     End Function
 
     Private Shared Function CaseOf(ByVal patientId As Integer, ByVal provider As Integer) As Integer
-        Return CInt(Exec("insert into cases (patient_id, provider_id) values (@p0, @p1) select scope_identity()", patientId, provider))
+        Return CInt(Sql("insert into cases (patient_id, provider_id) values (@p0, @p1) select scope_identity()", patientId, provider))
     End Function
 
     ''' <summary>A visit; treating is the daily treatment's provider, DBNull for a treatment row without one, Nothing for no treatment row.</summary>
     Private Shared Function Visit(ByVal patientId As Integer, ByVal caseId As Integer, ByVal day As Date, ByVal office As Boolean, ByVal treating As Object,
                                   Optional ByVal noKnownProblems As String = Nothing) As Integer
-        Dim id As Integer = CInt(Exec("insert into visits (patient_id, case_id, visit_date, visit_type_id, no_known_problems) values (@p0, @p1, @p2, @p3, @p4) select scope_identity()",
+        Dim id As Integer = CInt(Sql("insert into visits (patient_id, case_id, visit_date, visit_type_id, no_known_problems) values (@p0, @p1, @p2, @p3, @p4) select scope_identity()",
                                       patientId, caseId, day, If(office, 9601, 9602), noKnownProblems))
-        If treating IsNot Nothing Then Exec("insert into phys_exam_daily_treatments (visit_id, treating_provider_id) values (@p0, @p1)", id, treating)
+        If treating IsNot Nothing Then Sql("insert into phys_exam_daily_treatments (visit_id, treating_provider_id) values (@p0, @p1)", id, treating)
         Return id
     End Function
 
     Private Shared Sub Vitals(ByVal visitId As Integer, ByVal bp1 As String, ByVal bp2 As String, ByVal feet As String, ByVal inches As String, ByVal weight As String)
-        Exec("insert into phy_exam_vital_men_post (visit_id, vital_bp_part1, vital_bp_part2, vital_height_feet, vital_height_inches, vital_weight) values (@p0, @p1, @p2, @p3, @p4, @p5)",
+        Sql("insert into phy_exam_vital_men_post (visit_id, vital_bp_part1, vital_bp_part2, vital_height_feet, vital_height_inches, vital_weight) values (@p0, @p1, @p2, @p3, @p4, @p5)",
              visitId, bp1, bp2, feet, inches, weight)
     End Sub
 
@@ -61,7 +52,7 @@ Public Class MuTests
         Connect()
         If bSeeded Then Return
         bSeeded = True
-        Exec("insert into providers (provider_id, first_name, last_name, rcopia_user_id) values (9201, 'Amy', 'Mu-Alpha', 'mu_a') " &
+        Sql("insert into providers (provider_id, first_name, last_name, rcopia_user_id) values (9201, 'Amy', 'Mu-Alpha', 'mu_a') " &
              "insert into providers (provider_id, first_name, last_name, rcopia_user_id) values (9202, 'Ben', 'Mu-Beta', 'mu_b') " &
              "insert into providers (provider_id, first_name, last_name, rcopia_user_id) values (9203, 'Cy', 'Mu-Gamma', 'mu_c') " &
              "insert into visit_type (visit_type_id, office_visit) values (9601, 'Y') insert into visit_type (visit_type_id, office_visit) values (9602, 'N')")
@@ -86,7 +77,7 @@ Public Class MuTests
         Visit(evans, cEvans, #6/6/2024#, True, ProviderB)
         Dim vFrank = Visit(frank, cFrank, #8/8/2024#, True, Nothing)
         For Each v In {vAdams, vClarkB, vDavis, vFrank}
-            Exec("insert into phys_exam_diagnosis (visit_id, diagnostic_id) values (@p0, 1)", v)
+            Sql("insert into phys_exam_diagnosis (visit_id, diagnostic_id) values (@p0, 1)", v)
         Next
         Vitals(vAdams, "120", "80", "5", "6", "150")
         Vitals(vBaker, "", "", "3", "0", "30")
@@ -103,9 +94,9 @@ Public Class MuTests
                {frank, "mu_a", #8/8/2024#, "", Nothing, Nothing}, {clark, "mu_a", #4/4/2024#, "Sent", "Surescripts", "N"},
                {frank, "mu_a", #12/31/2024 10:00:00 AM#, "Sent", "Fax", "Y"}, {davis, "mu_a", #1/5/2025#, "Sent", "Surescripts", "Y"},
                {evans, "mu_b", #6/6/2024#, "Sent", "Surescripts", "Y"})
-        Exec("insert into medicalhistory (patient_id, case_id, snomed_ct_id) values (@p0, @p1, 449868002)", adams, cAdams)
-        Exec("insert into medicalhistory (patient_id, case_id, snomed_ct_id) values (@p0, @p1, 0)", frank, cFrank)
-        Exec("insert into orders (order_id, description, result_type) values (9301, 'CBC', 'Y') insert into orders (order_id, description, result_type) values (9302, 'Lipid panel', 'Y') " &
+        Sql("insert into medicalhistory (patient_id, case_id, snomed_ct_id) values (@p0, @p1, 449868002)", adams, cAdams)
+        Sql("insert into medicalhistory (patient_id, case_id, snomed_ct_id) values (@p0, @p1, 0)", frank, cFrank)
+        Sql("insert into orders (order_id, description, result_type) values (9301, 'CBC', 'Y') insert into orders (order_id, description, result_type) values (9302, 'Lipid panel', 'Y') " &
              "insert into orders (order_id, description, result_type) values (9303, 'Chest X-Ray', 'N')")
         Insert("insert into patient_orders (patient_order_id, patient_id, order_type, status, provider_id, create_dt) values (@p0, @p1, @p2, @p3, @p4, @p5) " &
                "insert into patient_orders_detail (patient_id, patient_order_id, order_id) values (@p1, @p0, @p6)",
@@ -113,13 +104,13 @@ Public Class MuTests
                {9403, clark, "XRay", "Completed", ProviderA, #4/4/2024#, 9303}, {9404, adams, "XRay", "Pending", ProviderA, #2/10/2024#, 9303},
                {9407, frank, "XRay", "Completed", ProviderA, #8/8/2024#, 9303}, {9405, evans, "lab", "Completed", ProviderB, #6/6/2024#, 9301},
                {9406, davis, "lab", "Completed", ProviderA, #1/5/2025#, 9301})
-        Exec("insert into patient_orders_detail (patient_id, patient_order_id, order_id) values (@p0, 9401, 9302)", adams)
+        Sql("insert into patient_orders_detail (patient_id, patient_order_id, order_id) values (@p0, 9401, 9302)", adams)
         Insert("insert into patient_lab_results (lab_result_id, patient_id, patient_order_id, order_id, create_dt) values (@p0, @p1, @p2, @p3, @p4)",
                {9501, adams, 9401, 9301, #2/12/2024#}, {9502, adams, 9401, 9302, #2/12/2024#}, {9503, evans, 9405, 9301, #6/7/2024#},
                {9504, davis, 9406, 9301, #1/6/2025#})
-        Exec("insert into patient_images (patient_id, patient_order_id, order_id, image_path) values (@p0, 9403, 9303, 'chest.jpg')", clark)
-        Exec("insert into patient_reminders_status (patient_id, decision_id, provider_id, action, communicate_by_preference, communication_dt) values (@p0, 9701, 9201, 'Done', 'Y', '3/1/2024')", adams)
-        Exec("insert into patient_reminders_status (patient_id, decision_id, provider_id, action, communicate_by_preference, communication_dt) values (@p0, 9701, 9202, 'Done', 'N', '3/2/2024')", evans)
+        Sql("insert into patient_images (patient_id, patient_order_id, order_id, image_path) values (@p0, 9403, 9303, 'chest.jpg')", clark)
+        Sql("insert into patient_reminders_status (patient_id, decision_id, provider_id, action, communicate_by_preference, communication_dt) values (@p0, 9701, 9201, 'Done', 'Y', '3/1/2024')", adams)
+        Sql("insert into patient_reminders_status (patient_id, decision_id, provider_id, action, communicate_by_preference, communication_dt) values (@p0, 9701, 9202, 'Done', 'N', '3/2/2024')", evans)
         ' Timely access (TIME) and clinical summaries (SUMM): sent, failed, without a request date, out of the year.
         Insert("insert into patient_communication (communication_id, patient_id, communication_type, request_dt, create_dt, business_days, success) values (@p0, @p1, @p2, @p3, @p4, @p5, @p6)",
                {9801, adams, "TIME", #2/10/2024#, #2/11/2024#, 1, "Y"}, {9802, adams, "SUMM", #2/10/2024#, #2/11/2024#, 1, "Y"},
@@ -138,15 +129,15 @@ Public Class MuTests
         Insert("insert into direct_email (direct_email_id, in_out, from_email, date_email) values (@p0, 'IN', @p1, @p2)",
                {9901, "ann@direct.test", #5/5/2024#}, {9902, "cora.rep@mail.test", #12/31/2024 3:00:00 PM#}, {9903, "fay@direct.test", #1/5/2025#})
         For Each p In {adams, clark}
-            Exec("insert into patient_vdt_activity (patient_id) values (@p0)", p)
+            Sql("insert into patient_vdt_activity (patient_id) values (@p0)", p)
         Next
         For Each p In {adams, frank}
-            Exec("insert into patient_education (patient_id) values (@p0)", p)
+            Sql("insert into patient_education (patient_id) values (@p0)", p)
         Next
         For Each p In {baker, frank}
-            Exec("insert into patient_family_history (patient_id) values (@p0)", p)
+            Sql("insert into patient_family_history (patient_id) values (@p0)", p)
         Next
-        Exec("insert into patient_note_run (patient_id) values (@p0)", adams)
+        Sql("insert into patient_note_run (patient_id) values (@p0)", adams)
     End Sub
 
     ''' <summary>The screen, open, for 2024, the stage and the provider chosen.</summary>

@@ -6,18 +6,10 @@ Imports melralin.solutions.chirowrite.officeactivities
 
 Public Class PatientTests
 
-    Friend Shared Function Scalar(ByVal sSql As String, ByVal ParamArray parameters() As SqlParameter) As Object
-        Using cmd As New SqlCommand(sSql, swglobals.gDBConnection1)
-            cmd.Parameters.AddRange(parameters)
-            Return cmd.ExecuteScalar()
-        End Using
-    End Function
-
     ''' <summary>Adds a patient and returns its id.</summary>
     Private Shared Function AddPatient(ByVal sLast As String, ByVal sFirst As String, ByVal sNick As String) As Integer
         Connect()
-        Return CInt(Scalar("insert into patient (last_name, first_name, nick_name) values (@last, @first, @nick); select scope_identity()",
-            New SqlParameter("@last", sLast), New SqlParameter("@first", sFirst), New SqlParameter("@nick", sNick)))
+        Return CInt(Sql("insert into patient (last_name, first_name, nick_name) values (@p0, @p1, @p2); select scope_identity()", sLast, sFirst, sNick))
     End Function
 
     Private Shared Function RowOf(ByVal screen As CheckInOut, ByVal PatientId As Integer) As ListViewItem
@@ -42,7 +34,7 @@ Public Class PatientTests
             screen.Show()
             CheckIn(screen, sLast)
             CheckIn(screen, sLast)
-            Assert.Equal(1, CInt(Scalar("select count(*) from checked_in where patient_id = @id and status = 'CheckedIn'", New SqlParameter("@id", iPatientId))))
+            Assert.Equal(1, CInt(Sql("select count(*) from checked_in where patient_id = @p0 and status = 'CheckedIn'", iPatientId)))
             Dim row As ListViewItem = RowOf(screen, iPatientId)
             Assert.Equal({sLast, "Bob"}, {row.SubItems(1).Text, row.SubItems(2).Text})
             Assert.Matches("^\d{1,2}:\d\d [AP]M \d{4}-\d\d-\d\d$", row.SubItems(3).Text)
@@ -50,7 +42,7 @@ Public Class PatientTests
             row.Selected = True
             Find(Of Button)(screen, "pbCheckOut").PerformClick()
             Assert.Null(RowOf(screen, iPatientId))
-            Assert.Equal("CheckedOut", Scalar("select status from checked_in where patient_id = @id", New SqlParameter("@id", iPatientId)))
+            Assert.Equal("CheckedOut", Sql("select status from checked_in where patient_id = @p0", iPatientId))
         End Using
     End Sub
 
@@ -58,8 +50,8 @@ Public Class PatientTests
     Public Sub AssignStoresTheRoomAndTheListShowsIt()
         Dim sLast As String = "Room" & Guid.NewGuid().ToString("N").Substring(0, 8)
         Dim iPatientId As Integer = AddPatient(sLast, "Ann", "")
-        Dim iRoomId As Integer = CInt(Scalar("select isnull(max(room_id), 0) + 1 from rooms"))
-        Scalar("insert into rooms (room_id, room_code) values (@id, @code)", New SqlParameter("@id", iRoomId), New SqlParameter("@code", "Room " & iRoomId.ToString))
+        Dim iRoomId As Integer = CInt(Sql("select isnull(max(room_id), 0) + 1 from rooms"))
+        Sql("insert into rooms (room_id, room_code) values (@p0, @p1)", iRoomId, "Room " & iRoomId.ToString)
         Using screen As New CheckInOut()
             screen.Show()
             CheckIn(screen, sLast)
@@ -79,7 +71,7 @@ Public Class PatientTests
         Dim iPatientId As Integer = AddPatient("Timer" & Guid.NewGuid().ToString("N").Substring(0, 8), "Tom", "")
         Using screen As New CheckInOut()
             screen.Show()
-            Scalar("insert into checked_in (patient_id, status, create_dt) values (@id, 'CheckedIn', getdate())", New SqlParameter("@id", iPatientId))
+            Sql("insert into checked_in (patient_id, status, create_dt) values (@p0, 'CheckedIn', getdate())", iPatientId)
             Dim tick = Sub() GetType(Timer).GetMethod("OnTick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(screen.tUpdateTimer, {EventArgs.Empty})
             Find(Of CheckBox)(screen, "cbStopRefresh").Checked = True
             tick()
@@ -148,7 +140,7 @@ Public Class IntakeTests
         StartService()
         AddCandidate("Ann", "Able")
         Dim lDownloaded As Long = AddCandidate("Ben", "Baker")
-        dbHelper.ExecuteNonQuery(swglobals.gDBConnection1, CommandType.Text, "insert into downloaded_candidates (candidate_id, create_dt) values (@id, getdate())", New SqlParameter("@id", lDownloaded))
+        Sql("insert into downloaded_candidates (candidate_id, create_dt) values (@p0, getdate())", lDownloaded)
         Using screen As New ChiroIntakePatients()
             screen.Show()
             Assert.Equal(2, Rows(screen).Count)
@@ -169,9 +161,9 @@ Public Class IntakeTests
             Rows(screen).Single()("select") = True
             Assert.Equal({"Patients have been added to your system."}, MessagesOf(Sub() screen.btnDownloadClients.PerformClick()))
         End Using
-        Assert.Equal("Cora", PatientTests.Scalar("select first_name from patient where last_name = @last", New SqlParameter("@last", sLast)))
-        Assert.Equal(1, CInt(PatientTests.Scalar("select count(*) from cases c, patient p where c.patient_id = p.patient_id and p.last_name = @last", New SqlParameter("@last", sLast))))
-        Assert.Equal(1, CInt(PatientTests.Scalar("select count(*) from downloaded_candidates where candidate_id = @id", New SqlParameter("@id", lId))))
+        Assert.Equal("Cora", Sql("select first_name from patient where last_name = @p0", sLast))
+        Assert.Equal(1, CInt(Sql("select count(*) from cases c, patient p where c.patient_id = p.patient_id and p.last_name = @p0", sLast)))
+        Assert.Equal(1, CInt(Sql("select count(*) from downloaded_candidates where candidate_id = @p0", lId)))
     End Sub
 
     <Fact>

@@ -14,51 +14,34 @@ Public Class QrdaTests
     Private Shared ReadOnly FromDate As New Date(2014, 1, 1)
     Private Shared ReadOnly ToDate As New Date(2014, 12, 31)
 
-    Private Shared Sub Exec(ByVal sql As String, ByVal ParamArray values() As Object)
-        Dim parameters As New List(Of SqlParameter)
-        For i As Integer = 0 To values.Length - 1
-            parameters.Add(New SqlParameter("@p" & i, values(i)))
-        Next
-        dbHelper.ExecuteNonQuery(swglobals.gDBConnection1, CommandType.Text, sql, parameters.ToArray())
-    End Sub
-
-    Private Shared Function Scalar(ByVal sql As String, ByVal ParamArray values() As Object) As Object
-        Using command As New SqlCommand(sql, swglobals.gDBConnection1)
-            For i As Integer = 0 To values.Length - 1
-                command.Parameters.AddWithValue("@p" & i, values(i))
-            Next
-            Return command.ExecuteScalar()
-        End Using
-    End Function
-
     ''' <summary>A visit of the patient on the case, charged with that CPT code, with an empty quality measure row.</summary>
     Private Shared Function Visit(ByVal patientId As Integer, ByVal caseId As Integer, ByVal day As Date, ByVal cpt As String) As Integer
-        Exec("insert into visits (patient_id, case_id, visit_date) values (@p0, @p1, @p2)", patientId, caseId, day)
-        Dim visitId As Integer = CInt(Scalar("select max(visit_id) from visits"))
-        Dim cptId As Object = Scalar("select min(cpt_code_id) from cpt_codes where cpt_code = @p0", cpt)
+        Sql("insert into visits (patient_id, case_id, visit_date) values (@p0, @p1, @p2)", patientId, caseId, day)
+        Dim visitId As Integer = CInt(Sql("select max(visit_id) from visits"))
+        Dim cptId As Object = Sql("select min(cpt_code_id) from cpt_codes where cpt_code = @p0", cpt)
         If cptId Is DBNull.Value Then
-            Exec("insert into cpt_codes (cpt_code) values (@p0)", cpt)
-            cptId = Scalar("select max(cpt_code_id) from cpt_codes")
+            Sql("insert into cpt_codes (cpt_code) values (@p0)", cpt)
+            cptId = Sql("select max(cpt_code_id) from cpt_codes")
         End If
-        Exec("insert into phys_exam_charges (visit_id, cpt_code_id) values (@p0, @p1)", visitId, cptId)
-        Exec("insert into phys_exam_quality_measures (visit_id) values (@p0)", visitId)
+        Sql("insert into phys_exam_charges (visit_id, cpt_code_id) values (@p0, @p1)", visitId, cptId)
+        Sql("insert into phys_exam_quality_measures (visit_id) values (@p0)", visitId)
         Return visitId
     End Function
 
     Private Shared Sub Diagnose(ByVal visitId As Integer, ByVal code As String)
-        Dim diagnosticId As Integer = CInt(Scalar("select isnull(max(diagnostic_id), 0) + 1 from diagnostic_codes"))
-        Exec("insert into diagnostic_codes (diagnostic_id, code) values (@p0, @p1)", diagnosticId, code)
-        Exec("insert into phys_exam_diagnosis (visit_id, diagnostic_id) values (@p0, @p1)", visitId, diagnosticId)
+        Dim diagnosticId As Integer = CInt(Sql("select isnull(max(diagnostic_id), 0) + 1 from diagnostic_codes"))
+        Sql("insert into diagnostic_codes (diagnostic_id, code) values (@p0, @p1)", diagnosticId, code)
+        Sql("insert into phys_exam_diagnosis (visit_id, diagnostic_id) values (@p0, @p1)", visitId, diagnosticId)
     End Sub
 
     ''' <summary>A patient with a case for the test provider, insured by the payer with that source of payment code.</summary>
     Private Shared Function Patient(ByVal first As String, ByVal sex As String, ByVal born As Date, ByVal race As String, ByVal ethnicityId As Integer, ByVal sop As String, ByRef caseId As Integer) As Integer
-        Exec("insert into patient (first_name, last_name, sex, date_of_birth, race, ethnicity_id, phone_1, address_1, city, state, zip) " &
+        Sql("insert into patient (first_name, last_name, sex, date_of_birth, race, ethnicity_id, phone_1, address_1, city, state, zip) " &
              "values (@p0, 'Qrda', @p1, @p2, @p3, @p4, '504-555-0101', '12 Oak St', 'Metairie', 'LA', '70001')", first, sex, born, race, ethnicityId)
-        Dim patientId As Integer = CInt(Scalar("select max(patient_id) from patient"))
-        Exec("insert into insurance (insurance_id, sop_id) values (@p0, @p1)", patientId + 9000, sop)
-        Exec("insert into cases (patient_id, provider_id, insurance_id) values (@p0, @p1, @p2)", patientId, ProviderId, patientId + 9000)
-        caseId = CInt(Scalar("select max(case_id) from cases"))
+        Dim patientId As Integer = CInt(Sql("select max(patient_id) from patient"))
+        Sql("insert into insurance (insurance_id, sop_id) values (@p0, @p1)", patientId + 9000, sop)
+        Sql("insert into cases (patient_id, provider_id, insurance_id) values (@p0, @p1, @p2)", patientId, ProviderId, patientId + 9000)
+        caseId = CInt(Sql("select max(case_id) from cases"))
         Return patientId
     End Function
 
@@ -81,10 +64,10 @@ Public Class QrdaTests
         If bRows Then Return
         bRows = True
         Dim caseId, visitId As Integer
-        Exec("insert into providers (provider_id, npi, first_name, last_name, tax_ein_no) values (@p0, '1234567893', 'Ann', 'Qrda', '72-1234567')", ProviderId)
-        Exec("insert into offices (office_id, name, address1, city, state, zip, phone1) values (@p0, 'Qrda Office', '1 Main St', 'Metairie', 'LA', '70001', '504-555-0100')", ProviderId)
-        Exec("if not exists (select * from cqm_sop_codes where sop_id = '1') insert into cqm_sop_codes (sop_id, description) values ('1', 'MEDICARE')")
-        Exec("if not exists (select * from cqm_sop_codes where sop_id = '5') insert into cqm_sop_codes (sop_id, description) values ('5', 'PRIVATE HEALTH INSURANCE')")
+        Sql("insert into providers (provider_id, npi, first_name, last_name, tax_ein_no) values (@p0, '1234567893', 'Ann', 'Qrda', '72-1234567')", ProviderId)
+        Sql("insert into offices (office_id, name, address1, city, state, zip, phone1) values (@p0, 'Qrda Office', '1 Main St', 'Metairie', 'LA', '70001', '504-555-0100')", ProviderId)
+        Sql("if not exists (select * from cqm_sop_codes where sop_id = '1') insert into cqm_sop_codes (sop_id, description) values ('1', 'MEDICARE')")
+        Sql("if not exists (select * from cqm_sop_codes where sop_id = '5') insert into cqm_sop_codes (sop_id, description) values ('5', 'PRIVATE HEALTH INSURANCE')")
         For Each row As String() In {
             New String() {"127", "99213", "CPT", "Office Visit", "2.16.840.1.113883.3.464.1003.101.12.1001", "Office visit"},
             New String() {"127", "33", "CVX", "Pneumococcal Vaccine", "2.16.840.1.113883.3.464.1003.110.12.1027", "Pneumococcal polysaccharide vaccine"},
@@ -96,17 +79,17 @@ Public Class QrdaTests
             New String() {"123", "25000", "ICD9CM", "Diabetes", "2.16.840.1.113883.3.464.1003.103.12.1001", "Diabetes mellitus"},
             New String() {"123", "89510", "ICD9CM", "Left Foot Amputee", "2.16.840.1.113883.3.464.1003.113.12.1059", "Amputation of left foot"},
             New String() {"123", "89520", "ICD9CM", "Right Foot Amputee", "2.16.840.1.113883.3.464.1003.113.12.1060", "Amputation of right foot"}}
-            Exec("insert into codes..cqm_value_sets (cms_id, code, code_system, value_set_name, value_set_oid, description) values (@p0, @p1, @p2, @p3, @p4, @p5)",
+            Sql("insert into codes..cqm_value_sets (cms_id, code, code_system, value_set_name, value_set_oid, description) values (@p0, @p1, @p2, @p3, @p4, @p5)",
                  CInt(row(0)), row(1), row(2), row(3), row(4), row(5))
         Next
 
         Ada = Patient("Ada", "Female", New Date(1940, 5, 2), "White", NotHispanic, "1", caseId)
         visitId = Visit(Ada, caseId, New Date(2014, 3, 10), "99213")
-        Exec("update phys_exam_quality_measures set pneumonia_code = 33, fall_assessment_today = 'Y' where visit_id = @p0", visitId)
+        Sql("update phys_exam_quality_measures set pneumonia_code = 33, fall_assessment_today = 'Y' where visit_id = @p0", visitId)
 
         Bob = Patient("Bob", "Male", New Date(1945, 8, 9), "Black or African American", Hispanic, "5", caseId)
         visitId = Visit(Bob, caseId, New Date(2014, 4, 1), "99213")
-        Exec("update phys_exam_quality_measures set fall_exception_code = 183932001 where visit_id = @p0", visitId)
+        Sql("update phys_exam_quality_measures set fall_exception_code = 183932001 where visit_id = @p0", visitId)
 
         Cy = Patient("Cy", "Male", New Date(1960, 7, 7), "Asian", NotHispanic, "5", caseId)
         Diagnose(Visit(Cy, caseId, New Date(2014, 2, 3), "99213"), "25000")
@@ -118,7 +101,7 @@ Public Class QrdaTests
     Private Shared Function ReportFolder() As String
         Dim folder As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
         Directory.CreateDirectory(folder)
-        Exec("update mu_setup set ccr_path = @p0", folder)
+        Sql("update mu_setup set ccr_path = @p0", folder)
         Return folder
     End Function
 
@@ -180,8 +163,8 @@ Public Class QrdaTests
             Assert.Equal("2 1 1 100", MetricRow(screen, "139"))
             Assert.Equal(12, Find(Of C1.Win.C1FlexGrid.C1FlexGrid)(screen, "fgQualityMetrics").Rows.Count)
             ' Bob's exception is section 4 and Cy's exclusion section 3, as the Category I handlers read them.
-            Assert.Equal(4, CInt(Scalar("select section_type from cqm_qrda1_list where cms_id = 139 and patient_id = @p0 and section_type in (3, 4)", Bob)))
-            Assert.Equal(3, CInt(Scalar("select section_type from cqm_qrda1_list where cms_id = 123 and patient_id = @p0 and section_type in (3, 4)", Cy)))
+            Assert.Equal(4, CInt(Sql("select section_type from cqm_qrda1_list where cms_id = 139 and patient_id = @p0 and section_type in (3, 4)", Bob)))
+            Assert.Equal(3, CInt(Sql("select section_type from cqm_qrda1_list where cms_id = 123 and patient_id = @p0 and section_type in (3, 4)", Cy)))
 
             ' A second run on the open screen reports each measure once.
             Find(Of Button)(screen, "pbGetMetrics").PerformClick()

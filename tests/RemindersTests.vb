@@ -10,17 +10,6 @@ Public Class RemindersTests
 
     Private ReadOnly sTag As String = Guid.NewGuid().ToString("N").Substring(0, 8)
 
-    ''' <summary>Runs the SQL with values @p0, @p1, ... and returns the first column of the first row.</summary>
-    Private Shared Function Sql(ByVal sText As String, ByVal ParamArray values() As Object) As Object
-        Connect()
-        Using cmd As New SqlCommand(sText, swglobals.gDBConnection1)
-            For i As Integer = 0 To values.Length - 1
-                cmd.Parameters.AddWithValue("@p" & i, If(values(i), DBNull.Value))
-            Next
-            Return cmd.ExecuteScalar()
-        End Using
-    End Function
-
     ''' <summary>An active reminder rule, due again after a year; the criteria are set after.</summary>
     Private Function AddRule(ByVal sName As String) As Integer
         Dim iId As Integer = CInt(Sql("select isnull(max(decision_id), 0) + 1 from clinical_decisions"))

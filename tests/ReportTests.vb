@@ -9,11 +9,6 @@ Imports melralin.solutions.chirowrite.officeactivities
 ''' <summary>What each printout hands the report viewer: ShowReportViewer's four modes and the phone list.</summary>
 Public Class ReportTests
 
-    Private Shared Sub Exec(ByVal sql As String, ByVal ParamArray values As Object())
-        Dim parameters = values.Select(Function(v, i) New SqlParameter("@p" & i, If(v, DBNull.Value))).ToArray()
-        dbHelper.ExecuteNonQuery(swglobals.gDBConnection1, CommandType.Text, sql, parameters)
-    End Sub
-
     Private Shared Function Viewer(ByVal window As Form) As CrystalReportViewer
         Return window.Controls.OfType(Of CrystalReportViewer)().Single()
     End Function
@@ -37,7 +32,7 @@ Public Class ReportTests
     <Fact>
     Public Sub MeaningfulUsePrintStatsHandsTheGridRowsTheSelectionAndTheLogo()
         Connect()
-        Exec("insert into providers (provider_id, first_name, last_name) values (1701, 'Rita', 'Reed')")
+        Sql("insert into providers (provider_id, first_name, last_name) values (1701, 'Rita', 'Reed')")
         Using screen As New MeaningfulUseStatistics()
             screen.Show()
             Find(Of ComboBox)(screen, "cmbStage").Text = "Stage 1"
@@ -84,10 +79,10 @@ Public Class ReportTests
     <Fact>
     Public Sub RemindersPrintTakesNamesFromTheGridAndContactDetailsFromThePatient()
         Connect()
-        Exec("set identity_insert patient on; insert into patient (patient_id, last_name, first_name, contact_pref, address_1, city, state, zip, phone_1) values " &
+        Sql("set identity_insert patient on; insert into patient (patient_id, last_name, first_name, contact_pref, address_1, city, state, zip, phone_1) values " &
              "(1701, 'Ames', 'Iris', 'Phone', '12 Main St', 'Springfield', 'IL', '62701', '555-0171'), " &
              "(1702, 'Bray', 'Otto', 'Email', '9 Oak Ave', null, null, null, null); set identity_insert patient off")
-        Exec("insert into clinical_decisions (decision_id, name, rule_type, status, freq_count, freq_period) values (1701, 'Report test recall', 'Reminder', 'Active', 1, 'Year')")
+        Sql("insert into clinical_decisions (decision_id, name, rule_type, status, freq_count, freq_period) values (1701, 'Report test recall', 'Reminder', 'Active', 1, 'Year')")
         Using screen As New Reminders()
             screen.Show()
             RemindersTests.Choose(screen.cmbStage, "")
@@ -104,7 +99,7 @@ Public Class ReportTests
     <Fact>
     Public Sub PhoneListPrintHandsTheListedPatientsAndThePeriod()
         Connect()
-        Exec("set identity_insert patient on; insert into patient (patient_id, last_name, first_name, sex, date_of_birth, address_1, city, state, zip, phone_1) values " &
+        Sql("set identity_insert patient on; insert into patient (patient_id, last_name, first_name, sex, date_of_birth, address_1, city, state, zip, phone_1) values " &
              "(1703, 'Cole', 'Nina', 'Female', '1975-02-03', '3 Pine Rd', 'Austin', 'TX', '73301', '555-0173'); set identity_insert patient off")
         Using screen As New GeneratePatientLists()
             screen.Show()

@@ -7,10 +7,6 @@ Imports Melralin.Solutions.swWindowControls
 ''' <summary>db/schema.sql as the screens use it: its combo lists, its functions and its reminder trigger.</summary>
 Public Class SchemaTests
 
-    Private Shared Function Scalar(ByVal sql As String) As Object
-        Return dbHelper.ExecuteDataset(swglobals.gDBConnection1, CommandType.Text, sql).Tables(0).Rows(0)(0)
-    End Function
-
     Private Shared Function Texts(ByVal comboBoxId As Integer) As String()
         Using form As New Form(), combo As New swComboBox With {.ZComboBoxId = comboBoxId}
             form.Controls.Add(combo)
@@ -33,9 +29,9 @@ Public Class SchemaTests
     <Fact>
     Public Sub GetAgeCountsWholeYearsAndOffsetDateMovesByHours()
         Connect()
-        Assert.Equal(69, CInt(Scalar("select dbo.GetAge('3/15/1950', '3/14/2020')")))
-        Assert.Equal(70, CInt(Scalar("select dbo.GetAge('3/15/1950', '3/15/2020')")))
-        Assert.InRange(CInt(Scalar("select datediff(minute, getdate(), dbo.offsetdate(2))")), 119, 121)
+        Assert.Equal(69, CInt(Sql("select dbo.GetAge('3/15/1950', '3/14/2020')")))
+        Assert.Equal(70, CInt(Sql("select dbo.GetAge('3/15/1950', '3/15/2020')")))
+        Assert.InRange(CInt(Sql("select datediff(minute, getdate(), dbo.offsetdate(2))")), 119, 121)
     End Sub
 
     <Fact>
@@ -46,7 +42,7 @@ Public Class SchemaTests
         ' The row as Reminders' Apply writes it.
         dbHelper.ExecuteNonQuery(swglobals.gDBConnection1, CommandType.Text,
             "INSERT into patient_reminders_status (patient_id,communication_dt,action,decision_id,communicate_by_preference, provider_id) values (9101,'1/31/2024','Done',9101,'N',9101)")
-        Assert.Equal(New Date(2024, 4, 30), CDate(Scalar("select next_communication_dt from patient_reminders_status where patient_id = 9101")))
+        Assert.Equal(New Date(2024, 4, 30), CDate(Sql("select next_communication_dt from patient_reminders_status where patient_id = 9101")))
     End Sub
 
 End Class

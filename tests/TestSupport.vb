@@ -1,7 +1,8 @@
+Imports System.Data.SqlClient
 Imports System.Reflection
 Imports Xunit
 
-''' <summary>What the tests share: the program's connections, finding controls, message boxes.</summary>
+''' <summary>What the tests share: the program's connections, its SQL, finding controls, message boxes.</summary>
 Public Module TestSupport
 
     Private bConnected As Boolean
@@ -12,6 +13,17 @@ Public Module TestSupport
         OfficeActivities.Program.Connect()
         bConnected = True
     End Sub
+
+    ''' <summary>Runs SQL on the program's first connection, values as @p0, @p1, ...; returns the first column of the first row.</summary>
+    Public Function Sql(ByVal text As String, ByVal ParamArray values() As Object) As Object
+        Connect()
+        Using cmd As New SqlCommand(text, Melralin.Solutions.globals.swglobals.gDBConnection1)
+            For i As Integer = 0 To values.Length - 1
+                cmd.Parameters.AddWithValue("@p" & i.ToString, If(values(i), DBNull.Value))
+            Next
+            Return cmd.ExecuteScalar()
+        End Using
+    End Function
 
     Public Function Find(Of T As Control)(ByVal screen As Form, ByVal name As String) As T
         Return CType(screen.Controls.Find(name, True)(0), T)
