@@ -142,6 +142,7 @@ Partial Public Class GeneratePatientLists
         Me.txtAgeEnd.Clear()
         Me.txtContains.Clear()
         Me.txtIcdCode.Clear()
+        Me.PopulateAvailableCodes()
     End Sub
 
     Private Sub pbPrint_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles pbPrint.Click

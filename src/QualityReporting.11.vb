@@ -152,6 +152,7 @@ Partial Public Class QualityReporting
         cqmQRDA1GenerationList = dbHelper.ExecuteReader(gDBConnection1, CommandType.Text, SQLStmt)
 
         If cqmQRDA1GenerationList.Read Then
+            OfficeName = sNullToEmpty(cqmQRDA1GenerationList.Item("name"))
             OfficeAddress1 = sNullToEmpty(cqmQRDA1GenerationList.Item("address1"))
             OfficeAddress2 = sNullToEmpty(cqmQRDA1GenerationList.Item("address2"))
             OfficeCity = sNullToEmpty(cqmQRDA1GenerationList.Item("city"))

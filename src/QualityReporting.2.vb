@@ -315,6 +315,7 @@ Partial Public Class QualityReporting
         sql = "select name, address1, address2, city, state, zip, phone1 from offices where office_id = " & CLng(cmbOffice.SelectedValue).ToString
         odr = ExecuteReader(gDBConnection1, CommandType.Text, sql)
         If odr.Read Then
+            OfficeName = sNullToEmpty(odr("name"))
             OfficeAddress1 = sNullToEmpty(odr("address1"))
             OfficeAddress2 = sNullToEmpty(odr("address2"))
             OfficeCity = sNullToEmpty(odr("city"))

@@ -348,7 +348,7 @@ Partial Public Class QualityReporting
                 ''''''''''''''6.	Initial Population Section + Measure Population Section'''''''''''
                 strSql = "select visits.visit_date, cpt_codes.cpt_code from visits, phys_exam_charges, cpt_codes where visits.patient_id = " & PatientId.ToString & _
                 " and visit_date between '" & dtpFromDate.Value.ToShortDateString & "' and '" & dtpToDate.Value.ToShortDateString & "'" & _
-                " and visits.visit_id = phys_exam_charges.visit_id and phys_exam_charges.cpt_code_id = cpt_codes.cpt_code_id and cpt_code in (select code from codes..cqm_value_sets where cms_id = 138 and value_set_name in ('Office Visit','Face-to-Face Interaction','Annual Wellness Visit','Home Healthcare Services','Preventive Care Services - Established Office Visit, 18 and Up','Preventive Care Services-Initial Office Visit, 18 and Up','Nursing Facility Visit','Care Services in Long-Term Residential Facility','Preventive Care Services-Individual Counseling'))"
+                " and visits.visit_id = phys_exam_charges.visit_id and phys_exam_charges.cpt_code_id = cpt_codes.cpt_code_id and cpt_code in (select code from codes..cqm_value_sets where cms_id = 139 and value_set_name in ('Office Visit','Face-to-Face Interaction','Annual Wellness Visit','Home Healthcare Services','Preventive Care Services - Established Office Visit, 18 and Up','Preventive Care Services-Initial Office Visit, 18 and Up','Nursing Facility Visit','Care Services in Long-Term Residential Facility','Preventive Care Services-Individual Counseling'))"
                 drePatient = dbHelper.ExecuteReader(swglobals.gDBConnection2, CommandType.Text, strSql)
                 ' Each qualifying charge row is handled on its own. If a visit has several
                 ' qualifying charges, the EncounterInList check decides which of them are
@@ -358,7 +358,7 @@ Partial Public Class QualityReporting
                     encounterperformed.StartDt = dtNullToEmpty(drePatient.Item("visit_date")).ToShortDateString
                     encounterperformed.EndDt = dtNullToEmpty(drePatient.Item("visit_date")).ToShortDateString
                     encounterperformed.Code = sNullToEmpty(drePatient.Item("cpt_code")).ToString
-                    LookupCodeSets(138, encounterperformed.Code, encounterperformed.CodeSystem, encounterperformed.CodeSystemName, encounterperformed.Description, encounterperformed.ValueSet)
+                    LookupCodeSets(139, encounterperformed.Code, encounterperformed.CodeSystem, encounterperformed.CodeSystemName, encounterperformed.Description, encounterperformed.ValueSet)
                     If Not EncounterInList(dtNullToEmpty(drePatient.Item("visit_date")).ToShortDateString, Patient, encounterperformed.ValueSet) Then
                         measurestats.PatientDataSection.Add(encounterperformed)
                     End If

@@ -41,9 +41,9 @@ Public Class HealthTests
         Sql("insert into external_entities (facility_id, facility_name, facility_code, facility_app) values (1511, 'State Registry', 'SR1511', 'IIS')")
         Sql("insert into relationship_codeset (relationship_codeset_id, code_value, description) values (1511, 'MTH', 'Mother')")
         Sql("set identity_insert patient on; insert into patient (patient_id, first_name, last_name, date_of_birth, sex, race, ethnicity_id, address_1, city, state, zip, phone_1, " &
-             "kin_first_name, kin_last_name, kin_relationship, kin_address, kin_city, kin_state, kin_zip_code, kin_area_code, kin_local_number) values " &
+             "kin_first_name, kin_last_name, kin_relationship, kin_address, kin_city, kin_state, kin_zip_code, kin_area_code, kin_local_number, mother_maiden_name, mother_given_name) values " &
              "(1511, 'Lia', 'Moss', '2015-07-08', 'Female', 'White', 1, '12 Elm St', 'Metairie', 'LA', '70001', '(504) 555-0142', " &
-             "'Eve', 'Moss', 1511, '12 Elm St', 'Metairie', 'LA', '70001', '504', '5550142'); set identity_insert patient off")
+             "'Eve', 'Moss', 1511, '12 Elm St', 'Metairie', 'LA', '70001', '504', '5550142', 'Dubois', 'Eve'); set identity_insert patient off")
         Sql("insert into vaccine_codes (vaccine_id, short_description, cvx_code, uncertain_formulation_cvx) values " &
              "(1511, 'Influenza, injectable, quadrivalent', '150', 88), (1512, 'Hep B, adolescent or pediatric', '8', null), (1513, 'Influenza, unspecified formulation', '88', null)")
         Sql("insert into vaccine_group_name (uncertain_formulation_cvx, description) values (88, 'Influenza')")
@@ -224,7 +224,7 @@ Public Class HealthTests
             Dim shot As String = ShotTime.ToString("yyyyMMdd")
             Dim lines = File.ReadAllText(Folder() & fileName.Substring(1)).Split({vbCrLf}, StringSplitOptions.None)
             Assert.Equal({"MSH|^~\&|CHIROWRITE|Lakeside Office|IIS|State Registry|" & stamp & "||VXU^V04^VXU_V04|" & stamp & "0|P|2.5.1|||AL|ER",
-                          "PID|1||1511^^^NIST MPI^MR||Moss^Lia^^^^^L|^|20150708|F||2106-3^White^HL70005|12 Elm St^^Metairie^LA^70001^USA^L||^PRN^PH^^^504^5550142|||||||||2186-5^Not Hispanic or Latino^CDCREC|",
+                          "PID|1||1511^^^NIST MPI^MR||Moss^Lia^^^^^L|Dubois^Eve|20150708|F||2106-3^White^HL70005|12 Elm St^^Metairie^LA^70001^USA^L||^PRN^PH^^^504^5550142|||||||||2186-5^Not Hispanic or Latino^CDCREC|",
                           "PD1|||||||||||02^Reminder/Recall^HL70215|||||A|20150708|20150708|",
                           "NK1|1|Eve^Moss^^^^^L|MTH^Mother^HL70063|12 Elm St^^Metairie^LA^70001^USA^L|^PRN^PH^^^504^5550142|"}, lines.Take(4))
             ' Each vaccination: ORC, RXA, RXR and its funding OBX; the flu shot adds its information statement (uncertain formulation 88).

@@ -266,6 +266,7 @@ Public Class PatientListsTests
                           screen.cmbMedications.Text, screen.cmbTestName.Text, screen.txtContains.Text, screen.txtIcdCode.Text, screen.txtResultValue.Text})
             Assert.Equal(0, screen.lvLabResultSearch.Items.Count)
             Assert.Equal(1, screen.fgQueryCodes.Rows.Count)
+            Assert.Contains("Cleared " & iCode.ToString, Enumerable.Range(1, screen.fgAvailableCodes.Rows.Count - 1).Select(Function(r) CStr(screen.fgAvailableCodes(r, 2))))
         End Using
     End Sub
 

@@ -50,14 +50,14 @@ Public Class QrdaTests
     Private Const Hispanic As Integer = 2
 
     Private Shared bRows As Boolean
-    Private Shared Ada, Bob, Cy As Integer
+    Private Shared Ada, Bob, Cy, Dee As Integer
 
     ''' <summary>
     ''' Connects and makes, once, the rows the screen's jobs run on: the provider, the office, the
     ''' value sets and three patients seen by the provider in 2014. Ada (73, White, not Hispanic,
     ''' Medicare) had her pneumococcal vaccine and a fall screening; Bob (68, Black, Hispanic,
     ''' private insurance) has a medical reason not to be screened; Cy (53, Asian) is diabetic and
-    ''' lost his left foot in February and his right foot in June.
+    ''' lost his left foot in February and his right foot in June; Dee (79) was seen at a nursing facility.
     ''' </summary>
     Private Shared Sub MakeRows()
         Connect()
@@ -73,6 +73,7 @@ Public Class QrdaTests
             New String() {"127", "33", "CVX", "Pneumococcal Vaccine", "2.16.840.1.113883.3.464.1003.110.12.1027", "Pneumococcal polysaccharide vaccine"},
             New String() {"139", "99213", "CPT", "Office Visit", "2.16.840.1.113883.3.464.1003.101.12.1001", "Office visit"},
             New String() {"138", "99213", "CPT", "Office Visit", "2.16.840.1.113883.3.464.1003.101.12.1001", "Office visit"},
+            New String() {"139", "99304", "CPT", "Nursing Facility Visit", "2.16.840.1.113883.3.464.1003.101.12.1012", "Nursing facility visit"},
             New String() {"139", "73830-2", "LOINC", "Falls Screening", "2.16.840.1.113883.3.464.1003.118.12.1028", "Fall risk assessment"},
             New String() {"139", "183932001", "SNOMEDCT", "Medical Reason", "2.16.840.1.113883.3.526.3.1007", "Procedure contraindicated"},
             New String() {"123", "99213", "CPT", "Office Visit", "2.16.840.1.113883.3.464.1003.101.12.1001", "Office visit"},
@@ -95,6 +96,9 @@ Public Class QrdaTests
         Diagnose(Visit(Cy, caseId, New Date(2014, 2, 3), "99213"), "25000")
         Diagnose(Visit(Cy, caseId, New Date(2014, 2, 17), "99213"), "89510")
         Diagnose(Visit(Cy, caseId, New Date(2014, 6, 2), "99213"), "89520")
+
+        Dee = Patient("Dee", "Female", New Date(1935, 1, 20), "White", NotHispanic, "1", caseId)
+        Visit(Dee, caseId, New Date(2014, 5, 5), "99304")
     End Sub
 
     ''' <summary>A fresh folder as mu_setup.ccr_path, where the screen saves its files.</summary>
@@ -158,9 +162,9 @@ Public Class QrdaTests
         Using screen As QualityReporting = OpenScreen(FromDate, ToDate, True)
             Assert.Empty(MessagesOf(Sub() Find(Of Button)(screen, "pbGetMetrics").PerformClick()))
             ' Eligible, met, excluded (exceptions), rate: CMS 127 is 1 of Ada and Bob; CMS 139 is
-            ' Ada of the two less Bob's exception.
+            ' Ada of the three less Bob's exception.
             Assert.Equal("2 1 0 50", MetricRow(screen, "127"))
-            Assert.Equal("2 1 1 100", MetricRow(screen, "139"))
+            Assert.Equal("3 1 1 50", MetricRow(screen, "139"))
             Assert.Equal(12, Find(Of C1.Win.C1FlexGrid.C1FlexGrid)(screen, "fgQualityMetrics").Rows.Count)
             ' Bob's exception is section 4 and Cy's exclusion section 3, as the Category I handlers read them.
             Assert.Equal(4, CInt(Sql("select section_type from cqm_qrda1_list where cms_id = 139 and patient_id = @p0 and section_type in (3, 4)", Bob)))
@@ -175,6 +179,7 @@ Public Class QrdaTests
         Assert.Equal("2", Count(ns, CMS127, "IPP"))
         Assert.Equal("1", Count(ns, CMS127, "NUMER"))
         Assert.Equal("1", Count(ns, CMS139, "DENEXCEP"))
+        Assert.Equal("Qrda Office", LoadedDoc.SelectSingleNode("//h:representedCustodianOrganization/h:name", ns).InnerText)
         ' The initial population's strata: one woman and one man, one of each ethnicity and race,
         ' one on Medicare and one privately insured.
         For Each stratum As String In {"F", "M", "2135-2", "2186-5", "2106-3", "2054-5", "1", "5"}
@@ -187,6 +192,7 @@ Public Class QrdaTests
         Assert.Equal("M", LoadedDoc.SelectSingleNode("//h:patient/h:administrativeGenderCode/@code", ns).Value)
         Assert.Equal("19450809", LoadedDoc.SelectSingleNode("//h:patient/h:birthTime/@value", ns).Value)
         Assert.Equal("Bob", LoadedDoc.SelectSingleNode("//h:patient/h:name/h:given", ns).InnerText)
+        Assert.Equal("Qrda Office", LoadedDoc.SelectSingleNode("//h:representedCustodianOrganization/h:name", ns).InnerText)
         Assert.Equal(10, LoadedDoc.SelectNodes("//h:section[h:code/@code='55186-1']/h:entry", ns).Count)
         ' Bob's visit is one encounter however many measures list it; his exception a risk category.
         Assert.Equal(1, LoadedDoc.SelectNodes("//h:encounter[h:code/@code='99213']", ns).Count)
@@ -196,6 +202,10 @@ Public Class QrdaTests
         ns = Load(Directory.GetFiles(folder, "qrda1_" & Cy & "_*.xml").Single())
         Assert.Equal(1, LoadedDoc.SelectNodes("//h:observation[h:templateId/@root='2.16.840.1.113883.10.20.24.3.11'][h:value/@code='89510']", ns).Count)
         Assert.Equal(0, LoadedDoc.SelectNodes("//h:observation[h:value/@code='89520']", ns).Count)
+
+        ' Dee is in CMS 139 through her nursing facility visit alone.
+        ns = Load(Directory.GetFiles(folder, "qrda1_" & Dee & "_*.xml").Single())
+        Assert.Equal(1, LoadedDoc.SelectNodes("//h:encounter[h:code/@code='99304']", ns).Count)
     End Sub
 
     <Fact>
