@@ -117,6 +117,14 @@ Namespace Melralin.Solutions.swWindowControls
         Public Property ZControlId As Integer
         Public Property ZIsKey As Boolean
         Public Property ZTableName As String
+
+        ''' <summary>As on Windows, a Custom format with no CustomFormat shows the short date pattern (Mono shows nothing).</summary>
+        Protected Overrides Sub OnFormatChanged(ByVal e As EventArgs)
+            If Format = DateTimePickerFormat.Custom AndAlso String.IsNullOrEmpty(CustomFormat) Then
+                CustomFormat = Globalization.CultureInfo.CurrentCulture.DateTimeFormat.ShortDatePattern
+            End If
+            MyBase.OnFormatChanged(e)
+        End Sub
     End Class
 
     ''' <summary>A browse button: asks for a file and puts its full path into MyFieldToUpdate.</summary>

@@ -145,7 +145,8 @@ Public Class IntakeTests
             screen.Show()
             Assert.Equal(2, Rows(screen).Count)
             Assert.Equal({lDownloaded.ToString}, Rows(screen).Where(Function(r) Not r.Visible).Select(Function(r) r("candidate_id").ToString))
-            Assert.Contains(Rows(screen), Function(r) r("Patient").ToString.EndsWith("Ann Able") AndAlso r("Address").ToString = "1 Main St")
+            Assert.Contains(Rows(screen), Function(r) r("Patient").ToString.EndsWith("Ann Able") AndAlso r("Address").ToString = "1 Main St" AndAlso r("Date_of_Birth").ToString.Trim = "2/1/1980")
+            Assert.Equal({Today.ToShortDateString, Today.ToShortDateString}, {screen.dtpFromDate.Text, screen.dtpToDate.Text})
             screen.cbIncludeDownloaded.Checked = True
             Assert.True(Rows(screen).All(Function(r) r.Visible))
         End Using

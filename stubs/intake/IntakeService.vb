@@ -31,6 +31,9 @@ Public Module IntakeService
         Loop
     End Sub
 
+    ''' <summary>The service writes its dates as en-US text, as the screen expects ("12:00:00 AM").</summary>
+    Private ReadOnly EnUs As Globalization.CultureInfo = Globalization.CultureInfo.GetCultureInfo("en-US")
+
     ''' <summary>The candidates created between the two dates, as the screen parses them.</summary>
     Public Function Reply(ByVal folder As String, ByVal fromDate As Date, ByVal toDate As Date) As String
         Dim candidates As New List(Of String)
@@ -39,9 +42,9 @@ Public Module IntakeService
             Dim created As Date = CDate(c("CreateDate"))
             If created.Date >= fromDate.Date AndAlso created.Date <= toDate.Date Then
                 Dim id As String = c("CandidateId").ToString
-                candidates.Add(EncryptionAES(id, 1, 256) & "," & c("Name").ToString & "~" & CDate(c("DateOfBirth")).ToString() & "~" &
+                candidates.Add(EncryptionAES(id, 1, 256) & "," & c("Name").ToString & "~" & CDate(c("DateOfBirth")).ToString(EnUs) & "~" &
                     EncryptionAES(c("Address").ToString, 1, 256) & "~" & id & "~" &
-                    EncryptionAES(c("Data").ToString(Newtonsoft.Json.Formatting.None), 1, 256) & "~" & created.ToString() & "~" & c("Phone").ToString)
+                    EncryptionAES(c("Data").ToString(Newtonsoft.Json.Formatting.None), 1, 256) & "~" & created.ToString(EnUs) & "~" & c("Phone").ToString)
             End If
         Next
         Return "<?xml version=""1.0"" encoding=""utf-8""?>" & vbCrLf & "<string xmlns=""http://tempuri.org/"">Candidates: " & String.Join("`", candidates) & "</string>"
