@@ -74,7 +74,7 @@ Public Class OrdersListTests
         End Using
     End Sub
 
-    ''' <summary>Print opens the print preview of the grid (under Mono it needs an installed printer: tests/run adds one).</summary>
+    ''' <summary>Print opens the print preview of the grid, every column shown (under Mono it needs an installed printer: tests/run adds one).</summary>
     <Fact>
     Public Sub PrintOpensThePreviewOfTheGrid()
         Connect()
@@ -95,7 +95,8 @@ Public Class OrdersListTests
                 Assert.Empty(MessagesOf(Sub() screen.pbPrintOrder.PerformClick()))
             End Using
             Assert.Same(screen.fgOrders.PrintParameters.PrintDocument, preview.Document)
-            Assert.Equal(1, pages)
+            ' At actual size the grid's columns (850 pixels) don't fit the page's 650: the last ones print on a second page.
+            Assert.Equal(2, pages)
         End Using
     End Sub
 

@@ -1,6 +1,7 @@
 ' Stands in for ComponentOne's C1FlexGrid printing (the grid's PrintParameters, C1.Win.C1FlexGrid.GridPrinter):
 ' a System.Drawing.Printing.PrintDocument that prints the grid's header rows and visible data rows page by
-' page, between the Header and Footer texts. Each text line is "left<TAB>centre<TAB>right"; in the footer
+' page, between the Header and Footer texts. With PrintGridFlags.ActualSize the grid prints at screen size and
+' the columns that don't fit go onto further pages, each band of columns with all its rows. Each text line is "left<TAB>centre<TAB>right"; in the footer
 ' {0} is the page number and {1} the number of pages.
 Imports System.Drawing.Printing
 
@@ -10,6 +11,7 @@ Namespace C1.Win.C1FlexGrid
         Private ReadOnly _grid As C1FlexGrid
         Private WithEvents _document As PrintDocument
         Private _pages As List(Of List(Of Integer))
+        Private _bands As List(Of List(Of Integer))
         Private _page As Integer
 
         Friend Sub New(ByVal grid As C1FlexGrid)
@@ -39,20 +41,29 @@ Namespace C1.Win.C1FlexGrid
             Dim headerHeight As Integer = TextBlockHeight(g, Header, font)
             Dim footerHeight As Integer = TextBlockHeight(g, Footer, font)
 
-            Dim cols As New List(Of Integer)
+            Dim actualSize As Boolean = (PrintGridFlags And PrintGridFlags.ActualSize) <> 0
+            Dim visibleCols As New List(Of Integer)
+            For c As Integer = 0 To _grid.Cols.Count - 1
+                If _grid.Cols(c).Visible Then visibleCols.Add(c)
+            Next
+            Dim total As Integer = visibleCols.Sum(Function(c) _grid.BaseWidth(c))
+            Dim scale As Single = 1
+            If Not actualSize AndAlso total > bounds.Width Then scale = CSng(bounds.Width / total)
+            If _pages Is Nothing Then
+                _pages = Paginate(CInt((bounds.Height - headerHeight - footerHeight) / scale))
+                _bands = Split(visibleCols, AddressOf _grid.BaseWidth, If(actualSize, bounds.Width, Integer.MaxValue))
+            End If
+
+            ' Pages go band by band: every row page of the first columns, then of the next ones.
+            Dim cols As List(Of Integer) = _bands(_page \ _pages.Count)
             Dim lefts As New List(Of Integer)
             Dim widths As New List(Of Integer)
-            Dim total As Integer = 0
-            For c As Integer = 0 To _grid.Cols.Count - 1
-                If Not _grid.Cols(c).Visible Then Continue For
-                cols.Add(c)
-                lefts.Add(total)
+            Dim x As Integer = 0
+            For Each c As Integer In cols
+                lefts.Add(x)
                 widths.Add(_grid.BaseWidth(c))
-                total += _grid.BaseWidth(c)
+                x += _grid.BaseWidth(c)
             Next
-            Dim scale As Single = 1
-            If (PrintGridFlags And PrintGridFlags.ActualSize) = 0 AndAlso total > bounds.Width Then scale = CSng(bounds.Width / total)
-            If _pages Is Nothing Then _pages = Paginate(CInt((bounds.Height - headerHeight - footerHeight) / scale))
 
             DrawTextBlock(g, Header, font, New Rectangle(bounds.Left, bounds.Top, bounds.Width, headerHeight), Nothing)
             Dim state As Drawing2D.GraphicsState = g.Save()
@@ -63,15 +74,15 @@ Namespace C1.Win.C1FlexGrid
                 _grid.DrawRow(g, r, 0, y, cols, lefts, widths, True)
                 y += _grid.RowHeight(r)
             Next
-            For Each r As Integer In _pages(_page)
+            For Each r As Integer In _pages(_page Mod _pages.Count)
                 _grid.DrawRow(g, r, 0, y, cols, lefts, widths, True)
                 y += _grid.RowHeight(r)
             Next
             g.Restore(state)
             DrawTextBlock(g, Footer, font, New Rectangle(bounds.Left, bounds.Bottom - footerHeight, bounds.Width, footerHeight),
-                          New Object() {_page + 1, _pages.Count})
+                          New Object() {_page + 1, _pages.Count * _bands.Count})
             _page += 1
-            e.HasMorePages = _page < _pages.Count
+            e.HasMorePages = _page < _pages.Count * _bands.Count
         End Sub
 
         Private Function FixedRows() As List(Of Integer)
@@ -88,22 +99,30 @@ Namespace C1.Win.C1FlexGrid
             For Each r As Integer In FixedRows()
                 room -= _grid.RowHeight(r)
             Next
-            Dim pages As New List(Of List(Of Integer))
-            Dim current As New List(Of Integer)
-            pages.Add(current)
-            Dim used As Integer = 0
+            Dim rows As New List(Of Integer)
             For r As Integer = _grid.Rows.Fixed To _grid.Rows.Count - 1
-                If Not _grid.Rows(r).Visible Then Continue For
-                Dim h As Integer = _grid.RowHeight(r)
-                If current.Count > 0 AndAlso used + h > room Then
+                If _grid.Rows(r).Visible Then rows.Add(r)
+            Next
+            Return Split(rows, AddressOf _grid.RowHeight, room)
+        End Function
+
+        ''' <summary>The items in order, split into runs whose sizes add up to no more than the room (at least one item a run).</summary>
+        Private Shared Function Split(ByVal items As List(Of Integer), ByVal size As Func(Of Integer, Integer), ByVal room As Integer) As List(Of List(Of Integer))
+            Dim runs As New List(Of List(Of Integer))
+            Dim current As New List(Of Integer)
+            runs.Add(current)
+            Dim used As Integer = 0
+            For Each item As Integer In items
+                Dim itemSize As Integer = size(item)
+                If current.Count > 0 AndAlso used + itemSize > room Then
                     current = New List(Of Integer)
-                    pages.Add(current)
+                    runs.Add(current)
                     used = 0
                 End If
-                current.Add(r)
-                used += h
+                current.Add(item)
+                used += itemSize
             Next
-            Return pages
+            Return runs
         End Function
 
         Private Shared Function Lines(ByVal text As String) As String()
