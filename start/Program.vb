@@ -23,6 +23,8 @@ Public Module Program
         swglobals.gSystemOfficeId = settings.OfficeId
         swglobals.gTimeOffset = settings.TimeOffset
         swglobals.gNickNameRule = settings.NickNameRule
+        swglobals.gEnableMultiOffice = settings.EnableMultiOffice
+        swglobals.gLaunchCheckinAssignments = settings.LaunchCheckinAssignments
         swglobals.gApplicationExeDirectory = AppDomain.CurrentDomain.BaseDirectory
         If Not swglobals.gApplicationExeDirectory.EndsWith(IO.Path.DirectorySeparatorChar) Then
             swglobals.gApplicationExeDirectory &= IO.Path.DirectorySeparatorChar

@@ -82,6 +82,50 @@ Public Class PatientTests
         End Using
     End Sub
 
+    ''' <summary>Sets a setting of the start, as its config would, and has the start read the settings again.</summary>
+    Private Shared Sub UseSetting(ByVal sName As String, ByVal oValue As Object)
+        Dim settings As Configuration.ApplicationSettingsBase = CType(GetType(OfficeActivities.Program).Assembly.GetType("OfficeActivities.My.MySettings").GetProperty("Default").GetValue(Nothing), Configuration.ApplicationSettingsBase)
+        settings(sName) = oValue
+        OfficeActivities.Program.Connect()
+    End Sub
+
+    <Fact>
+    Public Sub EnableMultiOfficeListsThisOfficesCheckInsOnly()
+        Dim sLast As String = "Office" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Dim iHere As Integer = AddPatient(sLast, "Ann", "")
+        Dim iThere As Integer = AddPatient(sLast, "Ben", "")
+        UseSetting("EnableMultiOffice", True)
+        Try
+            Sql("insert into checked_in (patient_id, status, create_dt, office_id) values (@p0, 'CheckedIn', getdate(), @p1), (@p2, 'CheckedIn', getdate(), @p3)",
+                iHere, swglobals.gSystemOfficeId, iThere, swglobals.gSystemOfficeId + 1)
+            Using screen As New CheckInOut()
+                screen.Show()
+                Assert.NotNull(RowOf(screen, iHere))
+                Assert.Null(RowOf(screen, iThere))
+            End Using
+        Finally
+            UseSetting("EnableMultiOffice", False)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub LaunchCheckinAssignmentsOpensTheRoomWindowAfterACheckIn()
+        Dim sLast As String = "Launch" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        AddPatient(sLast, "Ann", "")
+        UseSetting("LaunchCheckinAssignments", True)
+        Try
+            Using screen As New CheckInOut()
+                screen.Show()
+                CheckIn(screen, sLast)
+                ' Focus comes back to the screen from the search window.
+                GetType(Form).GetMethod("OnActivated", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(screen, {EventArgs.Empty})
+                Application.OpenForms.OfType(Of SchedulerShared.CheckInAssign)().Single(Function(f) f.Text = "Assign a room to Ann " & sLast).Close()
+            End Using
+        Finally
+            UseSetting("LaunchCheckinAssignments", False)
+        End Try
+    End Sub
+
     <Fact>
     Public Sub OutAndAssignWithNoRowSelectedAskForARow()
         Connect()

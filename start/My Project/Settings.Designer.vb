@@ -66,7 +66,7 @@ Namespace My
         End Property
 
         <Global.System.Configuration.ApplicationScopedSettingAttribute(),
-         Global.System.Configuration.DefaultSettingValueAttribute("http://www.chirointake.com/sync/kiosk.asmx/GetChiroIntakePatients")>
+         Global.System.Configuration.DefaultSettingValueAttribute("http://127.0.0.1:8731/")>
         Public ReadOnly Property IntakeServiceURL() As String
             Get
                 Return CType(Me("IntakeServiceURL"), String)
@@ -78,6 +78,22 @@ Namespace My
         Public ReadOnly Property EncryptionKey() As String
             Get
                 Return CType(Me("EncryptionKey"), String)
+            End Get
+        End Property
+
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),
+         Global.System.Configuration.DefaultSettingValueAttribute("False")>
+        Public ReadOnly Property EnableMultiOffice() As Boolean
+            Get
+                Return CType(Me("EnableMultiOffice"), Boolean)
+            End Get
+        End Property
+
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),
+         Global.System.Configuration.DefaultSettingValueAttribute("False")>
+        Public ReadOnly Property LaunchCheckinAssignments() As Boolean
+            Get
+                Return CType(Me("LaunchCheckinAssignments"), Boolean)
             End Get
         End Property
     End Class
