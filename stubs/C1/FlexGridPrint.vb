@@ -1,8 +1,8 @@
 ' Stands in for ComponentOne's C1FlexGrid printing (the grid's PrintParameters, C1.Win.C1FlexGrid.GridPrinter):
 ' a System.Drawing.Printing.PrintDocument that prints the grid's header rows and visible data rows page by
 ' page, between the Header and Footer texts. With PrintGridFlags.ActualSize the grid prints at screen size and
-' the columns that don't fit go onto further pages, each band of columns with all its rows. Each text line is "left<TAB>centre<TAB>right"; in the footer
-' {0} is the page number and {1} the number of pages.
+' the columns that don't fit go onto further pages, each band of columns with all its rows. Each text line is
+' "left<TAB>centre<TAB>right"; in the footer {0} is the page number and {1} the number of pages.
 Imports System.Drawing.Printing
 
 Namespace C1.Win.C1FlexGrid
