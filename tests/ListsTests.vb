@@ -74,29 +74,33 @@ Public Class OrdersListTests
         End Using
     End Sub
 
-    ''' <summary>Print opens the print preview of the grid, every column shown (under Mono it needs an installed printer: tests/run adds one).</summary>
+    ''' <summary>Print opens the print preview of the grid, every column shown, each time it is pressed (under Mono it needs an installed printer: tests/run adds one).</summary>
     <Fact>
     Public Sub PrintOpensThePreviewOfTheGrid()
         Connect()
         Using screen As New GenerateOrdersList()
             screen.Show()
             Dim preview As PrintPreviewDialog = Nothing
+            ' The pages the preview shows (Mono's preview control keeps them in page_infos).
+            Dim pagesField As Reflection.FieldInfo = GetType(PrintPreviewControl).GetField("page_infos", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
             Dim pages As Integer = 0
-            AddHandler screen.fgOrders.PrintParameters.PrintDocument.PrintPage, Sub() pages += 1
-            Using timer As New Timer() With {.Interval = 100}
-                AddHandler timer.Tick, Sub()
-                                           preview = Application.OpenForms.OfType(Of PrintPreviewDialog)().FirstOrDefault()
-                                           If preview Is Nothing Then Return
-                                           timer.Stop()
-                                           preview.PrintPreviewControl.Refresh()
-                                           preview.Close()
-                                       End Sub
-                timer.Start()
-                Assert.Empty(MessagesOf(Sub() screen.pbPrintOrder.PerformClick()))
-            End Using
-            Assert.Same(screen.fgOrders.PrintParameters.PrintDocument, preview.Document)
-            ' At actual size the grid's columns (850 pixels) don't fit the page's 650: the last ones print on a second page.
-            Assert.Equal(2, pages)
+            For Each time As Integer In {1, 2}
+                Using timer As New Timer() With {.Interval = 100}
+                    AddHandler timer.Tick, Sub()
+                                               preview = Application.OpenForms.OfType(Of PrintPreviewDialog)().FirstOrDefault()
+                                               If preview Is Nothing Then Return
+                                               timer.Stop()
+                                               preview.PrintPreviewControl.Refresh()
+                                               pages = DirectCast(pagesField.GetValue(preview.PrintPreviewControl), Drawing.Printing.PreviewPageInfo()).Length
+                                               preview.Close()
+                                           End Sub
+                    timer.Start()
+                    Assert.Empty(MessagesOf(Sub() screen.pbPrintOrder.PerformClick()))
+                End Using
+                Assert.Same(screen.fgOrders.PrintParameters.PrintDocument, preview.Document)
+                ' At actual size the grid's columns (850 pixels) don't fit the page's 650: the last ones print on a second page.
+                Assert.Equal(2, pages)
+            Next
         End Using
     End Sub
 

@@ -15,6 +15,12 @@ Namespace C1.Win.C1Preview
                 Return _pane
             End Get
         End Property
+
+        ''' <summary>Mono's preview leaves its own print controller on the document: the default one is put back, so a next preview of the same document shows its pages.</summary>
+        Protected Overrides Sub OnFormClosed(ByVal e As FormClosedEventArgs)
+            If Document IsNot Nothing Then Document.PrintController = New Drawing.Printing.StandardPrintController()
+            MyBase.OnFormClosed(e)
+        End Sub
     End Class
 
     Public Class PreviewPane
