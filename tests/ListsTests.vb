@@ -85,6 +85,8 @@ Public Class OrdersListTests
             Dim pagesField As Reflection.FieldInfo = GetType(PrintPreviewControl).GetField("page_infos", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
             Dim pages As Integer = 0
             For Each time As Integer In {1, 2}
+                preview = Nothing
+                pages = 0
                 Using timer As New Timer() With {.Interval = 100}
                     AddHandler timer.Tick, Sub()
                                                preview = Application.OpenForms.OfType(Of PrintPreviewDialog)().FirstOrDefault()
