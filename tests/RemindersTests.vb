@@ -58,24 +58,6 @@ Public Class RemindersTests
         If bByPreference Then Key(grid, Keys.Space)
     End Sub
 
-    ''' <summary>Runs the action and returns the texts of the message boxes it showed, pressing Yes where there is one.</summary>
-    Private Shared Function Answered(ByVal action As Action) As List(Of String)
-        Dim shown As New List(Of String)
-        Using timer As New Timer() With {.Interval = 50}
-            AddHandler timer.Tick,
-                Sub()
-                    For Each box As Form In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.GetType().Name = "MessageBoxForm").ToList()
-                        shown.Add(CStr(box.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(box)))
-                        Dim yes As Button = box.Controls.OfType(Of Button)().FirstOrDefault(Function(b) b.Text.Replace("&", "") = "Yes")
-                        If yes IsNot Nothing Then yes.PerformClick() Else box.Close()
-                    Next
-                End Sub
-            timer.Start()
-            action()
-        End Using
-        Return shown
-    End Function
-
     ''' <summary>The first names the list shows, sorted.</summary>
     Private Shared Function Names(ByVal screen As Reminders) As String()
         Return screen.fgReminderList.Rows.Cast(Of Row)().Where(Function(r) r.Index > 0).Select(Function(r) CStr(r(8))).OrderBy(Function(n) n).ToArray()
@@ -189,7 +171,7 @@ Public Class RemindersTests
             Mark(screen, iOlga, "Done", True)
             Mark(screen, iWill, "Ignore", False)
             Choose(screen.cmbProvider, "Prov" & sTag & ", Pat")
-            Assert.Equal({"Do you wish to apply changes to all the modified reminders?"}, Answered(AddressOf screen.pbApply.PerformClick))
+            Assert.Equal({"Do you wish to apply changes to all the modified reminders?"}, MessagesOf(AddressOf screen.pbApply.PerformClick, True))
             Dim recorded As DataTable = Melralin.Solutions.swdbhelper.dbHelper.ExecuteDataset(swglobals.gDBConnection1, CommandType.Text,
                 "select patient_id, action, communicate_by_preference, provider_id, next_communication_dt from patient_reminders_status where decision_id = @id order by action",
                 New SqlParameter("@id", iRule)).Tables(0)

@@ -29,15 +29,16 @@ Public Module TestSupport
         Return CType(screen.Controls.Find(name, True)(0), T)
     End Function
 
-    ''' <summary>Runs the action and returns the texts of the message boxes it showed, closing each one.</summary>
-    Public Function MessagesOf(ByVal action As Action) As List(Of String)
+    ''' <summary>Runs the action and returns the texts of the message boxes it showed, closing each one (with pressYes, pressing Yes where there is one).</summary>
+    Public Function MessagesOf(ByVal action As Action, Optional ByVal pressYes As Boolean = False) As List(Of String)
         Dim shown As New List(Of String)
         Using timer As New Timer() With {.Interval = 50}
             AddHandler timer.Tick,
                 Sub()
                     For Each box As Form In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.GetType().Name = "MessageBoxForm").ToList()
                         shown.Add(CStr(box.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(box)))
-                        box.Close()
+                        Dim yes As Button = box.Controls.OfType(Of Button)().FirstOrDefault(Function(b) pressYes AndAlso b.Text.Replace("&", "") = "Yes")
+                        If yes IsNot Nothing Then yes.PerformClick() Else box.Close()
                     Next
                 End Sub
             timer.Start()
