@@ -32,7 +32,8 @@ Public Class CheckMail
         Do While rdReader.Read()
             ' If there are several rows, the last one wins. If there are none, the path stays
             ' Nothing and saves use the bare file name.
-            CCRCCDPath = sNullToEmpty(rdReader("ccr_path")) & "\"
+            CCRCCDPath = sNullToEmpty(rdReader("ccr_path"))
+            If CCRCCDPath <> "" Then CCRCCDPath = CCRCCDPath & "\"
         Loop
         rdReader.Close()
 
@@ -110,6 +111,7 @@ Public Class CheckMail
         MailMessages.Clear()
 
         'retrieve messages
+        Try
         For intMessageNum = 1 To popClient.LastMessage
             mailMessage = New MailMessage
             strMessage = ""
@@ -129,9 +131,11 @@ Public Class CheckMail
                 Next i
                 If strMailMessage <> "" Then
                     fgRow = fgMail.Rows.Add
-                    ' Assumes Date contains a colon. It cuts at the last one, so "... 10:22:05
+                    ' Cuts Date at its last colon, if any, so "... 10:22:05
                     ' +0000" shows as "... 10:22".
-                    strEmp = mailMessage.Date.Substring(0, mailMessage.Date.LastIndexOf(":"))
+                    Dim sDate As String = mailMessage.Date & ""
+                    Dim iColon As Integer = sDate.LastIndexOf(":")
+                    If iColon >= 0 Then strEmp = sDate.Substring(0, iColon) Else strEmp = sDate
                     fgRow(0) = strEmp
                     fgRow(1) = mailMessage.From
                     ' Chr(10) puts the attachment list on a second line. AutoSizeRows below grows
@@ -141,8 +145,10 @@ Public Class CheckMail
                 End If
             End If
         Next intMessageNum
+        Finally
         popClient.Disconnect()
         Me.Cursor = Cursors.Default
+        End Try
         fgMail.AutoSizeRows()
     End Sub
     Private Sub cmdDelete_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs)
@@ -192,6 +198,7 @@ Public Class CheckMail
     Private Sub fgMail_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles fgMail.Click
         If fgMail.Row > 0 Then
             mailMessage = MailMessages.Item(fgMail.Row - 1)
+            Me.txtEMBody.Text = ""
             For i As Integer = 1 To mailMessage.PartCount - 1
                 mailMessage.Part = i
                 If mailMessage.Text <> "" Then
