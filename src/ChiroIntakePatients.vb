@@ -12,6 +12,7 @@ Public Class ChiroIntakePatients
 
     Dim GetChiroIntakePatientsURL As String = "http://www.chirointake.com/sync/kiosk.asmx/GetChiroIntakePatients"
     Dim bImportDemograhics As Boolean
+    Dim bCandidateFailed As Boolean
 
     Public Sub New()
 
@@ -94,6 +95,8 @@ Public Class ChiroIntakePatients
         Else
             If gSystemDebugLevel Then
                 System.Windows.Forms.MessageBox.Show("WebRequest Result: " & sGetResult)
+            ElseIf Not bGetStatus Then
+                System.Windows.Forms.MessageBox.Show("Unable to retrieve the patient list.", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
             End If
         End If
 
@@ -139,15 +142,19 @@ Public Class ChiroIntakePatients
             'Create the POST response
             Dim postResponse As System.Net.WebResponse
             postResponse = postWebRequest.GetResponse()
+            Using postResponse
 
-            'Get the response stream and read the response from the stream object
-            requestStream = postResponse.GetResponseStream()
-            Dim sr As System.IO.StreamReader = New System.IO.StreamReader(requestStream)
-            sPostResponse = sr.ReadToEnd()
+                'Get the response stream and read the response from the stream object
+                requestStream = postResponse.GetResponseStream()
+                Dim sr As System.IO.StreamReader = New System.IO.StreamReader(requestStream)
+                Using sr
+                    sPostResponse = sr.ReadToEnd()
 
-            'Finally close the response stream and the stream object
-            sr.Close()
-            requestStream.Close()
+                    'Finally close the response stream and the stream object
+                    sr.Close()
+                    requestStream.Close()
+                End Using
+            End Using
 
         Catch ex As Exception
             result = "Error on web service request: " & ex.ToString
@@ -207,6 +214,7 @@ Public Class ChiroIntakePatients
             End If
         End If
 
+        bCandidateFailed = False
         For Each rr In Me.fgPatientList.Rows
             If rr.Item("select") = True Then
 
@@ -231,7 +239,11 @@ Public Class ChiroIntakePatients
             End If
         Next
 
-        MessageBox.Show("Patients have been added to your system.")
+        If bCandidateFailed Then
+            MessageBox.Show("One or more patients could not be added to your system.")
+        Else
+            MessageBox.Show("Patients have been added to your system.")
+        End If
 
     End Sub
 
@@ -247,6 +259,7 @@ Public Class ChiroIntakePatients
         If b.CreatePatient(PatientId, CaseId, dto, sErrorMessage, Me.bImportDemograhics) = False Then
             MessageBox.Show("Problem Creating Patient: " & dto.Demographics.FirstName & " " & dto.Demographics.LastName)
             MessageBox.Show(sErrorMessage)
+            bCandidateFailed = True
         Else
             InsertDownloadedCandidates(CandidateId)
         End If
@@ -366,7 +379,7 @@ Public Class ChiroIntakePatients
                     dto = JsonConvert.DeserializeObject(Of PatientWebService.SubmitDataDTO)(sr.Item("candidate_data"))
 
                     result = ""
-                    pdfFile = gApplicationDirectory & "output\" & sCandidateName & DateTime.Now.ToString("yyyy_MM_dd_hh_mm") & ".pdf"
+                    pdfFile = gApplicationDirectory & "output\" & sCandidateName & DateTime.Now.ToString("yyyy_MM_dd_HH_mm") & ".pdf"
                     MedicalNotes = New ChiroIntakeHelpers.GeneratePDFReport()
                     msOutput = New IO.MemoryStream()
 
