@@ -175,6 +175,15 @@ Public Class DirectEmail
 
         Catch ex As Exception
             ' something bad happened (e.g. the phimail server isn't answering)
+            MsgBox(ex.ToString)
+        Finally
+            If pc IsNot Nothing Then
+                Try
+                    pc.Close()
+                Catch
+                End Try
+                pc = Nothing
+            End If
         End Try
     End Sub
 

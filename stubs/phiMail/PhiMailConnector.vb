@@ -109,6 +109,12 @@ Namespace EMRDirect.phiMail
         Public Sub AcknowledgeStatus()
         End Sub
 
+        ''' <summary>Ends the session: no mailbox is picked until the next AuthenticateUser.</summary>
+        Public Sub Close()
+            address = ""
+            current = Nothing
+        End Sub
+
         Private Function AttachmentFiles() As String()
             Return Directory.GetFiles(Path.Combine(current, "attachments")).OrderBy(Function(f) f, StringComparer.Ordinal).ToArray()
         End Function
