@@ -900,7 +900,7 @@ Partial Class ExternalReporting
         Me.txtEMPort.Name = "txtEMPort"
         Me.txtEMPort.Size = New System.Drawing.Size(48, 24)
         Me.txtEMPort.TabIndex = 31
-        Me.txtEMPort.Text = "21"
+        Me.txtEMPort.Text = "25"
         Me.txtEMPort.Z_Val_FieldReference = Nothing
         Me.txtEMPort.Z_Val_MaskEdit = ""
         Me.txtEMPort.Z_Val_RegExPattern = Melralin.Solutions.swWindowControls.swTextBox.RegularExpressionModes.None
