@@ -181,6 +181,7 @@ Public Class GenerateOrdersList
         End If
 
         preview.ShowDialog()
+        preview.Dispose()
     End Sub
 
     Private Sub pbSearch_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles pbSearch.Click
