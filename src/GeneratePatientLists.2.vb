@@ -55,7 +55,13 @@ Partial Public Class GeneratePatientLists
                 Return False
             End If
             ' An equal beginning and ending age is allowed, giving a one-age range.
-            If CInt(txtAgeEnd.Text) < CInt(txtAgeBegin.Text) Then
+            Dim iAgeBegin As Integer
+            Dim iAgeEnd As Integer
+            If Not Integer.TryParse(txtAgeBegin.Text, iAgeBegin) OrElse Not Integer.TryParse(txtAgeEnd.Text, iAgeEnd) Then
+                MessageBox.Show("Please enter whole numbers for the age range.")
+                Return False
+            End If
+            If iAgeEnd < iAgeBegin Then
                 MessageBox.Show("The ending age range can not be less than the beginning age range.")
                 Return False
             End If
@@ -167,6 +173,9 @@ Partial Public Class GeneratePatientLists
         dr.Close()
         ' Added after the loop so it has no CategoryId entry and sits last in the list.
         cmbCategories.Items.Add("")  'Added to make the selection default to blank
+        If iDefault >= 0 Then
+            cmbCategories.SelectedIndex = iDefault
+        End If
     End Sub
 
     Private Sub cmbCase_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs)
@@ -183,7 +192,7 @@ Partial Public Class GeneratePatientLists
         End If
     End Sub
 
-    Public Sub moveGridSelection(ByRef fromGrid As C1FlexGrid, ByRef toGrid As C1FlexGrid, ByVal selRow As Short)
+    Public Sub moveGridSelection(ByRef fromGrid As C1FlexGrid, ByRef toGrid As C1FlexGrid, ByVal selRow As Integer)
         Dim col As Short
         Dim irow As Object
         Dim tr As Row
@@ -205,8 +214,8 @@ Partial Public Class GeneratePatientLists
     ''' grids is skipped as the header.
     ''' </summary>
     Public Sub hideDuplicates(ByRef checkGrid As C1FlexGrid, ByRef removeGrid As C1FlexGrid)
-        Dim i As Short
-        Dim j As Short
+        Dim i As Integer
+        Dim j As Integer
         Dim desc As String
 
 

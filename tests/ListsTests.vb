@@ -286,6 +286,8 @@ Public Class PatientListsTests
             Assert.Equal({"The ending age range can not be less than the beginning age range."}, MessagesOf(Sub() screen.pbSearch.PerformClick()))
             SetAge(screen, "Between", "50")
             Assert.Equal({"Please enter an ending age for the age range."}, MessagesOf(Sub() screen.pbSearch.PerformClick()))
+            SetAge(screen, "Between", "50", "x")
+            Assert.Equal({"Please enter whole numbers for the age range."}, MessagesOf(Sub() screen.pbSearch.PerformClick()))
         End Using
     End Sub
 
