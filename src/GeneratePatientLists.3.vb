@@ -38,27 +38,27 @@ Partial Public Class GeneratePatientLists
         If cmbAgeSearchType.Text <> "" And txtAgeBegin.Text <> "" Then
             If cmbAgeSearchType.Text = "Between" Then
                 If strWhereClause = " Where " Then
-                    strWhereClause = strWhereClause & "dbo.GetAge(p.Date_Of_Birth, dbo.offsetdate(" & gTimeOffset.ToString & ")) >= " & txtAgeBegin.Text & " AND dbo.GetAge(p.Date_Of_Birth, dbo.offsetdate(" & gTimeOffset.ToString & ")) <= " & txtAgeEnd.Text & " "
+                    strWhereClause = strWhereClause & "dbo.GetAge(p.Date_Of_Birth, dbo.offsetdate(" & gTimeOffset.ToString & ")) >= " & AgeSqlValue(txtAgeBegin.Text) & " AND dbo.GetAge(p.Date_Of_Birth, dbo.offsetdate(" & gTimeOffset.ToString & ")) <= " & AgeSqlValue(txtAgeEnd.Text) & " "
                 Else
-                    strWhereClause = strWhereClause & "AND dbo.GetAge(p.Date_Of_Birth, dbo.offsetdate(" & gTimeOffset.ToString & ")) >= " & txtAgeBegin.Text & " AND dbo.GetAge(p.Date_Of_Birth, dbo.offsetdate(" & gTimeOffset.ToString & ")) <= " & txtAgeEnd.Text & " "
+                    strWhereClause = strWhereClause & "AND dbo.GetAge(p.Date_Of_Birth, dbo.offsetdate(" & gTimeOffset.ToString & ")) >= " & AgeSqlValue(txtAgeBegin.Text) & " AND dbo.GetAge(p.Date_Of_Birth, dbo.offsetdate(" & gTimeOffset.ToString & ")) <= " & AgeSqlValue(txtAgeEnd.Text) & " "
                 End If
             ElseIf cmbAgeSearchType.Text = "Greater than or equal to" Then
                 If strWhereClause = " Where " Then
-                    strWhereClause = strWhereClause & "dbo.GetAge(p.Date_Of_Birth, dbo.offsetdate(" & gTimeOffset.ToString & ")) >= " & txtAgeBegin.Text & " "
+                    strWhereClause = strWhereClause & "dbo.GetAge(p.Date_Of_Birth, dbo.offsetdate(" & gTimeOffset.ToString & ")) >= " & AgeSqlValue(txtAgeBegin.Text) & " "
                 Else
-                    strWhereClause = strWhereClause & "AND dbo.GetAge(p.Date_Of_Birth, dbo.offsetdate(" & gTimeOffset.ToString & ")) >= " & txtAgeBegin.Text & " "
+                    strWhereClause = strWhereClause & "AND dbo.GetAge(p.Date_Of_Birth, dbo.offsetdate(" & gTimeOffset.ToString & ")) >= " & AgeSqlValue(txtAgeBegin.Text) & " "
                 End If
             ElseIf cmbAgeSearchType.Text = "Less than or equal to" Then
                 If strWhereClause = " Where " Then
-                    strWhereClause = strWhereClause & "dbo.GetAge(p.Date_Of_Birth, dbo.offsetdate(" & gTimeOffset.ToString & ")) <= " & txtAgeBegin.Text & " "
+                    strWhereClause = strWhereClause & "dbo.GetAge(p.Date_Of_Birth, dbo.offsetdate(" & gTimeOffset.ToString & ")) <= " & AgeSqlValue(txtAgeBegin.Text) & " "
                 Else
-                    strWhereClause = strWhereClause & "AND dbo.GetAge(p.Date_Of_Birth, dbo.offsetdate(" & gTimeOffset.ToString & ")) <= " & txtAgeBegin.Text & " "
+                    strWhereClause = strWhereClause & "AND dbo.GetAge(p.Date_Of_Birth, dbo.offsetdate(" & gTimeOffset.ToString & ")) <= " & AgeSqlValue(txtAgeBegin.Text) & " "
                 End If
             ElseIf cmbAgeSearchType.Text = "Equal to" Then
                 If strWhereClause = " Where " Then
-                    strWhereClause = strWhereClause & "dbo.GetAge(p.Date_Of_Birth, dbo.offsetdate(" & gTimeOffset.ToString & ")) = " & txtAgeBegin.Text & " "
+                    strWhereClause = strWhereClause & "dbo.GetAge(p.Date_Of_Birth, dbo.offsetdate(" & gTimeOffset.ToString & ")) = " & AgeSqlValue(txtAgeBegin.Text) & " "
                 Else
-                    strWhereClause = strWhereClause & "AND dbo.GetAge(p.Date_Of_Birth, dbo.offsetdate(" & gTimeOffset.ToString & ")) = " & txtAgeBegin.Text & " "
+                    strWhereClause = strWhereClause & "AND dbo.GetAge(p.Date_Of_Birth, dbo.offsetdate(" & gTimeOffset.ToString & ")) = " & AgeSqlValue(txtAgeBegin.Text) & " "
                 End If
             End If
         End If
@@ -243,6 +243,7 @@ Partial Public Class GeneratePatientLists
         strSQL = strSQL & strFromClause & strWhereClause & strOrderBy
 
         drDataReader = dbHelper.ExecuteReader(gDBConnection1, CommandType.Text, strSQL)
+        Try
 
         While drDataReader.Read
             lvItem = New ListViewItem(CStr(drDataReader("patient_id")))
@@ -275,6 +276,7 @@ Partial Public Class GeneratePatientLists
                 For Each lvi In lvLabResultSearch.Items
                     strSQL2 = "select test_name, test_result_value, test_unit_measure from patient_lab_results where patient_id=" & CStr(drDataReader("patient_id")) & " and test_name='" & EscapeSqlText(lvi.SubItems(0).Text) & "' and numeric_result='Y' AND convert(float,test_result_value)" & lvi.SubItems(1).Text & lvi.SubItems(2).Text
                     drDataReader2 = dbHelper.ExecuteReader(gDBConnection2, CommandType.Text, strSQL2)
+                    Try
                     If drDataReader2.Read Then
                         lvItem.SubItems.Add(sNullToEmpty(drDataReader2("test_name")))
                         lvItem.SubItems.Add(sNullToEmpty(drDataReader2("test_result_value")) & " " & sNullToEmpty(drDataReader2("test_unit_measure")))
@@ -282,18 +284,30 @@ Partial Public Class GeneratePatientLists
                         lvItem.SubItems.Add("")
                         lvItem.SubItems.Add("")
                     End If
+                    Finally
                     drDataReader2.Close()
+                    End Try
                 Next
             End If
             lvPatientList.AddRow(lvItem)
         End While
+        Finally
         drDataReader.Close()
+        End Try
         AuditInsert(Me.ZScreenId, gnCurrentPatientId, 0, 0, "SQL Statement - " & strSQL & " " & strSQL2, "", "patient", "Access Patient List", "A")
         If lvPatientList.Items.Count = 0 Then
             DeleteExtraColumns()
             MessageBox.Show("Zero records found! No patients meet this criteria.")
         End If
     End Sub
+
+    Private Function AgeSqlValue(ByVal value As String) As String
+        Dim nAge As Integer
+        If Integer.TryParse(value, nAge) Then
+            Return nAge.ToString
+        End If
+        Return "NULL"
+    End Function
 
     Private Function EscapeSqlText(ByVal value As String) As String
         If value Is Nothing Then
