@@ -65,7 +65,12 @@ Public Class HashValidator
                 Temp.Close()
             Catch ex As Exception
                 MessageBox.Show(ex.ToString)
+                Exit Sub
             End Try
+            If tempfile Is Nothing Then
+                MessageBox.Show("Export path not found in setup. ")
+                Exit Sub
+            End If
             ' The fresh hash must be written before CompareFiles opens tempfile.
             CreateHashFile(txtFile.Text, tempfile, 2)
             CompareFiles(txtHash.Text, tempfile)
@@ -75,7 +80,13 @@ Public Class HashValidator
     Private Sub CompareFiles(ByVal OringialHashPath As String, ByVal tempHashPath As String)
 
         Dim Compare1Stream As Stream = File.OpenRead(OringialHashPath)
-        Dim Compare2Stream As Stream = File.OpenRead(tempHashPath)
+        Dim Compare2Stream As Stream
+        Try
+            Compare2Stream = File.OpenRead(tempHashPath)
+        Catch
+            Compare1Stream.Close()
+            Throw
+        End Try
 
         ' Unequal lengths decide a mismatch without reading any bytes.
         If (Compare1Stream.Length <> Compare2Stream.Length) Then
