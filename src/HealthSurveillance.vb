@@ -70,6 +70,7 @@ Public Class HealthSurveillance
             Return
         End Try
 
+        Try
         While reader.Read
             reportDate = reader.GetDateTime(0)
 
@@ -81,8 +82,9 @@ Public Class HealthSurveillance
             y.Item(4) = CStr(reader.Item("description"))
             y.Item(5) = CStr(reader.Item("diagnosis_codes"))
         End While
-
-        reader.Close()
+        Finally
+            reader.Close()
+        End Try
 
         ' Wrapping plus AutoSizeRows lets long descriptions and code lists show in full.
         fgReports.Styles.Normal.WordWrap = True
