@@ -166,6 +166,7 @@ Public Class HealthSurveillanceReport
         ' The trailing blank item has no CategoryId entry. PopulateAvailableCodes reads it as "no
         ' category" through the empty Text check and never indexes CategoryId with it.
         cmbCategories.Items.Add("")
+        cmbCategories.SelectedIndex = selectedIndex
     End Sub
 
 #End Region
@@ -216,7 +217,7 @@ Public Class HealthSurveillanceReport
     ''' have the same three columns. Only the single row selRow moves, and the source row is removed
     ''' after the copy.
     ''' </summary>
-    Public Sub moveGridSelection(ByRef fromGrid As C1.Win.C1FlexGrid.C1FlexGrid, ByRef toGrid As C1.Win.C1FlexGrid.C1FlexGrid, ByVal selRow As Short)
+    Public Sub moveGridSelection(ByRef fromGrid As C1.Win.C1FlexGrid.C1FlexGrid, ByRef toGrid As C1.Win.C1FlexGrid.C1FlexGrid, ByVal selRow As Integer)
         Dim col As Short
         Dim rw As C1.Win.C1FlexGrid.Row
         Dim index As Object
@@ -238,7 +239,7 @@ Public Class HealthSurveillanceReport
     ''' stops at once. A code already in checkGrid therefore never stays in removeGrid.
     ''' </summary>
     Public Sub hideDuplicates(ByRef checkGrid As C1.Win.C1FlexGrid.C1FlexGrid, ByRef removeGrid As C1.Win.C1FlexGrid.C1FlexGrid)
-        Dim rw1, rw2 As Short
+        Dim rw1, rw2 As Integer
         Dim matchString As String
 
         For rw1 = 1 To checkGrid.Rows.Count - 1
