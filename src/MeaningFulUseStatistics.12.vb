@@ -168,9 +168,9 @@ Partial Public Class MeaningfulUseStatistics
 		' Number of patients seen during the reporting period.
 		mySQL += " select @nEligible = count(distinct a.patient_id) "
 		mySQL += " from visits a, patient b, cases c "
-		' This end date has no time part, so on the last day only visits stamped at midnight
-		' fall inside the range. The message check below adds " 23:59".
-		mySQL += " where visit_date between '" & dtpFromDate.Value.ToShortDateString & "' and '" & dtpToDate.Value.ToShortDateString & "'"
+		' The end date gets " 23:59" so that visits later on the last day fall inside the
+		' range, as in the message check below.
+		mySQL += " where visit_date between '" & dtpFromDate.Value.ToShortDateString & "' and '" & dtpToDate.Value.ToShortDateString & " 23:59'"
 		mySQL += " and a.patient_id = b.patient_id and a.patient_id = c.patient_id and a.case_id = c.case_id "
 		' A visit belongs to the provider in three cases. A treatment row names the provider.
 		' Or the visit has treatment rows with no treating provider and its case names the
@@ -182,7 +182,7 @@ Partial Public Class MeaningfulUseStatistics
 		mySQL += "  "
 		mySQL += " select @nPerformanceMet = count(distinct a.patient_id) "
 		mySQL += " from visits a, patient b, cases c "
-		mySQL += " where visit_date between '" & dtpFromDate.Value.ToShortDateString & "' and '" & dtpToDate.Value.ToShortDateString & "'"
+		mySQL += " where visit_date between '" & dtpFromDate.Value.ToShortDateString & "' and '" & dtpToDate.Value.ToShortDateString & " 23:59'"
 		mySQL += " and a.patient_id = b.patient_id and a.patient_id = c.patient_id and a.case_id = c.case_id "
 		mySQL += " and ((exists (select * from phys_exam_daily_treatments d where visit_id = a.visit_id and d.treating_provider_id = " & cmbProvider.SelectedValue.ToString & "))"
 		mySQL += " or (exists (select * from phys_exam_daily_treatments d where visit_id = a.visit_id and d.treating_provider_id is null) and c.provider_id = " & cmbProvider.SelectedValue.ToString & ") "
@@ -217,7 +217,7 @@ Partial Public Class MeaningfulUseStatistics
 		' provider rule.
 		DenominatorSQL = " select distinct first_name, last_name, a.patient_id "
 		DenominatorSQL += " from visits a, patient b, cases c "
-		DenominatorSQL += " where visit_date between '" & dtpFromDate.Value.ToShortDateString & "' and '" & dtpToDate.Value.ToShortDateString & "'"
+		DenominatorSQL += " where visit_date between '" & dtpFromDate.Value.ToShortDateString & "' and '" & dtpToDate.Value.ToShortDateString & " 23:59'"
 		DenominatorSQL += " and a.patient_id = b.patient_id and a.patient_id = c.patient_id and a.case_id = c.case_id "
 		DenominatorSQL += " and ((exists (select * from phys_exam_daily_treatments d where visit_id = a.visit_id and d.treating_provider_id = " & cmbProvider.SelectedValue.ToString & "))"
 		DenominatorSQL += " or (exists (select * from phys_exam_daily_treatments d where visit_id = a.visit_id and d.treating_provider_id is null) and c.provider_id = " & cmbProvider.SelectedValue.ToString & ") "
@@ -225,7 +225,7 @@ Partial Public Class MeaningfulUseStatistics
 
 		NumeratorSQL = " select distinct first_name, last_name, a.patient_id "
 		NumeratorSQL += " from visits a, patient b, cases c "
-		NumeratorSQL += " where visit_date between '" & dtpFromDate.Value.ToShortDateString & "' and '" & dtpToDate.Value.ToShortDateString & "'"
+		NumeratorSQL += " where visit_date between '" & dtpFromDate.Value.ToShortDateString & "' and '" & dtpToDate.Value.ToShortDateString & " 23:59'"
 		NumeratorSQL += " and a.patient_id = b.patient_id and a.patient_id = c.patient_id and a.case_id = c.case_id "
 		NumeratorSQL += " and ((exists (select * from phys_exam_daily_treatments d where visit_id = a.visit_id and d.treating_provider_id = " & cmbProvider.SelectedValue.ToString & "))"
 		NumeratorSQL += " or (exists (select * from phys_exam_daily_treatments d where visit_id = a.visit_id and d.treating_provider_id is null) and c.provider_id = " & cmbProvider.SelectedValue.ToString & ") "
