@@ -142,10 +142,10 @@ Partial Public Class MeaningfulUseStatistics
         'performance met
         mySQL += " IF object_id('tempdb..#clinical_summary') is not null  BEGIN DROP TABLE #clinical_summary End "
         mySQL += " create table #clinical_summary(patient_id int, request_dt smalldatetime) "
-        ' Each successful SUMM request row in the range is checked on its own. Two qualifying
-        ' requests for the same patient and day add two to the met count.
+        ' Each distinct patient and request date among successful SUMM requests in the range is
+        ' checked once. Repeated requests for the same patient and day add one to the met count.
         mySQL += " declare clinical cursor for "
-        mySQL += " select patient_id, request_dt "
+        mySQL += " select distinct patient_id, request_dt "
         mySQL += " from patient_communication "
         mySQL += " where request_dt between '" & dtpFromDate.Value.ToShortDateString & "' and '" & dtpToDate.Value.ToShortDateString & "'"
         mySQL += " and success = 'Y' and communication_type = 'SUMM' "

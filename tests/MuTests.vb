@@ -111,12 +111,13 @@ Public Class MuTests
         Sql("insert into patient_images (patient_id, patient_order_id, order_id, image_path) values (@p0, 9403, 9303, 'chest.jpg')", clark)
         Sql("insert into patient_reminders_status (patient_id, decision_id, provider_id, action, communicate_by_preference, communication_dt) values (@p0, 9701, 9201, 'Done', 'Y', '3/1/2024')", adams)
         Sql("insert into patient_reminders_status (patient_id, decision_id, provider_id, action, communicate_by_preference, communication_dt) values (@p0, 9701, 9202, 'Done', 'N', '3/2/2024')", evans)
-        ' Timely access (TIME) and clinical summaries (SUMM): sent, failed, without a request date, out of the year.
+        ' Timely access (TIME) and clinical summaries (SUMM): sent, failed, without a request date, out of the year,
+        ' and Adams's summary asked for twice on the day of her visit.
         Insert("insert into patient_communication (communication_id, patient_id, communication_type, request_dt, create_dt, business_days, success) values (@p0, @p1, @p2, @p3, @p4, @p5, @p6)",
                {9801, adams, "TIME", #2/10/2024#, #2/11/2024#, 1, "Y"}, {9802, adams, "SUMM", #2/10/2024#, #2/11/2024#, 1, "Y"},
                {9803, frank, "TIME", Nothing, #8/9/2024#, 1, "Y"}, {9804, frank, "SUMM", #8/8/2024#, #8/12/2024#, 3, "Y"},
                {9805, clark, "SUMM", #4/4/2024#, #4/5/2024#, 1, "N"}, {9806, davis, "SUMM", #12/15/2023#, #12/16/2023#, 1, "Y"},
-               {9807, clark, "TIME", #4/4/2024#, #4/4/2024#, 1, "N"})
+               {9807, clark, "TIME", #4/4/2024#, #4/4/2024#, 1, "N"}, {9808, adams, "SUMM", #2/10/2024#, #2/11/2024#, 1, "Y"})
         Insert("insert into patient_transition_of_care (transition_id, patient_id, transition_type, transition_status, provider_id, sent_electronic, all_info_present, transition_dt) " &
                "values (@p0, @p1, @p2, @p3, @p4, @p5, @p6, @p7)",
                {9851, adams, "Medication Reconciliation", "Performed", ProviderA, "Y", "Y", #3/1/2024#},
