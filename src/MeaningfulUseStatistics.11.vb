@@ -203,8 +203,8 @@ Partial Public Class MeaningfulUseStatistics
         sql &= " or (exists (select * from phys_exam_daily_treatments d where visit_id = a.visit_id and d.treating_provider_id is null) and c.provider_id = " & cmbProvider.SelectedValue.ToString() & ") "
         sql &= " or (not exists (select * from phys_exam_daily_treatments d where visit_id = a.visit_id) and c.provider_id = " & cmbProvider.SelectedValue.ToString() & ")) "
         ' The numerator needs a 'Performed' Medication Reconciliation record by this provider.
-        ' This condition does not check transition_dt.
-        sql &= " and exists (select * from patient_transition_of_care where patient_transition_of_care.patient_id = a.patient_id and transition_type = 'Medication Reconciliation' and transition_status = 'Performed' and patient_transition_of_care.provider_id = " & cmbProvider.SelectedValue.ToString() & ") "
+        ' This condition checks transition_dt against the same range as the denominator.
+        sql &= " and exists (select * from patient_transition_of_care where patient_transition_of_care.patient_id = a.patient_id and transition_type = 'Medication Reconciliation' and transition_status = 'Performed' and transition_dt between '" & dtpFromDate.Value.ToShortDateString() & "' and '" & dtpToDate.Value.ToShortDateString() & " 23:59' and patient_transition_of_care.provider_id = " & cmbProvider.SelectedValue.ToString() & ") "
         sql &= " "
         sql &= " if @nEligible > 0 and @nPerformanceMet > 0 "
         sql &= " begin"
@@ -246,7 +246,7 @@ Partial Public Class MeaningfulUseStatistics
         NumeratorSQL &= " and ((exists (select * from phys_exam_daily_treatments d where visit_id = a.visit_id and d.treating_provider_id = " & cmbProvider.SelectedValue.ToString() & "))"
         NumeratorSQL &= " or (exists (select * from phys_exam_daily_treatments d where visit_id = a.visit_id and d.treating_provider_id is null) and c.provider_id = " & cmbProvider.SelectedValue.ToString() & ") "
         NumeratorSQL &= " or (not exists (select * from phys_exam_daily_treatments d where visit_id = a.visit_id) and c.provider_id = " & cmbProvider.SelectedValue.ToString() & ")) "
-        NumeratorSQL &= " and exists (select * from patient_transition_of_care where patient_transition_of_care.patient_id = a.patient_id and transition_type = 'Medication Reconciliation' and transition_status = 'Performed' and patient_transition_of_care.provider_id = " & cmbProvider.SelectedValue.ToString() & ") "
+        NumeratorSQL &= " and exists (select * from patient_transition_of_care where patient_transition_of_care.patient_id = a.patient_id and transition_type = 'Medication Reconciliation' and transition_status = 'Performed' and transition_dt between '" & dtpFromDate.Value.ToShortDateString() & "' and '" & dtpToDate.Value.ToShortDateString() & " 23:59' and patient_transition_of_care.provider_id = " & cmbProvider.SelectedValue.ToString() & ") "
 
 
         Return True

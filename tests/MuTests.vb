@@ -122,6 +122,7 @@ Public Class MuTests
                "values (@p0, @p1, @p2, @p3, @p4, @p5, @p6, @p7)",
                {9851, adams, "Medication Reconciliation", "Performed", ProviderA, "Y", "Y", #3/1/2024#},
                {9852, frank, "Medication Reconciliation", "Not Performed", ProviderA, "Y", "Y", #8/9/2024#},
+               {9858, frank, "Medication Reconciliation", "Performed", ProviderA, "Y", "Y", #1/5/2025#},
                {9853, adams, "Transitioned or Referred", "Performed", ProviderA, "Y", "Y", #3/2/2024#},
                {9854, clark, "Transitioned or Referred", "Performed", ProviderA, "N", "Y", #4/6/2024#},
                {9855, frank, "Transitioned or Referred", "Performed", ProviderA, "Y", "N", #8/9/2024#},
