@@ -62,7 +62,7 @@ Partial Public Class MeaningfulUseStatistics
         Catch ex As Exception
             MessageBox.Show(ex.ToString)
         Finally
-            oReader.Close()
+            If oReader IsNot Nothing Then oReader.Close()
         End Try
 
         ' These list queries repeat the count filters, so the patient lists match the counts, and
@@ -133,7 +133,7 @@ Partial Public Class MeaningfulUseStatistics
         Catch ex As Exception
             MessageBox.Show(ex.ToString)
         Finally
-            oReader.Close()
+            If oReader IsNot Nothing Then oReader.Close()
         End Try
 
         DenominatorSQL = "  select distinct first_name, last_name, a.patient_id " &
@@ -171,13 +171,13 @@ Partial Public Class MeaningfulUseStatistics
                 " from patient_communication a, cases b "
         ' Unlike the other measures, this date test is on the communication's create_dt, not on a
         ' visit date.
-        sSQL = sSQL & " where a.create_dt between '" & dtpFromDate.Value.ToShortDateString & "' and '" & dtpToDate.Value.ToShortDateString & "'" &
+        sSQL = sSQL & " where a.create_dt >= '" & dtpFromDate.Value.ToShortDateString & "' and a.create_dt < '" & dtpToDate.Value.Date.AddDays(1).ToShortDateString & "'" &
                 " and communication_type = 'COPY' and a.patient_id = b.patient_id and b.provider_id = " & cmbProvider.SelectedValue.ToString &
                 "  " &
                 "  " &
                 " select @nPerformanceMet = count(distinct a.communication_id) " &
                 " from patient_communication a, cases b "
-        sSQL = sSQL & " where a.create_dt between '" & dtpFromDate.Value.ToShortDateString & "' and '" & dtpToDate.Value.ToShortDateString & "'" &
+        sSQL = sSQL & " where a.create_dt >= '" & dtpFromDate.Value.ToShortDateString & "' and a.create_dt < '" & dtpToDate.Value.Date.AddDays(1).ToShortDateString & "'" &
                 " and communication_type = 'COPY' and a.patient_id = b.patient_id and b.provider_id = " & cmbProvider.SelectedValue.ToString &
                 "  and success = 'Y' " &
                 " " &
@@ -198,7 +198,7 @@ Partial Public Class MeaningfulUseStatistics
         Catch ex As Exception
             MessageBox.Show(ex.ToString)
         Finally
-            oReader.Close()
+            If oReader IsNot Nothing Then oReader.Close()
         End Try
 
         Return True
