@@ -29,10 +29,11 @@ Partial Public Class MeaningfulUseStatistics
             ' patient sent is the current patient, not the one chosen in the provider combo.
             si.Arguments = "command=stat dropOffId=""z"" patientid=""" + gnCurrentPatientId.ToString + """ appid=" + GetHealthVaultId() + " url=" + sURL + " question=""z"" answer=""z"" file=""z"" name=""z"" type=9c48a2b8-952c-4f5a-935d-f3292326bf54 pickup= email=email.txt to-addr=" + dtpFromDate.Value.ToString("u").Substring(0, 10) + "~" + dtpToDate.Value.ToString("u").Substring(0, 10) + " to-name=""zzz"" from-addr="""" from-name=""z"" subject=""z"" debug=off"
             si.WindowStyle = ProcessWindowStyle.Hidden
-            Dim oProcess As Process = Process.Start(si)
-            ' Waits on the UI thread until the tool exits. Nothing is read back from the process
-            ' here.
-            oProcess.WaitForExit()
+            Using oProcess As Process = Process.Start(si)
+                ' Waits on the UI thread until the tool exits. Nothing is read back from the process
+                ' here.
+                oProcess.WaitForExit()
+            End Using
         Catch oException As Exception
             ' The error is logged and shown but not rethrown, so callers continue as if the
             ' statistics were fetched.
@@ -267,7 +268,7 @@ Partial Public Class MeaningfulUseStatistics
             ' and returns True.
             MessageBox.Show(oException.ToString)
         Finally
-            cn.Close()
+            If cn IsNot Nothing Then cn.Close()
         End Try
 
         ' These listings repeat the eligible and qualifying filters of the counting batch, without
@@ -341,7 +342,7 @@ Partial Public Class MeaningfulUseStatistics
         Catch oException As Exception
             MessageBox.Show(oException.ToString)
         Finally
-            cn.Close()
+            If cn IsNot Nothing Then cn.Close()
         End Try
 
         DenominatorSQL = " select distinct first_name, last_name, a.patient_id "
