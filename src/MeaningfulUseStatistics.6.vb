@@ -34,9 +34,9 @@ Partial Public Class MeaningfulUseStatistics
         ' twice.
         sSQL += " select @nEligible = count(a.patient_id) "
         sSQL += " from patient a, patient_orders b "
-        ' The end date gets " 23:59" so orders created during the last selected day fall inside
-        ' the BETWEEN range, not just those at midnight.
-        sSQL += " where b.create_dt between '" & dtpFromDate.Value.ToShortDateString & "' and '" & dtpToDate.Value.ToShortDateString & " 23:59'"
+        ' The range ends before the day after the end date, so orders created at any time during
+        ' the last selected day fall inside it.
+        sSQL += " where b.create_dt >= '" & dtpFromDate.Value.ToShortDateString & "' and b.create_dt < '" & dtpToDate.Value.AddDays(1).ToShortDateString & "'"
         sSQL += " and a.patient_id = b.patient_id "
         sSQL += " and order_type = 'XRay' "
         ' SelectedValue must be set. Calling ToString on Nothing throws here, before the Try
@@ -46,7 +46,7 @@ Partial Public Class MeaningfulUseStatistics
         sSQL += "  "
         sSQL += " select @nPerformanceMet = count(a.patient_id) "
         sSQL += " from patient a, patient_orders b "
-        sSQL += " where b.create_dt between '" & dtpFromDate.Value.ToShortDateString & "' and '" & dtpToDate.Value.ToShortDateString & " 23:59'"
+        sSQL += " where b.create_dt >= '" & dtpFromDate.Value.ToShortDateString & "' and b.create_dt < '" & dtpToDate.Value.AddDays(1).ToShortDateString & "'"
         sSQL += " and a.patient_id = b.patient_id "
         sSQL += " and order_type = 'XRay' and b.status = 'Completed'"
         sSQL += " and b.provider_id = " & cmbProvider.SelectedValue.ToString
@@ -84,14 +84,14 @@ Partial Public Class MeaningfulUseStatistics
         ' Eligible and PerformanceMet figures. Any filter change must be made in both places.
         DenominatorSQL = " select first_name, last_name, a.patient_id, order_type, patient_order_id, b.status "
         DenominatorSQL += " from patient a, patient_orders b "
-        DenominatorSQL += " where b.create_dt between '" & dtpFromDate.Value.ToShortDateString & "' and '" & dtpToDate.Value.ToShortDateString & " 23:59'"
+        DenominatorSQL += " where b.create_dt >= '" & dtpFromDate.Value.ToShortDateString & "' and b.create_dt < '" & dtpToDate.Value.AddDays(1).ToShortDateString & "'"
         DenominatorSQL += " and a.patient_id = b.patient_id "
         DenominatorSQL += " and order_type = 'XRay' "
         DenominatorSQL += " and b.provider_id = " & cmbProvider.SelectedValue.ToString & " order by a.patient_id "
 
         NumeratorSQL = " select first_name, last_name, a.patient_id, order_type, patient_order_id, b.status "
         NumeratorSQL += " from patient a, patient_orders b "
-        NumeratorSQL += " where b.create_dt between '" & dtpFromDate.Value.ToShortDateString & "' and '" & dtpToDate.Value.ToShortDateString & " 23:59'"
+        NumeratorSQL += " where b.create_dt >= '" & dtpFromDate.Value.ToShortDateString & "' and b.create_dt < '" & dtpToDate.Value.AddDays(1).ToShortDateString & "'"
         NumeratorSQL += " and a.patient_id = b.patient_id "
         NumeratorSQL += " and order_type = 'XRay' and b.status = 'Completed'"
         NumeratorSQL += " and b.provider_id = " & cmbProvider.SelectedValue.ToString & " order by a.patient_id "
