@@ -151,7 +151,7 @@ Partial Public Class MeaningfulUseStatistics
         ' returns True.
         MessageBox.Show(ex.ToString)
       Finally
-        dr.Close()
+        If dr IsNot Nothing Then dr.Close()
       End Try
 
       'handles parts of the query that are the same regardless
@@ -246,7 +246,7 @@ Partial Public Class MeaningfulUseStatistics
       Catch ex As Exception
         MessageBox.Show(ex.ToString)
       Finally
-        dr.Close()
+        If dr IsNot Nothing Then dr.Close()
       End Try
 
       'handles parts of the query that are the same regardless
@@ -333,7 +333,7 @@ Partial Public Class MeaningfulUseStatistics
       Catch ex As Exception
         MessageBox.Show(ex.ToString)
       Finally
-        dr.Close()
+        If dr IsNot Nothing Then dr.Close()
       End Try
 
       'handles parts of the query that are the same regardless
