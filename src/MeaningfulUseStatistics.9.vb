@@ -19,7 +19,7 @@ Partial Public Class MeaningfulUseStatistics
                                 " where a.patient_id = b.patient_id and a.patient_id = c.patient_id and a.case_id = c.case_id " & _
                                 " and (b.status is null or b.status = 'Active') "
         ' Any stage text other than "Stage 1" takes the two-visit rules. The eligible count covers
-        ' every active patient who passes the stage rule, with no provider or visit-date filter.
+        ' every active patient of the provider who passes the stage rule, with no visit-date filter.
         If cmbStage.Text = "Stage 1" Then
             ' Date literals come from the client's short date format. SQL Server parses them by
             ' its session date format, so the two must agree.
@@ -31,11 +31,16 @@ Partial Public Class MeaningfulUseStatistics
             strSQL &= " and exists (select count(*) from visits v2 where v2.patient_id = a.patient_id and v2.visit_date > '" & dtpFromDate.Value.AddMonths(-24).ToShortDateString & "' having count(*) >= 2 )"
         End If
 
+        strSQL &= " and ((exists (select * from phys_exam_daily_treatments d where visit_id = a.visit_id and d.treating_provider_id = " & cmbProvider.SelectedValue.ToString & "))"
+        strSQL &= " or (exists (select * from phys_exam_daily_treatments d where visit_id = a.visit_id and d.treating_provider_id is null) and c.provider_id = " & cmbProvider.SelectedValue.ToString & ") "
+        strSQL &= " or (not exists (select * from phys_exam_daily_treatments d where visit_id = a.visit_id) and c.provider_id = " & cmbProvider.SelectedValue.ToString & ")) "
+
         strSQL &= "  " & _
                   "  " & _
                   " select @nPerformanceMet = count(distinct a.patient_id) " & _
                   " from visits a, patient b, cases c, patient_reminders_status d " & _
-                  " where a.patient_id = b.patient_id and a.patient_id = c.patient_id and a.case_id = c.case_id "
+                  " where a.patient_id = b.patient_id and a.patient_id = c.patient_id and a.case_id = c.case_id " & _
+                  " and (b.status is null or b.status = 'Active') "
 
         If cmbStage.Text = "Stage 1" Then
             ' The " 23:59" suffix lets reminders on the last day count, up to 23:59:00.
@@ -78,11 +83,15 @@ Partial Public Class MeaningfulUseStatistics
         Else
             DenominatorSQL &= " and exists (select count(*) from visits v2 where v2.patient_id = a.patient_id and v2.visit_date > '" + dtpFromDate.Value.AddMonths(-24).ToShortDateString + "' having count(*) >= 2 )"
         End If
+        DenominatorSQL &= " and ((exists (select * from phys_exam_daily_treatments d where visit_id = a.visit_id and d.treating_provider_id = " & cmbProvider.SelectedValue.ToString & "))"
+        DenominatorSQL &= " or (exists (select * from phys_exam_daily_treatments d where visit_id = a.visit_id and d.treating_provider_id is null) and c.provider_id = " & cmbProvider.SelectedValue.ToString & ") "
+        DenominatorSQL &= " or (not exists (select * from phys_exam_daily_treatments d where visit_id = a.visit_id) and c.provider_id = " & cmbProvider.SelectedValue.ToString & ")) "
 
         ' Repeats the met filter as a patient list. It is not run here.
         NumeratorSQL = " select distinct first_name, last_name, a.patient_id, d.action  " & _
                        " from visits a, patient b, cases c, patient_reminders_status d " & _
-                       " where a.patient_id = b.patient_id and a.patient_id = c.patient_id and a.case_id = c.case_id "
+                       " where a.patient_id = b.patient_id and a.patient_id = c.patient_id and a.case_id = c.case_id " & _
+                       " and (b.status is null or b.status = 'Active') "
         If cmbStage.Text = "Stage 1" Then
             NumeratorSQL &= " and a.patient_id = d.patient_id and d.action = 'Done' and d.communication_dt between '" & dtpFromDate.Value.ToShortDateString & "' and '" & dtpToDate.Value.ToShortDateString & " 23:59" & "'"
             NumeratorSQL &= " and (dbo.GetAge(b.Date_Of_Birth, '" & dtpFromDate.Value.ToShortDateString & "') <= 5 or dbo.GetAge(b.Date_Of_Birth, '" & dtpToDate.Value.ToShortDateString & "') >= 65 )"
@@ -143,7 +152,7 @@ Partial Public Class MeaningfulUseStatistics
                                " and ((exists (select * from phys_exam_daily_treatments d where visit_id = a.visit_id and d.treating_provider_id = " & cmbProvider.SelectedValue.ToString & "))" & _
                                " or (exists (select * from phys_exam_daily_treatments d where visit_id = a.visit_id and d.treating_provider_id is null) and c.provider_id = " & cmbProvider.SelectedValue.ToString & ") " & _
                                " or (not exists (select * from phys_exam_daily_treatments d where visit_id = a.visit_id) and c.provider_id = " & cmbProvider.SelectedValue.ToString & ")) " & _
-                                " and exists (select * from patient_communication where patient_id = a.patient_id and create_dt between '" & dtpFromDate.Value.ToShortDateString & "' and '" & dtpToDate.Value.ToShortDateString & "' and success = 'Y' and communication_type = 'TIME' and request_dt is not null)" & _
+                                " and exists (select * from patient_communication where patient_id = a.patient_id and create_dt between '" & dtpFromDate.Value.ToShortDateString & "' and '" & dtpToDate.Value.ToShortDateString & " 23:59" & "' and success = 'Y' and communication_type = 'TIME' and request_dt is not null)" & _
                                 " " + _
                                 " if @nEligible > 0 and @nPerformanceMet > 0 " & _
                                 " begin" & _

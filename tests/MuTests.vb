@@ -168,16 +168,16 @@ Public Class MuTests
         Using screen = Open("Stage 1", ProviderA)
             Dim stats = GetStats(screen)
             Assert.Equal(18, stats.Length)
-            ' Row 12 (reminders) counts every patient of the age, whoever saw them.
             Assert.Equal({"4 3 75.00", "4 2 50.00", "4 3 75.00",   ' problems (Baker: none known), medications, allergies
                           "5 4 80.00", "4 3 75.00",                ' A's 5 prescriptions of the year, 4 completed, 3 of them sent
                           "4 2 50.00",                             ' demographics (Baker: no race, Frank: no language)
                           "4 2 50.00", "4 3 75.00", "3 2 66.67",   ' vitals: all (Baker, 2, needs no BP), height/weight, BP from age 3
                           "3 1 33.33", "3 2 66.67",                ' smoking from age 13, lab results of 3 ordered tests
+                          "2 1 50.00",                             ' reminders of A's patients of the age (Evans was seen by B)
                           "4 1 25.00", "4 2 50.00",                ' timely access sent, viewed
                           "3 2 66.67", "4 2 50.00",                ' summaries of 3 office visits (Frank's in 3 days), education
                           "2 1 50.00", "3 2 66.67"},               ' reconciliation in, summaries out
-                         stats.Take(11).Concat(stats.Skip(12)).ToArray())
+                         stats)
         End Using
         Using screen = Open("Stage 1", ProviderB)
             Assert.Equal("2 1 50.00", GetStats(screen)(0))
@@ -189,16 +189,17 @@ Public Class MuTests
         Using screen = Open("Stage 2", ProviderA)
             Dim stats = GetStats(screen)
             Assert.Equal(22, stats.Length)
-            ' Rows 11 (reminders) and 20 (imaging) count every provider's patients.
+            ' Row 20 (imaging) counts every provider's patients.
             Assert.Equal({"5 4 80.00", "3 2 66.67", "2 1 50.00",   ' order entry: medications, X-rays, labs
                           "4 2 50.00",                             ' prescriptions sent on the formulary
                           "4 2 50.00", "4 2 50.00", "4 3 75.00", "3 2 66.67", "3 1 33.33", "3 2 66.67",
+                          "3 1 33.33",                             ' reminders of A's patients with two visits in two years
                           "4 1 25.00", "4 2 50.00",
                           "3 1 33.33", "3 2 66.67",                ' summaries within a day, education at office visits
                           "2 1 50.00", "3 2 66.67", "3 1 33.33",   ' reconciliation in, summaries out, sent electronically
                           "4 2 50.00",                             ' secure messages (Clark's through her representative)
                           "4 2 50.00", "3 1 33.33"},               ' family history, notes at office visits
-                         stats.Take(10).Concat(stats.Skip(11).Take(8)).Concat(stats.Skip(20)).ToArray())
+                         stats.Take(19).Concat(stats.Skip(20)).ToArray())
         End Using
     End Sub
 
@@ -241,6 +242,7 @@ Public Class MuTests
             ' Smoking's list joins the medical history with *=, so Clark, who has none, is listed too.
             Assert.Equal({"MuAdams", "MuClark", "MuFrank"}, PatientList(screen, 10, 5))
             Assert.Equal({"MuAdams", "MuFrank"}, PatientList(screen, 15, 6))
+            Assert.Equal({"MuAdams", "MuBaker"}, PatientList(screen, 12, 5))
         End Using
     End Sub
 
@@ -248,7 +250,7 @@ Public Class MuTests
     Public Sub AProviderWithNoVisitsGetsZeros()
         Using screen = Open("Stage 1", ProviderC)
             Dim stats = GetStats(screen)
-            Assert.All(stats.Take(11).Concat(stats.Skip(12)), Sub(s) Assert.Equal("0 0 0.00", s))
+            Assert.All(stats, Sub(s) Assert.Equal("0 0 0.00", s))
         End Using
     End Sub
 
