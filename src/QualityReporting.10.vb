@@ -72,7 +72,7 @@ Partial Public Class QualityReporting
         'The patient had a visit with a diagnosis of low back pain during the measurement period
         SQLData &= " and (exists (select * from visits v1, phys_exam_diagnosis, diagnostic_codes where v1.patient_id = patient.patient_id and v1.visit_date between '" & Me.dtpFromDate.Value.ToShortDateString & "' and '" & Me.dtpToDate.Value.ToShortDateString & "' and v1.visit_id = phys_exam_diagnosis.visit_id and phys_exam_diagnosis.diagnostic_id = diagnostic_codes.diagnostic_id and diagnostic_codes.code in (select code from codes..cqm_value_sets where cms_id = 166 and value_set_name in ('Low Back Pain')))"
         ' This also accepts a diagnosis recorded only by its SNOMED CT id.
-        SQLData &= " or exists (select * from visits v1, phys_exam_diagnosis where v1.patient_id = patient.patient_id and v1.visit_date between '" & Me.dtpFromDate.Value.ToShortDateString & "' and '" & Me.dtpToDate.Value.ToShortDateString & "' and v1.visit_id = phys_exam_diagnosis.visit_id and str(phys_exam_diagnosis.snomed_ct_id) in (select code from codes..cqm_value_sets where cms_id = 166 and value_set_name in ('Low Back Pain'))))"
+        SQLData &= " or exists (select * from visits v1, phys_exam_diagnosis where v1.patient_id = patient.patient_id and v1.visit_date between '" & Me.dtpFromDate.Value.ToShortDateString & "' and '" & Me.dtpToDate.Value.ToShortDateString & "' and v1.visit_id = phys_exam_diagnosis.visit_id and ltrim(str(phys_exam_diagnosis.snomed_ct_id, 20)) in (select code from codes..cqm_value_sets where cms_id = 166 and value_set_name in ('Low Back Pain'))))"
 
 
         ' The loop below updates and deletes through WHERE CURRENT OF, so this select must stay
@@ -91,9 +91,11 @@ Partial Public Class QualityReporting
         SQLData &= " fetch next from cms166 into @nPatientId " & _
             " while @@FETCH_STATUS = 0 " & _
             " begin " & _
+            "     select @nDiagnosticId = null, @dtVisitDate = null, @nVisitId = null " & _
             "     set rowcount 1 " & _
             "     select @nDiagnosticId = phys_exam_diagnosis.diagnostic_id, @dtVisitDate = visits.visit_date, @nVisitId = visits.visit_id from visits, phys_exam_diagnosis, diagnostic_codes where visits.patient_id = @nPatientId " & _
             "     and visits.visit_id = phys_exam_diagnosis.visit_id and phys_exam_diagnosis.diagnostic_id = diagnostic_codes.diagnostic_id " & _
+            "     and diagnostic_codes.code in (select code from codes..cqm_value_sets where cms_id = 166 and value_set_name in ('Low Back Pain')) " & _
             "     and visits.visit_date = (select min(visit_date) from visits v2 , phys_exam_diagnosis, diagnostic_codes where v2.patient_id = @nPatientId " & _
             "     and v2.visit_id = phys_exam_diagnosis.visit_id and phys_exam_diagnosis.diagnostic_id = diagnostic_codes.diagnostic_id " & _
             "     and v2.visit_date between '" & Me.dtpFromDate.Value.ToShortDateString & "' and '" & Me.dtpToDate.Value.ToShortDateString & "'" & _
@@ -149,12 +151,13 @@ Partial Public Class QualityReporting
             "deallocate cms166"
 
         ' #working_population exists only in this connection's session, so every later step must
-        ' run on gDBConnection1 without it being closed in between. A failure here is only shown
-        ' in a message box, and the steps below still run.
+        ' run on gDBConnection1 without it being closed in between. A failure here is shown
+        ' in a message box, and the measure is not built.
         Try
             dbHelper.ExecuteNonQuery(gDBConnection1, CommandType.Text, SQLData)
         Catch ex As Exception
             MessageBox.Show(ex.ToString)
+            Return False
         End Try
 
 
@@ -309,7 +312,7 @@ Partial Public Class QualityReporting
             ElseIf sNullToEmpty(reader(0)) = "Male" Then
                 currentpopulation.GenderMale = intNullToEmpty(reader(1))
             Else
-                currentpopulation.GenderUndifferentiated = intNullToEmpty(reader(1))
+                currentpopulation.GenderUndifferentiated += intNullToEmpty(reader(1))
             End If
         End While
         reader.Close()
