@@ -115,7 +115,9 @@ Partial Public Class QualityReporting
                             clsDiagnosticStudy.EndDt = dtNullToEmpty(oRs.Item("visit_date")).ToShortDateString
                             clsDiagnosticStudy.Code = sNullToEmpty(oRs.Item("imaging_study_code")).ToString
                             LookupCodeSets(166, clsDiagnosticStudy.Code, clsDiagnosticStudy.CodeSystem, clsDiagnosticStudy.CodeSystemName, clsDiagnosticStudy.Description, clsDiagnosticStudy.ValueSet)
-                            clsQM.PatientDataSection.Add(clsDiagnosticStudy)
+                            If Not DiagnosticStudyInList(clsDiagnosticStudy.StartDt, clsDiagnosticStudy.Code, clsQM) Then
+                                clsQM.PatientDataSection.Add(clsDiagnosticStudy)
+                            End If
                         End If
                     End If
 
@@ -158,6 +160,28 @@ Partial Public Class QualityReporting
                     End If
                 End If
             Next
+        Next
+
+        Return False
+
+    End Function
+
+    ''' <summary>
+    ''' Returns True when the measure already holds a diagnostic study with the same StartDt
+    ''' text and Code.
+    ''' </summary>
+    Private Function DiagnosticStudyInList(ByVal StartDt As String, ByVal Code As String, ByVal QM As CatIQualityMeasureStats) As Boolean
+
+        Dim i As Integer
+        Dim clsDiagnosticStudy As DiagnosticStudyStruct
+
+        For i = 0 To QM.PatientDataSection.Count - 1
+            If TypeOf QM.PatientDataSection.Item(i) Is DiagnosticStudyStruct Then
+                clsDiagnosticStudy = QM.PatientDataSection.Item(i)
+                If clsDiagnosticStudy.StartDt = StartDt And clsDiagnosticStudy.Code = Code Then
+                    Return True
+                End If
+            End If
         Next
 
         Return False
@@ -399,7 +423,9 @@ Partial Public Class QualityReporting
         Catch ex As Exception
             MessageBox.Show(ex.ToString)
         Finally
-            oRs.Close()
+            If oRs IsNot Nothing Then
+                oRs.Close()
+            End If
         End Try
 
         ' XMLText is passed in as the CMS number and the NQF number is left blank. The server
