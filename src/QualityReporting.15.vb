@@ -93,14 +93,15 @@ Partial Public Class QualityReporting
                 PerformanceRate = oDR.GetDecimal(5)
             End If
         Catch ex As Exception
-            ' On any error the message is shown and execution continues, and the ByRef counters
-            ' keep the values the caller passed in.
+            ' On any error the message is shown and the function returns False without
+            ' recording a metric.
             MessageBox.Show(ex.ToString)
+            Return (False)
         Finally
             If oDR IsNot Nothing Then oDR.Close()
         End Try
 
-        ' InsertMetric runs even after a failed query and records those incoming values. Every
+        ' InsertMetric runs only when the query did not fail. Every
         ' path that reaches here returns True.
         Me.InsertMetric(HeaderText, XMLText, "", Eligible, PerformanceMet, Excluded, PerformancecNotMet, ReportingRate, PerformanceRate)
 
@@ -186,6 +187,7 @@ Partial Public Class QualityReporting
             End If
         Catch ex As Exception
             MessageBox.Show(ex.ToString)
+            Return (False)
         Finally
             If oDR IsNot Nothing Then oDR.Close()
         End Try
@@ -198,7 +200,7 @@ Partial Public Class QualityReporting
 
     ''' <summary>
     ''' BMI screening for patients 65 and over with at least one attributed visit. The most recent
-    ''' BMI from six months before the From date through the To date decides the result: excluded if
+    ''' attributed BMI from six months before the From date through the To date decides the result: excluded if
     ''' an exclusion is recorded, met if the BMI is normal or follow-up is 'Y'.
     ''' </summary>
     Private Function NQF_0421_1(ByVal HeaderText As String, ByVal XMLText As String, ByRef Eligible As Integer, ByRef PerformanceMet As Integer, ByRef Excluded As Integer, ByRef PerformancecNotMet As Integer, ByRef ReportingRate As Decimal, ByRef PerformanceRate As Decimal) As Boolean
@@ -250,22 +252,25 @@ Partial Public Class QualityReporting
         ' falls into the under-22 branch and counts as not met.
         sCommand = sCommand & "   select @nBMI = convert(decimal(5,2),vital_bmi_score), @WeightFollowUp = weight_follow_up, @sWeightExclusion = weight_exclusion from visits a, phys_exam_quality_measures b, cases e "
         sCommand = sCommand & "   where a.patient_id = @nPatientId and a.visit_id = b.visit_id "
-        ' The latest date is taken across all of this patient's BMI visits in the window, with no
-        ' provider test. The outer query then applies the provider test, so if that latest visit
-        ' is not attributed to this provider no row matches and the reset values stay. If several
+        ' The latest date is taken across this patient's BMI visits in the window that are
+        ' attributed to this provider, and the outer query applies the same provider test. If several
         ' rows match that date, the values come from whichever row is assigned last.
-        sCommand = sCommand & "   and visit_date = (select max(visit_date) from visits a, phys_exam_quality_measures b where a.patient_id = @nPatientId and a.visit_id = b.visit_id "
+        sCommand = sCommand & "   and visit_date = (select max(visit_date) from visits a, phys_exam_quality_measures b, cases e where a.patient_id = @nPatientId and a.visit_id = b.visit_id "
         sCommand = sCommand & "   and visit_date between '" & dtDate.ToShortDateString & "' and '" & dtpToDate.Value.ToShortDateString & "'"
-        sCommand = sCommand & "   and vital_bmi_score is not null)  "
+        sCommand = sCommand & "   and vital_bmi_score is not null "
+        sCommand = sCommand & "   and a.patient_id = e.patient_id and a.case_id = e.case_id "
+        sCommand = sCommand & "   and ((exists (select * from phys_exam_daily_treatments t where visit_id = a.visit_id and t.treating_provider_id = " & CLng(cmbProvider.SelectedValue).ToString & "))"
+        sCommand = sCommand & "   or (exists (select * from phys_exam_daily_treatments t where visit_id = a.visit_id and t.treating_provider_id is null) and e.provider_id = " & CLng(cmbProvider.SelectedValue).ToString & ") "
+        sCommand = sCommand & "   or (not exists (select * from phys_exam_daily_treatments t where visit_id = a.visit_id) and e.provider_id = " & CLng(cmbProvider.SelectedValue).ToString & "))) "
         sCommand = sCommand & "   and a.patient_id = e.patient_id and a.case_id = e.case_id "
         sCommand = sCommand & "   and ((exists (select * from phys_exam_daily_treatments t where visit_id = a.visit_id and t.treating_provider_id = " & CLng(cmbProvider.SelectedValue).ToString & "))"
         sCommand = sCommand & "   or (exists (select * from phys_exam_daily_treatments t where visit_id = a.visit_id and t.treating_provider_id is null) and e.provider_id = " & CLng(cmbProvider.SelectedValue).ToString & ") "
         sCommand = sCommand & "   or (not exists (select * from phys_exam_daily_treatments t where visit_id = a.visit_id) and e.provider_id = " & CLng(cmbProvider.SelectedValue).ToString & ")) "
         ' Exclusion is tested before BMI, so an excluded patient is never counted as met. Eligible
-        ' is not reduced by exclusions, so an excluded patient is also part of PerformanceNotMet,
+        ' is reduced by each exclusion, so an excluded patient is not part of PerformanceNotMet,
         ' which is Eligible minus PerformanceMet.
         sCommand = sCommand & "   if @sWeightExclusion is not null and @sWeightExclusion != ''"
-        sCommand = sCommand & "       select @nExcluded = @nExcluded + 1"
+        sCommand = sCommand & "       select @nExcluded = @nExcluded + 1, @nEligible = @nEligible - 1"
         ' For this group the normal range is 22 up to but not including 30, so BMI 30.00 needs
         ' follow-up 'Y'. A null follow-up never equals 'Y', so an out-of-range BMI without 'Y'
         ' counts as not met.
@@ -298,6 +303,7 @@ Partial Public Class QualityReporting
             End If
         Catch ex As Exception
             MessageBox.Show(ex.ToString)
+            Return (False)
         Finally
             If oDR IsNot Nothing Then oDR.Close()
         End Try
@@ -352,17 +358,21 @@ Partial Public Class QualityReporting
         sCommand = sCommand & "   select @nBMI = convert(decimal(5,2),vital_bmi_score), @WeightFollowUp = weight_follow_up, @sWeightExclusion = weight_exclusion "
         sCommand = sCommand & "   from visits a, phys_exam_quality_measures b, cases e "
         sCommand = sCommand & "   where a.patient_id = @nPatientId and a.visit_id = b.visit_id "
-        sCommand = sCommand & "   and visit_date = (select max(visit_date) from visits a, phys_exam_quality_measures b where a.patient_id = @nPatientId and a.visit_id = b.visit_id "
+        sCommand = sCommand & "   and visit_date = (select max(visit_date) from visits a, phys_exam_quality_measures b, cases e where a.patient_id = @nPatientId and a.visit_id = b.visit_id "
         sCommand = sCommand & "   and visit_date between '" & dtDate.ToShortDateString & "' and '" & dtpToDate.Value.ToShortDateString & "'"
-        sCommand = sCommand & "   and vital_bmi_score is not null)  "
+        sCommand = sCommand & "   and vital_bmi_score is not null "
+        sCommand = sCommand & "   and a.patient_id = e.patient_id and a.case_id = e.case_id "
+        sCommand = sCommand & "   and ((exists (select * from phys_exam_daily_treatments t where visit_id = a.visit_id and t.treating_provider_id = " & CLng(cmbProvider.SelectedValue).ToString & "))"
+        sCommand = sCommand & "   or (exists (select * from phys_exam_daily_treatments t where visit_id = a.visit_id and t.treating_provider_id is null) and e.provider_id = " & CLng(cmbProvider.SelectedValue).ToString & ") "
+        sCommand = sCommand & "   or (not exists (select * from phys_exam_daily_treatments t where visit_id = a.visit_id) and e.provider_id = " & CLng(cmbProvider.SelectedValue).ToString & "))) "
         sCommand = sCommand & "   and a.patient_id = e.patient_id and a.case_id = e.case_id "
         sCommand = sCommand & "   and ((exists (select * from phys_exam_daily_treatments t where visit_id = a.visit_id and t.treating_provider_id = " & CLng(cmbProvider.SelectedValue).ToString & "))"
         sCommand = sCommand & "   or (exists (select * from phys_exam_daily_treatments t where visit_id = a.visit_id and t.treating_provider_id is null) and e.provider_id = " & CLng(cmbProvider.SelectedValue).ToString & ") "
         sCommand = sCommand & "   or (not exists (select * from phys_exam_daily_treatments t where visit_id = a.visit_id) and e.provider_id = " & CLng(cmbProvider.SelectedValue).ToString & ")) "
-        ' Exclusion is checked first here as well, and excluded patients are also counted in
-        ' PerformanceNotMet.
+        ' Exclusion is checked first here as well, and excluded patients are also removed from
+        ' Eligible, so they are not counted in PerformanceNotMet.
         sCommand = sCommand & "       if @sWeightExclusion is not null and @sWeightExclusion != ''"
-        sCommand = sCommand & "           select @nExcluded = @nExcluded + 1"
+        sCommand = sCommand & "           select @nExcluded = @nExcluded + 1, @nEligible = @nEligible - 1"
         ' For this group the normal range is 18.5 up to but not including 25. For example, 24.99
         ' is met without follow-up, while 25.00 needs follow-up 'Y'.
         sCommand = sCommand & "       else if @nBMI >= 18.5 and @nBMI < 25 "
@@ -394,6 +404,7 @@ Partial Public Class QualityReporting
             End If
         Catch ex As Exception
             MessageBox.Show(ex.ToString)
+            Return (False)
         Finally
             If oDR IsNot Nothing Then oDR.Close()
         End Try
