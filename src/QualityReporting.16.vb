@@ -137,7 +137,7 @@ Partial Public Class QualityReporting
             ' still inserted.
             MessageBox.Show(ex.ToString)
         Finally
-            SQLReader.Close()
+            If SQLReader IsNot Nothing Then SQLReader.Close()
         End Try
         ' Only the age bands 2–17, 2–11 and 12–17 get a header text.
         If FromAge = 2 And ToAge = 17 Then
