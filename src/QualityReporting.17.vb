@@ -130,7 +130,7 @@ Partial Public Class QualityReporting
 		strSQL &= "       select @ChildIpv = @ChildIpv + 1 "
 		strSQL &= "   if @tmpChildMmr >= 1 "
         strSQL &= "       select @ChildMmr = @ChildMmr + 1 "
-        strSQL &= "   if @tmpChildMumps >= 1 and @tmpChildMeasles >= 1 and @tmpChildRubella >= 1"
+        strSQL &= "   else if @tmpChildMumps >= 1 and @tmpChildMeasles >= 1 and @tmpChildRubella >= 1"
         strSQL &= "       select @ChildMmr = @ChildMmr + 1 "
 		strSQL &= "   if @tmpChildHib >= 2 "
 		strSQL &= "       select @ChildHib = @ChildHib + 1 "
@@ -197,9 +197,9 @@ Partial Public Class QualityReporting
 			End If
 
 		Catch exec As Exception
-			' After a failure the metrics below are still inserted, using the values the locals
-			' and ByRef arguments already hold, and the function still returns True.
+			' After a failure no metrics below are inserted and the function returns False.
 			MessageBox.Show(exec.ToString)
+			Return False
 		Finally
 			If drData IsNot Nothing Then drData.Close()
 		End Try
@@ -321,11 +321,12 @@ Partial Public Class QualityReporting
             End If
         Catch exec As Exception
             MessageBox.Show(exec.ToString)
+            Return False
         Finally
             If drData IsNot Nothing Then drData.Close()
         End Try
 
-        ' The metric is stored even if the query failed, using the ByRef values as they stand.
+        ' The metric is stored only when the query succeeded, using the ByRef values as they stand.
         InsertMetric(HeaderText, XMLText, "", Eligible, PerformanceMet, Excluded, PerformancecNotMet, ReportingRate, PerformanceRate)
 
         Return True
