@@ -86,8 +86,8 @@ Partial Public Class QualityReporting
         sSQL = sSQL & " end "
         sSQL = sSQL & " select @nEligible, @nPerformanceMet, @nExcluded, @nPerformanceNotMet, @nReportingRate, @nPerformanceRate"
         Try
-            ' On any error the message is shown and InsertMetric still runs with the ByRef
-            ' arguments as they stood. The method returns True either way.
+            ' On any error the message is shown, no metric row is recorded and the method
+            ' returns False.
             dReader = ExecuteReader(gDBConnection1, CommandType.Text, sSQL)
             If dReader.Read Then
                 With dReader
@@ -101,6 +101,7 @@ Partial Public Class QualityReporting
             End If
         Catch ex As Exception
             MessageBox.Show(ex.ToString)
+            Return False
         Finally
             ' dReader stays Nothing when ExecuteReader throws, which is why it is checked before
             ' closing.
