@@ -62,7 +62,7 @@ Partial Public Class QualityReporting
         ' A visit qualifies through either a billed CPT code or a recorded SNOMED visit type in
         ' one of the listed value sets; one match is enough.
         subSelect += " (exists (select * from phys_exam_charges, cpt_codes where phys_exam_charges.visit_id = visits.visit_id and phys_exam_charges.cpt_code_id = cpt_codes.cpt_code_id and cpt_code in (select code from codes..cqm_value_sets where cms_id = 127 and value_set_name in ('Office Visit','Face-to-Face Interaction','Annual Wellness Visit','Home Healthcare Services','Preventive Care Services - Established Office Visit, 18 and Up','Preventive Care Services-Initial Office Visit, 18 and Up'))))"
-        subSelect += " or (exists (select * from phys_exam_quality_measures where phys_exam_quality_measures.visit_id = visits.visit_id and str(snomed_visit_type_id) in (select code from codes..cqm_value_sets where cms_id = 127 and value_set_name in ('Office Visit','Face-to-Face Interaction','Annual Wellness Visit','Home Healthcare Services','Preventive Care Services - Established Office Visit, 18 and Up','Preventive Care Services-Initial Office Visit, 18 and Up'))))"
+        subSelect += " or (exists (select * from phys_exam_quality_measures where phys_exam_quality_measures.visit_id = visits.visit_id and ltrim(rtrim(str(snomed_visit_type_id))) in (select code from codes..cqm_value_sets where cms_id = 127 and value_set_name in ('Office Visit','Face-to-Face Interaction','Annual Wellness Visit','Home Healthcare Services','Preventive Care Services - Established Office Visit, 18 and Up','Preventive Care Services-Initial Office Visit, 18 and Up'))))"
 
         subSelect += " ) "
 
@@ -103,7 +103,7 @@ Partial Public Class QualityReporting
 
         subSelect += " and ( "
         subSelect += " (exists (select * from phys_exam_charges, cpt_codes where phys_exam_charges.visit_id = visits.visit_id and phys_exam_charges.cpt_code_id = cpt_codes.cpt_code_id and cpt_code in (select code from codes..cqm_value_sets where cms_id = 127 and value_set_name in ('Office Visit','Face-to-Face Interaction','Annual Wellness Visit','Home Healthcare Services','Preventive Care Services - Established Office Visit, 18 and Up','Preventive Care Services-Initial Office Visit, 18 and Up'))))"
-        subSelect += " or (exists (select * from phys_exam_quality_measures where phys_exam_quality_measures.visit_id = visits.visit_id and str(snomed_visit_type_id) in (select code from codes..cqm_value_sets where cms_id = 127 and value_set_name in ('Office Visit','Face-to-Face Interaction','Annual Wellness Visit','Home Healthcare Services','Preventive Care Services - Established Office Visit, 18 and Up','Preventive Care Services-Initial Office Visit, 18 and Up'))))"
+        subSelect += " or (exists (select * from phys_exam_quality_measures where phys_exam_quality_measures.visit_id = visits.visit_id and ltrim(rtrim(str(snomed_visit_type_id))) in (select code from codes..cqm_value_sets where cms_id = 127 and value_set_name in ('Office Visit','Face-to-Face Interaction','Annual Wellness Visit','Home Healthcare Services','Preventive Care Services - Established Office Visit, 18 and Up','Preventive Care Services-Initial Office Visit, 18 and Up'))))"
 
         subSelect += " ) "
 
@@ -179,7 +179,7 @@ Partial Public Class QualityReporting
         ' This measure accepts three more visit value sets than CMS127: nursing facility,
         ' long-term residential care and individual counseling.
         subSelect += " (exists (select * from phys_exam_charges, cpt_codes where phys_exam_charges.visit_id = visits.visit_id and phys_exam_charges.cpt_code_id = cpt_codes.cpt_code_id and cpt_code in (select code from codes..cqm_value_sets where cms_id = 139 and value_set_name in ('Office Visit','Face-to-Face Interaction','Annual Wellness Visit','Home Healthcare Services','Preventive Care Services - Established Office Visit, 18 and Up','Preventive Care Services-Initial Office Visit, 18 and Up','Nursing Facility Visit','Care Services in Long-Term Residential Facility','Preventive Care Services-Individual Counseling'))))"
-        subSelect += " or (exists (select * from phys_exam_quality_measures where phys_exam_quality_measures.visit_id = visits.visit_id and str(snomed_visit_type_id) in (select code from codes..cqm_value_sets where cms_id = 139 and value_set_name in ('Office Visit','Face-to-Face Interaction','Annual Wellness Visit','Home Healthcare Services','Preventive Care Services - Established Office Visit, 18 and Up','Preventive Care Services-Initial Office Visit, 18 and Up','Nursing Facility Visit','Care Services in Long-Term Residential Facility','Preventive Care Services-Individual Counseling'))))"
+        subSelect += " or (exists (select * from phys_exam_quality_measures where phys_exam_quality_measures.visit_id = visits.visit_id and ltrim(rtrim(str(snomed_visit_type_id))) in (select code from codes..cqm_value_sets where cms_id = 139 and value_set_name in ('Office Visit','Face-to-Face Interaction','Annual Wellness Visit','Home Healthcare Services','Preventive Care Services - Established Office Visit, 18 and Up','Preventive Care Services-Initial Office Visit, 18 and Up','Nursing Facility Visit','Care Services in Long-Term Residential Facility','Preventive Care Services-Individual Counseling'))))"
 
         subSelect += " ) "
 
@@ -209,7 +209,7 @@ Partial Public Class QualityReporting
 
         subSelect += " and ( "
         subSelect += " (exists (select * from phys_exam_charges, cpt_codes where phys_exam_charges.visit_id = visits.visit_id and phys_exam_charges.cpt_code_id = cpt_codes.cpt_code_id and cpt_code in (select code from codes..cqm_value_sets where cms_id = 139 and value_set_name in ('Office Visit','Face-to-Face Interaction','Annual Wellness Visit','Home Healthcare Services','Preventive Care Services - Established Office Visit, 18 and Up','Preventive Care Services-Initial Office Visit, 18 and Up','Nursing Facility Visit','Care Services in Long-Term Residential Facility','Preventive Care Services-Individual Counseling'))))"
-        subSelect += " or (exists (select * from phys_exam_quality_measures where phys_exam_quality_measures.visit_id = visits.visit_id and str(snomed_visit_type_id) in (select code from codes..cqm_value_sets where cms_id = 139 and value_set_name in ('Office Visit','Face-to-Face Interaction','Annual Wellness Visit','Home Healthcare Services','Preventive Care Services - Established Office Visit, 18 and Up','Preventive Care Services-Initial Office Visit, 18 and Up','Nursing Facility Visit','Care Services in Long-Term Residential Facility','Preventive Care Services-Individual Counseling'))))"
+        subSelect += " or (exists (select * from phys_exam_quality_measures where phys_exam_quality_measures.visit_id = visits.visit_id and ltrim(rtrim(str(snomed_visit_type_id))) in (select code from codes..cqm_value_sets where cms_id = 139 and value_set_name in ('Office Visit','Face-to-Face Interaction','Annual Wellness Visit','Home Healthcare Services','Preventive Care Services - Established Office Visit, 18 and Up','Preventive Care Services-Initial Office Visit, 18 and Up','Nursing Facility Visit','Care Services in Long-Term Residential Facility','Preventive Care Services-Individual Counseling'))))"
 
         subSelect += " ) "
 
@@ -226,7 +226,7 @@ Partial Public Class QualityReporting
         ' Code 160685001 is kept out of the Medical Reason branch above and handled only here,
         ' where it also needs a bed-bound start on or before the period end and passes the
         ' end-date test on bed_bound_end_dt.
-        subSelect += " or (exists (select * from phys_exam_quality_measures where phys_exam_quality_measures.visit_id = visits.visit_id and fall_exception_code = 160685001 and bed_bound_start_dt <= '" & dtpToDate.Value.ToShortDateString & "' and (bed_bound_end_dt is null or bed_bound_end_dt < '" & dtpFromDate.Value.ToShortDateString & "'))))"
+        subSelect += " or (exists (select * from phys_exam_quality_measures where phys_exam_quality_measures.visit_id = visits.visit_id and fall_exception_code = 160685001 and bed_bound_start_dt <= '" & dtpToDate.Value.ToShortDateString & "' and (bed_bound_end_dt is null or bed_bound_end_dt >= '" & dtpFromDate.Value.ToShortDateString & "'))))"
 
         ExecuteAndStratify(ObservationPopulationInclusion.Denominator_Exceptions, strSQL, subSelect, qdaMeasure, "Denominator Exceptions", 1, _
                         dtpFromDate.Value.ToShortDateString, dtpToDate.Value.ToShortDateString, False, denexc)
@@ -254,7 +254,7 @@ Partial Public Class QualityReporting
 
         subSelect += " and ( "
         subSelect += " (exists (select * from phys_exam_charges, cpt_codes where phys_exam_charges.visit_id = visits.visit_id and phys_exam_charges.cpt_code_id = cpt_codes.cpt_code_id and cpt_code in (select code from codes..cqm_value_sets where cms_id = 139 and value_set_name in ('Office Visit','Face-to-Face Interaction','Annual Wellness Visit','Home Healthcare Services','Preventive Care Services - Established Office Visit, 18 and Up','Preventive Care Services-Initial Office Visit, 18 and Up','Nursing Facility Visit','Care Services in Long-Term Residential Facility','Preventive Care Services-Individual Counseling'))))"
-        subSelect += " or (exists (select * from phys_exam_quality_measures where phys_exam_quality_measures.visit_id = visits.visit_id and str(snomed_visit_type_id) in (select code from codes..cqm_value_sets where cms_id = 139 and value_set_name in ('Office Visit','Face-to-Face Interaction','Annual Wellness Visit','Home Healthcare Services','Preventive Care Services - Established Office Visit, 18 and Up','Preventive Care Services-Initial Office Visit, 18 and Up','Nursing Facility Visit','Care Services in Long-Term Residential Facility','Preventive Care Services-Individual Counseling'))))"
+        subSelect += " or (exists (select * from phys_exam_quality_measures where phys_exam_quality_measures.visit_id = visits.visit_id and ltrim(rtrim(str(snomed_visit_type_id))) in (select code from codes..cqm_value_sets where cms_id = 139 and value_set_name in ('Office Visit','Face-to-Face Interaction','Annual Wellness Visit','Home Healthcare Services','Preventive Care Services - Established Office Visit, 18 and Up','Preventive Care Services-Initial Office Visit, 18 and Up','Nursing Facility Visit','Care Services in Long-Term Residential Facility','Preventive Care Services-Individual Counseling'))))"
 
         subSelect += " ) "
 

@@ -209,6 +209,19 @@ Public Class QrdaTests
     End Sub
 
     <Fact>
+    Public Sub AVisitTypedOnlyByItsSnomedCodeJoinsThePopulation()
+        MakeRows()
+        Sql("insert into codes..cqm_value_sets (cms_id, code, code_system, value_set_name) values (127, '185349003', 'SNOMEDCT', 'Office Visit')")
+        Dim caseId As Integer
+        Dim visitId As Integer = Visit(Patient("Eve", "Female", New Date(1944, 2, 2), "White", NotHispanic, "1", caseId), caseId, New Date(2015, 3, 10), "99999")
+        Sql("update phys_exam_quality_measures set snomed_visit_type_id = 185349003 where visit_id = @p0", visitId)
+        Using screen As QualityReporting = OpenScreen(New Date(2015, 1, 1), New Date(2015, 12, 31), False)
+            Assert.Empty(MessagesOf(Sub() Find(Of Button)(screen, "pbGetMetrics").PerformClick()))
+            Assert.Equal("1 0 0 0", MetricRow(screen, "127"))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub EmptyRangeGivesZeroCountsAndExportWritesNoFile()
         MakeRows()
         Dim folder As String = ReportFolder()
