@@ -55,7 +55,7 @@ Partial Public Class QualityReporting
            Criteria += " and ( "
            Criteria += " (exists (select * from phys_exam_charges, cpt_codes where phys_exam_charges.visit_id = visits.visit_id and phys_exam_charges.cpt_code_id = cpt_codes.cpt_code_id "
            Criteria += "and cpt_code in (select code from codes..cqm_value_sets where cms_id = 50 and value_set_name in ('Office Visit','Face-to-Face Interaction','Preventive Care- Initial Office Visit, 0 to 17','Preventive Care - Established Office Visit, 0 to 17','Preventive Care Services - Established Office Visit, 18 and Up','Preventive Care Services-Initial Office Visit, 18 and Up'))))"
-           Criteria += " or (exists (select * from phys_exam_quality_measures where phys_exam_quality_measures.visit_id = visits.visit_id and str(snomed_visit_type_id) in (select code from codes..cqm_value_sets where cms_id = 50 and value_set_name in ('Office Visit','Face-to-Face Interaction','Preventive Care- Initial Office Visit, 0 to 17','Preventive Care - Established Office Visit, 0 to 17','Preventive Care Services - Established Office Visit, 18 and Up','Preventive Care Services-Initial Office Visit, 18 and Up'))))"
+           Criteria += " or (exists (select * from phys_exam_quality_measures where phys_exam_quality_measures.visit_id = visits.visit_id and ltrim(rtrim(str(snomed_visit_type_id))) in (select code from codes..cqm_value_sets where cms_id = 50 and value_set_name in ('Office Visit','Face-to-Face Interaction','Preventive Care- Initial Office Visit, 0 to 17','Preventive Care - Established Office Visit, 0 to 17','Preventive Care Services - Established Office Visit, 18 and Up','Preventive Care Services-Initial Office Visit, 18 and Up'))))"
            Criteria += " ) "
            ' A visit belongs to the chosen provider when any treatment row names that provider.
            ' Failing that, it belongs when treatment rows exist with no provider and the case's
@@ -88,7 +88,7 @@ Partial Public Class QualityReporting
            Criteria += " and ( "
            Criteria += " (exists (select * from phys_exam_charges, cpt_codes where phys_exam_charges.visit_id = visits.visit_id and phys_exam_charges.cpt_code_id = cpt_codes.cpt_code_id "
            Criteria += "and cpt_code in (select code from codes..cqm_value_sets where cms_id = 50 and value_set_name in ('Office Visit','Face-to-Face Interaction','Preventive Care- Initial Office Visit, 0 to 17','Preventive Care - Established Office Visit, 0 to 17','Preventive Care Services - Established Office Visit, 18 and Up','Preventive Care Services-Initial Office Visit, 18 and Up'))))"
-           Criteria += " or (exists (select * from phys_exam_quality_measures where phys_exam_quality_measures.visit_id = visits.visit_id and str(snomed_visit_type_id) in (select code from codes..cqm_value_sets where cms_id = 50 and value_set_name in ('Office Visit','Face-to-Face Interaction','Preventive Care- Initial Office Visit, 0 to 17','Preventive Care - Established Office Visit, 0 to 17','Preventive Care Services - Established Office Visit, 18 and Up','Preventive Care Services-Initial Office Visit, 18 and Up'))))"
+           Criteria += " or (exists (select * from phys_exam_quality_measures where phys_exam_quality_measures.visit_id = visits.visit_id and ltrim(rtrim(str(snomed_visit_type_id))) in (select code from codes..cqm_value_sets where cms_id = 50 and value_set_name in ('Office Visit','Face-to-Face Interaction','Preventive Care- Initial Office Visit, 0 to 17','Preventive Care - Established Office Visit, 0 to 17','Preventive Care Services - Established Office Visit, 18 and Up','Preventive Care Services-Initial Office Visit, 18 and Up'))))"
            Criteria += " ) "
            Criteria += " and ((exists (select * from phys_exam_daily_treatments t where visit_id = visits.visit_id and t.treating_provider_id = " & cmbProvider.SelectedValue.ToString() & "))" & _
            " or (exists (select * from phys_exam_daily_treatments t where visit_id = visits.visit_id and t.treating_provider_id is null) and cases.provider_id = " & cmbProvider.SelectedValue.ToString & ") " & _
@@ -157,7 +157,7 @@ Partial Public Class QualityReporting
            Criteria += " (exists (select * from phys_exam_charges, cpt_codes where phys_exam_charges.visit_id = visits.visit_id and phys_exam_charges.cpt_code_id = cpt_codes.cpt_code_id "
            Criteria += "and cpt_code in (select code from codes..cqm_value_sets where cms_id = 68 and value_set_name in ('Medications Encounter Code Set'))))"
 
-           Criteria += " or (exists (select * from phys_exam_quality_measures where phys_exam_quality_measures.visit_id = visits.visit_id and str(snomed_visit_type_id) in (select code from codes..cqm_value_sets where cms_id = 68 and value_set_name in ('Medications Encounter Code Set'))))"
+           Criteria += " or (exists (select * from phys_exam_quality_measures where phys_exam_quality_measures.visit_id = visits.visit_id and ltrim(rtrim(str(snomed_visit_type_id))) in (select code from codes..cqm_value_sets where cms_id = 68 and value_set_name in ('Medications Encounter Code Set'))))"
            Criteria += " ) "
 
            Criteria += " and ((exists (select * from phys_exam_daily_treatments t where visit_id = visits.visit_id and t.treating_provider_id = " & cmbProvider.SelectedValue.ToString() & "))" & _
@@ -181,7 +181,7 @@ Partial Public Class QualityReporting
            Criteria += " (exists (select * from phys_exam_charges, cpt_codes where phys_exam_charges.visit_id = visits.visit_id and phys_exam_charges.cpt_code_id = cpt_codes.cpt_code_id "
            Criteria += "and cpt_code in (select code from codes..cqm_value_sets where cms_id = 68 and value_set_name in ('Medications Encounter Code Set'))))"
 
-           Criteria += " or (exists (select * from phys_exam_quality_measures where phys_exam_quality_measures.visit_id = visits.visit_id and str(snomed_visit_type_id) in (select code from codes..cqm_value_sets where cms_id = 68 and value_set_name in ('Medications Encounter Code Set'))))"
+           Criteria += " or (exists (select * from phys_exam_quality_measures where phys_exam_quality_measures.visit_id = visits.visit_id and ltrim(rtrim(str(snomed_visit_type_id))) in (select code from codes..cqm_value_sets where cms_id = 68 and value_set_name in ('Medications Encounter Code Set'))))"
            Criteria += " ) "
 
            Criteria += " and ((exists (select * from phys_exam_daily_treatments t where visit_id = visits.visit_id and t.treating_provider_id = " & cmbProvider.SelectedValue.ToString() & "))" & _
@@ -189,16 +189,17 @@ Partial Public Class QualityReporting
            " or (not exists (select * from phys_exam_daily_treatments t where visit_id = visits.visit_id) and cases.provider_id = " & cmbProvider.SelectedValue.ToString() & ")) "
 
            ' Only visits carrying an exception code from the 'Medical or Other reason not done'
-           ' set are counted here.
+           ' set, and not already meeting the numerator, are counted here.
            Criteria += " and exists (select * from phys_exam_quality_measures where phys_exam_quality_measures.visit_id = visits.visit_id and med_exception_code in (select code from codes..cqm_value_sets where cms_id = 68 and value_set_name in ('Medical or Other reason not done'))) "
+           Criteria += " and not exists (select * from phys_exam_quality_measures where phys_exam_quality_measures.visit_id = visits.visit_id and documented_medications = '428191000124101') "
 
-           ' This run must come before the rate is worked out, because Exclusions is filled by
+           ' This run must come before the rate is worked out, because Exceptions is filled by
            ' it.
-           Call ExecuteAndStratify(qrdabuilder.QDACreator.ObservationPopulationInclusion.NumeratorExclusion, PopulationQuery, Criteria, qmeasure, "Initial Population", 1, dtpFromDate.Value.ToShortDateString, dtpToDate.Value.ToShortDateString, True, Exclusions)
+           Call ExecuteAndStratify(qrdabuilder.QDACreator.ObservationPopulationInclusion.DenominatorException, PopulationQuery, Criteria, qmeasure, "Denominator Exception", 1, dtpFromDate.Value.ToShortDateString, dtpToDate.Value.ToShortDateString, True, Exceptions)
 
            Dim Denominator As Integer
            ' This copy follows the initial population run, so the denominator equals the initial
-           ' population. Exclusions are subtracted only when the rate is worked out.
+           ' population. Exceptions are subtracted only when the rate is worked out.
            Call CopyInitialPopToDenominator(qmeasure, Denominator)
 
 
@@ -214,7 +215,7 @@ Partial Public Class QualityReporting
            Criteria += " (exists (select * from phys_exam_charges, cpt_codes where phys_exam_charges.visit_id = visits.visit_id and phys_exam_charges.cpt_code_id = cpt_codes.cpt_code_id "
            Criteria += "and cpt_code in (select code from codes..cqm_value_sets where cms_id = 68 and value_set_name in ('Medications Encounter Code Set'))))"
 
-           Criteria += " or (exists (select * from phys_exam_quality_measures where phys_exam_quality_measures.visit_id = visits.visit_id and str(snomed_visit_type_id) in (select code from codes..cqm_value_sets where cms_id = 68 and value_set_name in ('Medications Encounter Code Set'))))"
+           Criteria += " or (exists (select * from phys_exam_quality_measures where phys_exam_quality_measures.visit_id = visits.visit_id and ltrim(rtrim(str(snomed_visit_type_id))) in (select code from codes..cqm_value_sets where cms_id = 68 and value_set_name in ('Medications Encounter Code Set'))))"
            Criteria += " ) "
 
            Criteria += " and ((exists (select * from phys_exam_daily_treatments t where visit_id = visits.visit_id and t.treating_provider_id = " & cmbProvider.SelectedValue.ToString() & "))" & _
@@ -227,8 +228,8 @@ Partial Public Class QualityReporting
 
            Call ExecuteAndStratify(qrdabuilder.QDACreator.ObservationPopulationInclusion.Numerator, PopulationQuery, Criteria, qmeasure, "Numerator Population", 1, dtpFromDate.Value.ToShortDateString, dtpToDate.Value.ToShortDateString, True, numerator)
 
-           ' Exclusions holds the count from the exclusion step and Exceptions stays 0. For
-           ' example, a denominator of 50 with 5 exclusions and a numerator of 36 gives 36 / 45 =
+           ' Exceptions holds the count from the exception step and Exclusions stays 0. For
+           ' example, a denominator of 50 with 5 exceptions and a numerator of 36 gives 36 / 45 =
            ' 0.8.
            If Denominator - Exclusions - Exceptions > 0 Then
                PerformanceRate = Math.Round(numerator / (Denominator - Exclusions - Exceptions), 2)
@@ -238,7 +239,7 @@ Partial Public Class QualityReporting
            qmeasure.PerformanceRate.Add(PerformanceRate)
            QualityMeasures.Add(qmeasure)
 
-           Call InsertMetric(Measure, MeasureNumber, ConversionFactor, Denominator, numerator, Exclusions, PerformanceRateVariable, DaysDec, PerformanceRate)
+           Call InsertMetric(Measure, MeasureNumber, ConversionFactor, Denominator, numerator, Exceptions, PerformanceRateVariable, DaysDec, PerformanceRate)
 
            Return True
        End Function
