@@ -122,7 +122,6 @@ Public Class Reminders
                 lvListView2 = New System.Windows.Forms.ListView
                 lvListView1 = New System.Windows.Forms.ListView
                 arrAllergies = New ArrayList
-                strIncludeDates = Nothing
 
                 'Initialize arraylist for the patients that were dismissed
                 strSQL = "SELECT status_id, decision_id, patient_id, dismissed from clinical_decisions_status where patient_id = " & gnCurrentPatientId.ToString
@@ -188,6 +187,9 @@ Public Class Reminders
 
                 strSQL = "SELECT  sex, age_condition,age_begin,age_end,race,ethnicity_id,language_id, description," & _
                     "from_date,to_date,include_dates FROM clinical_decisions WHERE decision_id=" & strDecision
+                strFromDate = Nothing
+                strToDate = Nothing
+                strIncludeDates = Nothing
                 myReader = ExecuteReader(gDBConnection1, CommandType.Text, strSQL)
 
 
@@ -401,6 +403,7 @@ Public Class Reminders
                         End If
 
                     ElseIf lvListView1.Items(0).SubItems(3).Text = "AND" Then
+                        strSQL = "SELECT DISTINCT p.patient_id, p.last_name, p.first_name, p.contact_pref"
 
                         For Each myListViewItem In lvListView1.Items
                             If strSQL2 = " Where " Then
@@ -665,7 +668,7 @@ Public Class Reminders
             strSQL = "SELECT patient_id, last_name, first_name, contact_pref "
             strSQL &= " from patient "
             strSQL &= " where (status is null or status = 'Active') "
-            strSQL &= " and (dbo.GetAge(Date_Of_Birth, '" & gMeaningfulUseFromDt.ToShortDateString & "') <= 5 or dbo.GetAge(Date_Of_Birth, '" & dtpToDate.Value.ToShortDateString & "') >= 65) "
+            strSQL &= " and (dbo.GetAge(Date_Of_Birth, '" & gMeaningfulUseFromDt.ToShortDateString & "') <= 5 or dbo.GetAge(Date_Of_Birth, '" & gMeaningfulUseToDt.ToShortDateString & "') >= 65) "
             strSQL &= " and not exists(select * from patient_reminders_status prs where prs.patient_id = patient.patient_id and prs.decision_id = -1 and communication_dt between '" & gMeaningfulUseFromDt.ToShortDateString & "' and '" & gMeaningfulUseToDt.ToShortDateString & "') "
             strSQL &= " order by last_name, first_name "
 
