@@ -29,7 +29,7 @@ Public Class RemindersDetails
         Dim strSql As String
         Dim i As Integer
         strSql = "select p.patient_id, p.last_name, p.first_name, p.address_1, p.city, p.zip, p.state," & _
-        "p.contact_pref, p.phone_1, p.email_address from patient p, patient_alerts p_a WHERE p.patient_id = @patientId"
+        "p.contact_pref, p.phone_1, p.email_address from patient p WHERE p.patient_id = @patientId"
 
         dtrReader = ExecuteReader(Globals.swglobals.gDBConnection1, CommandType.Text, strSql, New SqlClient.SqlParameter("@patientId", patientId))
 

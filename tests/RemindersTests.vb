@@ -226,8 +226,6 @@ Public Class RemindersTests
         Sql("update clinical_decisions set race = @p1 where decision_id = @p0", iRule, "Race" & sTag)
         Dim iOlga As Integer = AddPatient("Olga", "Female", 70, "Race" & sTag)
         Sql("update patient set address_1 = '12 Main St', city = 'Springfield', state = 'IL', zip = '62701', phone_1 = '555-0100', email_address = 'olga@example.org' where patient_id = @p0", iOlga)
-        ' The details query reads patient_alerts beside the patient (the given SQL), so it shows nothing while that table is empty.
-        Sql("insert into patient_alerts (patient_id) values (@p0)", iOlga)
 
         Using screen As New Reminders()
             screen.Show()
