@@ -178,6 +178,14 @@ Public Class SendDirectEmail
             Catch ex As Exception
                 MsgBox(ex.ToString)
 
+            Finally
+                If pc IsNot Nothing Then
+                    Try
+                        pc.Close()
+                    Catch
+                    End Try
+                    pc = Nothing
+                End If
             End Try
         Else
             Dim txt As String = ""
@@ -238,7 +246,7 @@ Public Class SendDirectEmail
 
             Next
         Catch ex As Exception
-            MsgBox(ex.ToString)
+            Throw
         End Try
     End Sub
 
