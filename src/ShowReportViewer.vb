@@ -213,6 +213,7 @@ Public Class ShowReportViewer
                 'Get Patient Contact info for selected Patient
                 sql = "select phone_1, address_1, zip,city,state from patient where patient_id=@patientId"
                 sr = ExecuteReader(gDBConnection1, CommandType.Text, sql, New SqlParameter With {.ParameterName = "@patientId", .Value = r(2)})
+                Try
                 ' A patient with no matching record adds no reminder row. Each matching record
                 ' adds one row.
                 While sr.Read
@@ -228,9 +229,11 @@ Public Class ShowReportViewer
                     newRow("phone") = sNullToEmpty(sr("phone_1"))
                     reminders.remindersTable.AddremindersTableRow(newRow)
                 End While
+                Finally
                 ' The reader is closed before the next row opens another one on the same
                 ' connection.
                 sr.Close()
+                End Try
             End If
         Next
         If fromDate <> Nothing And toDate <> Nothing Then
