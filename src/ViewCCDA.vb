@@ -102,6 +102,7 @@ Public Class ViewCCDA
             myPro.WindowStyle = ProcessWindowStyle.Normal
             myProc.StartInfo = myPro
             myProc.Start()
+            myProc.Dispose()
         End If
 
         ' The view is logged in both modes. The "u" format gives "yyyy-MM-dd HH:mm:ssZ", and
@@ -214,6 +215,7 @@ Public Class ViewCCDA
         myPro.WindowStyle = ProcessWindowStyle.Normal
         myProc.StartInfo = myPro
         myProc.Start()
+        myProc.Dispose()
 
     End Sub
 
@@ -232,9 +234,12 @@ Public Class ViewCCDA
         For Each xmlNewNode In xmlNodeList
             For Each xmlchild As XmlNode In xmlNewNode.SelectNodes("a:section", nsmgr)
                 Dim rw As C1.Win.C1FlexGrid.Row = fgSelections.Rows.Add()
-                ' Each section needs a title with at least one child node; the value of its last
+                ' When a section has a title with at least one child node, the value of its last
                 ' child is shown.
-                fgSelections(rw.Index, "section") = xmlchild.SelectSingleNode("a:title", nsmgr).LastChild.Value
+                Dim titleNode As XmlNode = xmlchild.SelectSingleNode("a:title", nsmgr)
+                If titleNode IsNot Nothing AndAlso titleNode.LastChild IsNot Nothing Then
+                    fgSelections(rw.Index, "section") = titleNode.LastChild.Value
+                End If
                 fgSelections(rw.Index, "innerxml") = xmlchild.InnerXml
                 xmlNodeCount += 1
             Next
