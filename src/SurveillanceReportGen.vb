@@ -175,7 +175,7 @@ Public Class SurveillanceReportGen
 
             If (txtReportDescrption.Text <> "") Then 'If a description has been entered
                 ' No file is written and no row is saved until a description is entered.
-                reportFile = "sur" + Format(messageDT, "MMddyyyy-hmmss") + ".hl7"
+                reportFile = "sur" + Format(messageDT, "MMddyyyy-Hmmss") + ".hl7"
                 ' No separator is added, so the configured path must end with a backslash. For
                 ' example, "exports\" + "sur...hl7".
                 Dim myPath As String = fPath + reportFile

@@ -604,11 +604,11 @@ Public Class VacReportEdit
             Message251 &= vbCrLf & GetHistoricalInfo()
 
             ' exportPath is joined by plain concatenation, so the leading backslash supplies the
-            ' separator. "h" is the 12-hour hour without padding, and the patient id follows the
-            ' seconds directly: 3:07:09 for patient 42 ends in "-3070942.hl7". messageDT is fixed
+            ' separator. "H" is the 24-hour hour without padding, and the patient id follows the
+            ' seconds directly: 15:07:09 for patient 42 ends in "-15070942.hl7". messageDT is fixed
             ' when the form is created, so repeated exports for the same patient from one open
             ' form get the same name, and File.Create replaces the earlier file.
-            fileName = "\vac" & Format(messageDT, "MMddyyyy-hmmss") & fgVaccinations(fgVaccinations.Row, "patient_id").ToString & ".hl7"
+            fileName = "\vac" & Format(messageDT, "MMddyyyy-Hmmss") & fgVaccinations(fgVaccinations.Row, "patient_id").ToString & ".hl7"
             Dim exportFullPath As String = exportPath & fileName
             Dim fs As System.IO.FileStream = System.IO.File.Create(exportFullPath)
             Dim fs_template As New StreamReader(templateName)

@@ -139,7 +139,7 @@ Public Class HealthTests
                 Assert.Equal({"Report generated successfully."}, MessagesOf(Sub() Find(Of Button)(results, "pbExport").PerformClick()))
             End Using
 
-            Dim fileName As String = "sur" & ExportTime.ToString("MMddyyyy") & "-20509.hl7"
+            Dim fileName As String = "sur" & ExportTime.ToString("MMddyyyy") & "-140509.hl7"
             Dim stamp As String = ExportTime.ToString("yyyyMMdd") & "1405"
             Dim lines = File.ReadAllText(Folder() & fileName).Split({vbCrLf}, StringSplitOptions.None)
             ' One message per matching diagnosis of the visit, each MSH to DG1.
@@ -219,7 +219,7 @@ Public Class HealthTests
                 Assert.Equal({"Report created successfully."}, MessagesOf(Sub() Find(Of Button)(edit, "pbExport").PerformClick()))
             End Using
 
-            Dim fileName As String = "\vac" & ExportTime.ToString("MMddyyyy") & "-205091511.hl7"
+            Dim fileName As String = "\vac" & ExportTime.ToString("MMddyyyy") & "-1405091511.hl7"
             Dim stamp As String = ExportTime.ToString("yyyyMMdd") & "1405"
             Dim shot As String = ShotTime.ToString("yyyyMMdd")
             Dim lines = File.ReadAllText(Folder() & fileName.Substring(1)).Split({vbCrLf}, StringSplitOptions.None)
