@@ -639,7 +639,7 @@ Public Class Reminders
             strTo = dtpToDate.Value.ToString
         End If
 
-        rep = New ShowReportViewer(fgReminderList, Nothing, strFrom, strTo, Nothing, Nothing, 4)
+        rep = New ShowReportViewer(fgReminderList, Nothing, strFrom, strTo, Nothing, Nothing, ShowReportViewer.PrintReportsType.Reminders)
         CenterMdiWindow(rep)
         rep.Show()
 

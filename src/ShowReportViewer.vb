@@ -17,6 +17,11 @@ Public Class ShowReportViewer
     Private fromDate, toDate, provider, officeName As String
     Private _reportType As Integer
 
+    ''' <summary>The reportType that loads the reminders report.</summary>
+    Public Enum PrintReportsType
+        Reminders = 4
+    End Enum
+
     ''' <summary>
     ''' No report data is supplied here, so _reportType stays 0 and Load shows an empty viewer.
     ''' </summary>
