@@ -167,7 +167,7 @@ Public Class VacReportEdit
 
     ''' <summary>
     ''' This one value feeds the MSH time, the message ID, the file name and the log row, so all
-    ''' four agree for an export. Later exports from the same form instance reuse it.
+    ''' four agree for an export. Each export sets it to the time it starts.
     ''' </summary>
     Private messageDT As DateTime = DateTime.Now
     Private templateName As String = gApplicationExeDirectory & "templates\HL7_vaccination_report_2.5.1.txt"
@@ -231,13 +231,13 @@ Public Class VacReportEdit
         ' entries at exactly midnight of the 16th.
         Dim _toDate As Date = dtpToDate.Value.AddDays(1)
 
-        ' The inner join on ethnicity lists only patients whose ethnicity_id matches a row there,
-        ' while the export treats ethnicity as optional.
+        ' Ethnicity is joined outer, so patients without one are listed too, as the export treats
+        ' ethnicity as optional.
         sql = "SELECT p.first_name, p.last_name, pV.start_dt, pV.patient_id, vC.short_description, pV.vaccination_id, pV.administering_provider_id " & _
-        "FROM patient p, patient_vaccinations pV, vaccine_codes vC, ethnicity e " & _
+        "FROM patient p LEFT JOIN ethnicity e ON e.ethnicity_id = p.ethnicity_id, patient_vaccinations pV, vaccine_codes vC " & _
         " WHERE pV.vaccine_id = vC.vaccine_id " & _
         "AND pV.patient_id = p.patient_id " & _
-        "AND e.ethnicity_id = p.ethnicity_id and completion_status != 'Mistake' "
+        "AND completion_status != 'Mistake' "
 
         ' Format "u" begins with yyyy-MM-dd, so the first ten characters are the date alone.
         fromDate = dtpFromDate.Value.Date.ToString("u").Substring(0, 10)
@@ -315,16 +315,9 @@ Public Class VacReportEdit
         'status string
         Dim statusMessage As String
 
-        ' Row 0 is the header, so only a data row has a provider to look up. The names are stored
-        ' in form fields and go into every RXA of this export.
-        If fgVaccinations.Row >= 1 Then
-            If fgVaccinations(fgVaccinations.Row, "administering_provider_id").ToString = "" Then
-            Else
-                Call GetAdministeringProvider()
-            End If
-        End If
         Dim seg_count As Integer = 0
 
+        messageDT = DateTime.Now
         Message251 = ""
         ' fgOBX is emptied for every export so its row indices restart at 0, in step with
         ' seg_count.
@@ -448,6 +441,8 @@ Public Class VacReportEdit
                                       intNullToEmpty(reader.Item("employee_id")).ToString, sNullToEmpty(reader.Item("empLastName")), sNullToEmpty(reader.Item("empFirstName")), _
                                       intNullToEmpty(reader.Item("provider_id")).ToString, sNullToEmpty(reader.Item("prLastName")), sNullToEmpty(reader.Item("prFirstName")), sNullToEmpty(reader.Item("entering_pr_authority")), sNullToEmpty(reader.Item("ordering_pr_authority")), sNullToEmpty(reader.Item("middle_initial")), sNullToEmpty(reader.Item("historical_record")), sNullToEmpty(reader.Item("rcsDescription")), sNullToEmpty(reader.Item("disease_immunity")))
 
+                ' Each RXA names the administering provider of its own record.
+                Call GetAdministeringProvider(intNullToEmpty(reader.Item("administering_provider_id")))
                 'RXArow
                 Message251 &= MakeRXA(Format(dtNullToEmpty(reader.Item("start_dt")), "yyyyMMdd"), Format(dtNullToEmpty(reader.Item("end_dt")), "yyyyMMdd"), CStr(reader.Item("cvx_code")), _
                         sNullToEmpty(reader.Item("short_description")), sNullToEmpty(reader.Item("injection_amount")), sNullToEmpty(reader.Item("injection_units_type")), sNullToEmpty(reader.Item("injection_units")), _
@@ -605,9 +600,9 @@ Public Class VacReportEdit
 
             ' exportPath is joined by plain concatenation, so the leading backslash supplies the
             ' separator. "H" is the 24-hour hour without padding, and the patient id follows the
-            ' seconds directly: 15:07:09 for patient 42 ends in "-15070942.hl7". messageDT is fixed
-            ' when the form is created, so repeated exports for the same patient from one open
-            ' form get the same name, and File.Create replaces the earlier file.
+            ' seconds directly: 15:07:09 for patient 42 ends in "-15070942.hl7". Two exports for the
+            ' same patient within one second get the same name, and File.Create replaces the
+            ' earlier file.
             fileName = "\vac" & Format(messageDT, "MMddyyyy-Hmmss") & fgVaccinations(fgVaccinations.Row, "patient_id").ToString & ".hl7"
             Dim exportFullPath As String = exportPath & fileName
             Dim fs As System.IO.FileStream = System.IO.File.Create(exportFullPath)
@@ -773,12 +768,16 @@ Public Class VacReportEdit
     End Sub
 
     ''' <summary>
-    ''' provider_id is expected to be unique; if several rows come back, the last one read wins.
+    ''' provider_id is expected to be unique; if several rows come back, the last one read wins. With
+    ''' no row the names are empty. It runs while the export's reader holds gDBConnection1 open.
     ''' </summary>
-    Private Sub GetAdministeringProvider()
-        Dim sql As String = "SELECT first_name, last_name, initial FROM providers WHERE provider_id = " & CInt(fgVaccinations(fgVaccinations.Row, "administering_provider_id")).ToString
+    Private Sub GetAdministeringProvider(ByVal providerId As Integer)
+        Dim sql As String = "SELECT first_name, last_name, initial FROM providers WHERE provider_id = " & providerId.ToString
         Dim reader As SqlClient.SqlDataReader
-        reader = dbHelper.ExecuteReader(gDBConnection1, CommandType.Text, sql)
+        administering_provider_first_name = ""
+        administering_provider_last_name = ""
+        administering_provider_initial = ""
+        reader = dbHelper.ExecuteReader(gDBConnection2, CommandType.Text, sql)
         While reader.Read()
             administering_provider_first_name = sNullToEmpty(reader.Item("first_name"))
             administering_provider_last_name = sNullToEmpty(reader.Item("last_name"))
@@ -928,7 +927,8 @@ Public Class VacReportEdit
 
         While reader.Read()
 
-            orcRow = "ORC|RE||IZ-783276^NDA" & vbCrLf
+            ' The pairs read so far stay in front of this record's ORC.
+            orcRow = orcRow & rxaRow & "ORC|RE||IZ-783276^NDA" & vbCrLf
 
             rxaRow = "RXA|" & 0 & "|" & 1 & "|" & Format(dtNullToEmpty(reader.Item("start_dt")), "yyyyMMdd").ToString & "||" & intNullToEmpty(reader.Item("uncertain_formulation_cvx")).ToString & "^" & sNullToEmpty(reader.Item("description")) & "^CVX|999|||01^Historical information - source unspecified^NIP001" & vbCrLf
         End While
@@ -1065,7 +1065,7 @@ Public Class VacReportEdit
                 ' NK1 is written only when the kin has a first or last name; otherwise the segment
                 ' is left out.
                 If Not firstName = "" Or Not lastName = "" Then
-                    NK1row = vbCrLf & "NK1|1|" & firstName & "^" & lastName & "^^^^^L|" & relationship_code & "^" & relationship_desc & "^HL70063|" & address & "^^" & city & "^" & state & "^" & zipCode & "^USA^L|^PRN^PH^^^" & area_code & "^" & local_number & "|"
+                    NK1row = vbCrLf & "NK1|1|" & lastName & "^" & firstName & "^^^^^L|" & relationship_code & "^" & relationship_desc & "^HL70063|" & address & "^^" & city & "^" & state & "^" & zipCode & "^USA^L|^PRN^PH^^^" & area_code & "^" & local_number & "|"
                 End If
             Else
                 NK1row = ""
