@@ -133,7 +133,7 @@ Public Class SurveillanceReportGen
             ' Even when filtered to one patient and one visit, the query returns one row for each
             ' matching diagnosis.
             selectString = "SELECT p.patient_id, p.sex, pr.provider_id, pr.first_name pr_first_name, pr.last_name pr_last_name, " + _
-                    "p.zip, p.race, p.ethnicity_id, v.visit_id, v.visit_date, dc.diagnostic_id, dc.description dc_description, dc.is_icd10, p.county_code, " + _
+                    "p.zip, p.race, p.ethnicity_id, v.visit_id, v.visit_date, dc.diagnostic_id, dc.code, dc.description dc_description, dc.is_icd10, p.county_code, " + _
             "p.date_of_birth,  " + _
              "o.name, pr.upin, pr.npi " + _
          "FROM patient p, providers pr, visits v, diagnostic_codes dc, offices o, phys_exam_diagnosis pED, cases c " + _
@@ -150,13 +150,13 @@ Public Class SurveillanceReportGen
             While (drResult.Read) 'will return just one row
                 ' The control ID is Now in the current culture.
                 msg += If(msg = "", "", ControlChars.NewLine) + MakeMSH(sNullToEmpty(drResult("pr_first_name")) + sNullToEmpty(drResult("pr_last_name")), _
-                                intNullToEmpty(drResult("provider_id")).ToString, (Format(messageDT, "yyyyMMddHHmm")).ToString, _
+                                sNullToEmpty(drResult("npi")), (Format(messageDT, "yyyyMMddHHmm")).ToString, _
                Now.ToString) + MakeEVN((Format(messageDT, "yyyyMMddHHmm")).ToString, _
                                 sNullToEmpty(drResult("pr_first_name")) + sNullToEmpty(drResult("pr_last_name")), _
-                                intNullToEmpty(drResult("provider_id")).ToString) + MakePID(intNullToEmpty(drResult("patient_id")).ToString, _
+                                sNullToEmpty(drResult("npi"))) + MakePID(intNullToEmpty(drResult("patient_id")).ToString, _
                                 sNullToEmpty(drResult("sex")), sNullToEmpty(drResult("race")), sNullToEmpty(drResult("zip")), _
                                 sNullToEmpty(drResult("county_code")), intNullToEmpty(drResult("ethnicity_id"))) + MakePV1(intNullToEmpty(drResult("visit_id")).ToString, _
-                                (Format(dtNullToEmpty(drResult("visit_date")), "yyyyMMddHHmm")).ToString) + MakeOBX1() + MakeOBX2("") + MakeOBX3("") + MakeDG1(intNullToEmpty(drResult("diagnostic_id")).ToString, _
+                                (Format(dtNullToEmpty(drResult("visit_date")), "yyyyMMddHHmm")).ToString) + MakeOBX1() + MakeOBX2("") + MakeOBX3("") + MakeDG1(sNullToEmpty(drResult("code")), _
                                 sNullToEmpty(drResult("dc_description")), sNullToEmpty(drResult("is_icd10")))
             End While
             drResult.Close()
@@ -176,9 +176,8 @@ Public Class SurveillanceReportGen
             If (txtReportDescrption.Text <> "") Then 'If a description has been entered
                 ' No file is written and no row is saved until a description is entered.
                 reportFile = "sur" + Format(messageDT, "MMddyyyy-Hmmss") + ".hl7"
-                ' No separator is added, so the configured path must end with a backslash. For
-                ' example, "exports\" + "sur...hl7".
-                Dim myPath As String = fPath + reportFile
+                ' The file goes into the configured folder, with or without a trailing separator.
+                Dim myPath As String = Path.Combine(fPath, reportFile)
                 ' File.Create overwrites an existing file with the same name.
                 Dim myFile As FileStream = File.Create(myPath)
                 Dim MyTemplate As StreamReader = New StreamReader(templateName)
@@ -293,12 +292,11 @@ Public Class SurveillanceReportGen
     End Function
 
     ''' <summary>
-    ''' Holds one visit and its diagnoses, filled by LoadComplete. pID and visitID are Short, so ids
-    ''' above 32767 overflow when assigned.
+    ''' Holds one visit and its diagnoses, filled by LoadComplete.
     ''' </summary>
     Class ReportMessage
 
-        Public messageID As Short
+        Public messageID As Integer
         Public facilityID As String
         Public upin As String
         Public npi As String
@@ -315,7 +313,7 @@ Public Class SurveillanceReportGen
         Public assigningAuthorityID As String
         Public assigningAuthorityIDType As String
         Public assigningAuthorityNumType As String
-        Public pID As Short
+        Public pID As Integer
         Public pFirstName As String
         Public pLastName As String
         Public pDOB As DateTime
@@ -343,13 +341,13 @@ Public Class SurveillanceReportGen
         Public manufacturerIDType As String
         Public DiagnosisList As New ArrayList
         Public pClass As String
-        Public visitID As Short
+        Public visitID As Integer
         Public visitDT As DateTime
 
         Public Sub New()  'Constructor
             MyBase.New()
         End Sub
-        Public Sub New(ByVal vID As Short)  'Constructor with parameter
+        Public Sub New(ByVal vID As Integer)  'Constructor with parameter
             MyBase.New()
             visitID = vID
         End Sub
