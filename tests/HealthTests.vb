@@ -16,16 +16,16 @@ Public Class HealthTests
     Private Shared ReadOnly VisitTime As Date = Today.AddDays(-2).AddHours(14).AddMinutes(30)
     Private Shared ReadOnly ShotTime As Date = Today.AddDays(-3).AddHours(10)
 
-    ''' <summary>Connects once and inserts the rows of both exports, each folder setting pointing at a fresh folder.</summary>
+    ''' <summary>Connects once and inserts the rows of both exports, each folder setting pointing at a fresh folder (no trailing separator).</summary>
     Private Shared Sub Seed()
         If bSeeded Then Return
         Connect()
-        Dim folder As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName()) & Path.DirectorySeparatorChar
+        Dim folder As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
         Directory.CreateDirectory(folder)
         If dbHelper.ExecuteNonQuery(swglobals.gDBConnection1, CommandType.Text, "update mu_setup set surveillance_path = @p0, immunization_path = @p0", New SqlParameter("@p0", folder)) = 0 Then
             Sql("insert into mu_setup (surveillance_path, immunization_path) values (@p0, @p0)", folder)
         End If
-        ' Surveillance: patient 1501 has a visit with J10.1 and R50.9, patient 1502 one with R50.9 and one with M54.5.
+        ' Surveillance: patient 1501 has a visit with J10.1 and R50.9, patient 1502 one with R50.9 (visit 33502) and one with M54.5.
         Sql("insert into offices (office_id, name) values (1501, 'Lakeside Office')")
         Sql("insert into providers (provider_id, first_name, last_name, initial, upin, npi) values (1501, 'Carl', 'Diaz', 'M', 'U1501', '1234567893'), (1502, 'Ada', 'Baker', 'C', null, null)")
         Sql("set identity_insert cases on; insert into cases (case_id, patient_id, office_id, provider_id) values (1501, 1501, 1501, 1501), (1502, 1502, 1501, 1501); set identity_insert cases off")
@@ -34,16 +34,18 @@ Public Class HealthTests
              "(1502, 'Una', 'Park', '1990-01-02', 'Female', 'Asian', 1, '70115', 'LA', '071'); set identity_insert patient off")
         Sql("insert into diagnostic_codes (diagnostic_id, code, description, status, is_icd10) values " &
              "(1501, 'J10.1', 'Influenza with respiratory manifestations', 'Active', 'Y'), (1502, 'R50.9', 'Fever, unspecified', 'Active', 'Y'), (1503, 'M54.5', 'Low back pain', 'Active', 'Y')")
-        Sql("set identity_insert visits on; insert into visits (visit_id, patient_id, case_id, visit_date) values (1501, 1501, 1501, @p0), (1502, 1502, 1502, @p1), (1503, 1502, 1502, @p1); set identity_insert visits off",
+        Sql("set identity_insert visits on; insert into visits (visit_id, patient_id, case_id, visit_date) values (1501, 1501, 1501, @p0), (33502, 1502, 1502, @p1), (1503, 1502, 1502, @p1); set identity_insert visits off",
              VisitTime, VisitTime.AddDays(1))
-        Sql("insert into phys_exam_diagnosis (visit_id, diagnostic_id) values (1501, 1501), (1501, 1502), (1502, 1502), (1503, 1503)")
-        ' Immunizations: patient 1511 had flu (CVX 141, uncertain formulation 88, with its information statement) and hepatitis B (CVX 8).
+        Sql("insert into phys_exam_diagnosis (visit_id, diagnostic_id) values (1501, 1501), (1501, 1502), (33502, 1502), (1503, 1503)")
+        ' Immunizations: patient 1511 had flu (CVX 141, uncertain formulation 88, with its information statement) and hepatitis B (CVX 8),
+        ' given by different providers, and two historical flu records; patient 1512, of no recorded ethnicity, hepatitis B.
         Sql("insert into external_entities (facility_id, facility_name, facility_code, facility_app) values (1511, 'State Registry', 'SR1511', 'IIS')")
         Sql("insert into relationship_codeset (relationship_codeset_id, code_value, description) values (1511, 'MTH', 'Mother')")
         Sql("set identity_insert patient on; insert into patient (patient_id, first_name, last_name, date_of_birth, sex, race, ethnicity_id, address_1, city, state, zip, phone_1, " &
              "kin_first_name, kin_last_name, kin_relationship, kin_address, kin_city, kin_state, kin_zip_code, kin_area_code, kin_local_number, mother_maiden_name, mother_given_name) values " &
              "(1511, 'Lia', 'Moss', '2015-07-08', 'Female', 'White', 1, '12 Elm St', 'Metairie', 'LA', '70001', '(504) 555-0142', " &
-             "'Eve', 'Moss', 1511, '12 Elm St', 'Metairie', 'LA', '70001', '504', '5550142', 'Dubois', 'Eve'); set identity_insert patient off")
+             "'Eve', 'Moss', 1511, '12 Elm St', 'Metairie', 'LA', '70001', '504', '5550142', 'Dubois', 'Eve'), " &
+             "(1512, 'Max', 'Reed', '2016-02-03', 'Male', 'White', null, null, null, null, null, null, null, null, null, null, null, null, null, null, null, null, null); set identity_insert patient off")
         Sql("insert into vaccine_codes (vaccine_id, short_description, cvx_code, uncertain_formulation_cvx) values " &
              "(1511, 'Influenza, injectable, quadrivalent', '150', 88), (1512, 'Hep B, adolescent or pediatric', '8', null), (1513, 'Influenza, unspecified formulation', '88', null)")
         Sql("insert into vaccine_group_name (uncertain_formulation_cvx, description) values (88, 'Influenza')")
@@ -54,15 +56,18 @@ Public Class HealthTests
         Sql("insert into financial_class_codeset (financial_class_codeset_id, code_value, description) values (1511, 'V02', 'VFC eligible - Medicaid/Medicaid Managed Care')")
         Sql("insert into immunization_information_source (immunization_information_source_id, code_value, description) values (1511, '00', 'New immunization record')")
         Sql("insert into employees (employee_id, first_name, last_name) values (1511, 'Nora', 'Reyes')")
-        For Each shot In {({1511, 1511, "FL123", "Sanofi Pasteur", "PMC", 1511}), ({1512, 1512, "HB456", "Merck and Co., Inc.", "MSD", 1512})}
+        For Each shot In {({1511, 1511, "FL123", "Sanofi Pasteur", "PMC", 1511, 1502, 1511}), ({1512, 1512, "HB456", "Merck and Co., Inc.", "MSD", 1512, 1501, 1511}),
+                          ({1515, 1512, "HB789", "Merck and Co., Inc.", "MSD", 1512, 1501, 1512})}
             Sql("insert into patient_vaccinations (vaccination_id, patient_id, vaccine_id, office_id, start_dt, end_dt, vaccination_lot, injection_amount, injection_units, injection_units_type, " &
                  "vaccine_manufacturer, vaccine_manufacturer_id, injection_site_text, injection_route_text, financial_class, immunization_information_source_id, employee_id, provider_id, " &
                  "administering_provider_id, administering_pr_authority, ordering_pr_authority, entering_pr_authority, assigning_authority, order_control, filler_order_number, " &
                  "immunization_registry_status, immunization_registry_status_effective_date, publicity_code_effective_date, substance_expiration_date, reminder_pref, completion_status, historical_record) " &
-                 "values (@p0, 1511, @p1, 1501, @p2, @p2, @p3, '0.5', 'mL', 'mL', @p4, @p5, @p6, 1511, 1511, 1511, 1511, 1501, 1502, 'NIST-AA-1', 'NIST-AA-1', 'NIST-AA-1', 'NIST MPI', 'RE', @p7, " &
+                 "values (@p0, @p9, @p1, 1501, @p2, @p2, @p3, '0.5', 'mL', 'mL', @p4, @p5, @p6, 1511, 1511, 1511, 1511, 1501, @p8, 'NIST-AA-1', 'NIST-AA-1', 'NIST-AA-1', 'NIST MPI', 'RE', @p7, " &
                  "'Active', '2015-07-08', '2015-07-08', '2026-12-31', 'Reminder/Recall', 'Completed', 'N')",
-                 shot(0), shot(1), ShotTime, shot(2), shot(3), shot(4), shot(5), "V" & shot(0) & "^CW")
+                 shot(0), shot(1), ShotTime, shot(2), shot(3), shot(4), shot(5), "V" & shot(0) & "^CW", shot(6), shot(7))
         Next
+        Sql("insert into patient_vaccinations (vaccination_id, patient_id, vaccine_id, office_id, start_dt, provider_id, historical_record) values " &
+             "(1513, 1511, 1511, 1501, '2021-10-04', 1501, 'Y'), (1514, 1511, 1511, 1501, '2022-10-11', 1501, 'Y')")
         bSeeded = True
     End Sub
 
@@ -131,7 +136,7 @@ Public Class HealthTests
             Using report = Opened(Of HealthSurveillanceReport)(), results = RunSurveillance(report, "J10.1", "R50.9")
                 Dim grid = Find(Of C1FlexGrid)(results, "fgResults")
                 Assert.Equal({"1501", "1501", "1502"}, Column(grid, "patient_id"))
-                Assert.Equal({"1501", "1501", "1502"}, Column(grid, "visit_id"))
+                Assert.Equal({"1501", "1501", "33502"}, Column(grid, "visit_id"))
                 Assert.Equal({"J10.1 - Influenza with respiratory manifestations", "R50.9 - Fever, unspecified"}, Column(grid, 4).Take(2).OrderBy(Function(s) s))
                 grid.Row = 1
                 Find(Of TextBox)(results, "txtReportDescrption").Text = "Flu and fever"
@@ -141,16 +146,16 @@ Public Class HealthTests
 
             Dim fileName As String = "sur" & ExportTime.ToString("MMddyyyy") & "-140509.hl7"
             Dim stamp As String = ExportTime.ToString("yyyyMMdd") & "1405"
-            Dim lines = File.ReadAllText(Folder() & fileName).Split({vbCrLf}, StringSplitOptions.None)
+            Dim lines = File.ReadAllText(Path.Combine(Folder(), fileName)).Split({vbCrLf}, StringSplitOptions.None)
             ' One message per matching diagnosis of the visit, each MSH to DG1.
             Assert.Equal(16, lines.Length)
             For Each message In {lines.Take(8).ToArray(), lines.Skip(8).ToArray()}
                 Dim msh = message(0).Split("|"c)
-                Assert.Equal({"MSH", "^~\&", "", "1501^1501^NPI", "", "", stamp, "", "ADT^A01^ADT_A01"}, msh.Take(9))
+                Assert.Equal({"MSH", "^~\&", "", "1234567893^1234567893^NPI", "", "", stamp, "", "ADT^A01^ADT_A01"}, msh.Take(9))
                 Assert.NotEqual("", msh(9))
                 Assert.Equal({"P", "2.5.1"}, msh.Skip(10).Take(2))
                 Assert.Equal("PH_SS-NoAck^SS Sender^2.16.840.1.114222.4.10.3^ISO", msh.Last())
-                Assert.Equal("EVN||" & stamp & "|||||CarlDiaz^1501^NPI", message(1))
+                Assert.Equal("EVN||" & stamp & "|||||CarlDiaz^1234567893^NPI", message(1))
                 Assert.Equal("PID|1||1501^^^^MR||^^^^^^~^^^^^^S|||M||2054-5^^CDCREC|^^^^70112^^^^071|||||||||||2135-2^^CDCREC", message(2))
                 Dim pv1 = message(3).Split("|"c)
                 Assert.Equal({"PV1", "1", "1501^^^^VN", VisitTime.ToString("yyyyMMdd") & "1430"}, {pv1(0), pv1(1), pv1(19), pv1(44)})
@@ -159,8 +164,7 @@ Public Class HealthTests
                               "OBX|2|NM|21612-7^^LN|||a^^UCUM|||||F",
                               "OBX|3|CWE|8661-1^^LN||^^^^^^^^||||||F"}, message.Skip(4).Take(3))
             Next
-            ' DG1-3 carries the code's diagnostic_id (the export's query does not select the code itself).
-            Assert.Equal({"DG1|1||1501^Influenza with respiratory manifestations^I10|||W", "DG1|1||1502^Fever, unspecified^I10|||W"},
+            Assert.Equal({"DG1|1||J10.1^Influenza with respiratory manifestations^I10|||W", "DG1|1||R50.9^Fever, unspecified^I10|||W"},
                          {lines(7), lines(15)}.OrderBy(Function(s) s))
 
             Dim saved = dbHelper.ExecuteDataset(swglobals.gDBConnection1, CommandType.Text,
@@ -213,38 +217,45 @@ Public Class HealthTests
                 Assert.Equal({ShotTime.ToShortDateString(), "Lia", "Moss", "Influenza, injectable, quadrivalent", "1511", "1502"},
                              Cells(grid, row, 0, 1, 2, 3, "patient_id", "administering_provider_id"))
                 Assert.Equal("1512", grid(row + 1, "vaccination_id").ToString())
+                ' Reed, who has no ethnicity recorded, is listed too.
+                Assert.Equal("1515", grid(row + 2, "vaccination_id").ToString())
                 grid.Row = row
                 Find(Of Melralin.Solutions.swWindowControls.swComboBox)(edit, "cmbFacility").SelectedValue = "1511"
-                SetExportTime(edit)
+                ' The window was opened the day before; the export takes the time it runs.
+                edit.GetType().GetField("messageDT", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(edit, ExportTime.AddDays(-1))
                 Assert.Equal({"Report created successfully."}, MessagesOf(Sub() Find(Of Button)(edit, "pbExport").PerformClick()))
             End Using
 
-            Dim fileName As String = "\vac" & ExportTime.ToString("MMddyyyy") & "-1405091511.hl7"
-            Dim stamp As String = ExportTime.ToString("yyyyMMdd") & "1405"
+            Dim saved = dbHelper.ExecuteDataset(swglobals.gDBConnection1, CommandType.Text,
+                "select run_dt, report_filename from vaccination_reports where run_dt >= @p0", New SqlParameter("@p0", Today)).Tables(0)
+            Dim runAt As Date = CDate(saved.Rows(0)(0))
+            Assert.InRange(runAt, Now.AddMinutes(-1), Now)
+            Dim fileName As String = "\vac" & runAt.ToString("MMddyyyy-Hmmss") & "1511.hl7"
+            Assert.Equal(fileName, saved.Rows(0)(1))
+            Dim stamp As String = runAt.ToString("yyyyMMddHHmm")
             Dim shot As String = ShotTime.ToString("yyyyMMdd")
-            Dim lines = File.ReadAllText(Folder() & fileName.Substring(1)).Split({vbCrLf}, StringSplitOptions.None)
+            Dim lines = File.ReadAllText(Path.Combine(Folder(), fileName.Substring(1))).Split({vbCrLf}, StringSplitOptions.None)
             Assert.Equal({"MSH|^~\&|CHIROWRITE|Lakeside Office|IIS|State Registry|" & stamp & "||VXU^V04^VXU_V04|" & stamp & "0|P|2.5.1|||AL|ER",
                           "PID|1||1511^^^NIST MPI^MR||Moss^Lia^^^^^L|Dubois^Eve|20150708|F||2106-3^White^HL70005|12 Elm St^^Metairie^LA^70001^USA^L||^PRN^PH^^^504^5550142|||||||||2186-5^Not Hispanic or Latino^CDCREC|",
                           "PD1|||||||||||02^Reminder/Recall^HL70215|||||A|20150708|20150708|",
-                          "NK1|1|Eve^Moss^^^^^L|MTH^Mother^HL70063|12 Elm St^^Metairie^LA^70001^USA^L|^PRN^PH^^^504^5550142|"}, lines.Take(4))
-            ' Each vaccination: ORC, RXA, RXR and its funding OBX; the flu shot adds its information statement (uncertain formulation 88).
-            Dim rxa As String = "RXA|0|1|" & shot & "|" & shot & "|{0}|0.5|mL^mL^UCUM||00^New immunization record^NIP001|1502^Baker^Ada^C^^^^^NIST-AA-1|^^^Lakeside Office||||{1}|20261231|{2}^MVX|||CP|A|"
+                          "NK1|1|Moss^Eve^^^^^L|MTH^Mother^HL70063|12 Elm St^^Metairie^LA^70001^USA^L|^PRN^PH^^^504^5550142|"}, lines.Take(4))
+            ' Each vaccination: ORC, RXA (with its own administering provider), RXR and its funding OBX; the flu shot adds its information
+            ' statement (uncertain formulation 88). Then an ORC and RXA for each historical record.
+            Dim rxa As String = "RXA|0|1|" & shot & "|" & shot & "|{0}|0.5|mL^mL^UCUM||00^New immunization record^NIP001|{3}^^^^^NIST-AA-1|^^^Lakeside Office||||{1}|20261231|{2}^MVX|||CP|A|"
             Dim funding As String = "OBX|1|CE|64994-7^vaccine funding program eligibility category^LN|1|V02^VFC eligible - Medicaid/Medicaid Managed Care^HL70064||||||F|||" & shot & "|||VXC40^Eligibility captured at the immunization level^CDCPHINVS"
             Assert.Equal({"ORC|RE||V1511^CW|||||||1511^Reyes^Nora^^^^^^NIST-AA-1||1501^Diaz^Carl^^^^^^NIST-AA-1^L",
-                          String.Format(rxa, "150^Influenza, injectable, quadrivalent^CVX", "FL123", "PMC^Sanofi Pasteur"),
+                          String.Format(rxa, "150^Influenza, injectable, quadrivalent^CVX", "FL123", "PMC^Sanofi Pasteur", "1502^Baker^Ada^C"),
                           "RXR|C28161^Intramuscular^HL70162|LA^Left Arm^HL70163",
                           funding,
                           "OBX|2|CE|30956-7^vaccine type^LN^^^|2|88^Influenza^CVX||||||F|",
                           "OBX|3|TS|29768-9^Date vaccine information statement published^LN^^^|2|20230806||||||F|",
                           "OBX|4|TS|29769-7^Date vaccine information statement presented^LN^^^|2|" & shot & "||||||F|",
                           "ORC|RE||V1512^CW|||||||1511^Reyes^Nora^^^^^^NIST-AA-1||1501^Diaz^Carl^^^^^^NIST-AA-1^L",
-                          String.Format(rxa, "08^Hep B, adolescent or pediatric^CVX", "HB456", "MSD^Merck and Co., Inc."),
+                          String.Format(rxa, "08^Hep B, adolescent or pediatric^CVX", "HB456", "MSD^Merck and Co., Inc.", "1501^Diaz^Carl^M"),
                           "RXR|C28161^Intramuscular^HL70162|RT^Right Thigh^HL70163",
-                          funding, ""}, lines.Skip(4))
-
-            Dim saved = dbHelper.ExecuteDataset(swglobals.gDBConnection1, CommandType.Text,
-                "select run_dt from vaccination_reports where report_filename = @p0", New SqlParameter("@p0", fileName)).Tables(0)
-            Assert.Equal(ExportTime, CDate(saved.Rows(0)(0)))
+                          funding,
+                          "ORC|RE||IZ-783276^NDA", "RXA|0|1|20211004||88^Influenza^CVX|999|||01^Historical information - source unspecified^NIP001",
+                          "ORC|RE||IZ-783276^NDA", "RXA|0|1|20221011||88^Influenza^CVX|999|||01^Historical information - source unspecified^NIP001", ""}, lines.Skip(4))
             Assert.Contains(fileName, Column(Find(Of C1FlexGrid)(list, "fgReports"), 3))
         End Using
     End Sub
