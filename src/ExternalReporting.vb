@@ -460,7 +460,7 @@ Public Class ExternalReporting
                 ' The report is rendered to PDF in memory, so no local file is written.
                 _c1Report.RenderToStream(m_stream, C1.C1Report.FileFormatEnum.PDF)
                 m_stream.Position = 0
-                Dim buffer As Byte() = m_stream.GetBuffer()
+                Dim buffer As Byte() = m_stream.ToArray()
                 m_stream.Close()
                 ' The remote name is the current prefix followed by _reportName. txtPath is not
                 ' part of it in this branch.
@@ -503,12 +503,20 @@ Public Class ExternalReporting
                     Return False
                 End If
 
+                ' In report mode the report is rendered to a PDF of its name in the temporary
+                ' folder, and that file is attached.
+                If c1Rpt Then
+                    filePathName = IO.Path.Combine(IO.Path.GetTempPath(), _reportName)
+                    Using fileStream As IO.FileStream = IO.File.Create(filePathName)
+                        _c1Report.RenderToStream(fileStream, C1.C1Report.FileFormatEnum.PDF)
+                    End Using
+                End If
                 'this attaches the file that was selected by the user
                 If Len(txtFile.Text) <> 0 Then
                     ' A file in txtFile takes precedence. The _aFiles list is attached only when
                     ' the box is empty, which is the case in the file-list mode because its
                     ' constructor never sets txtFile and browsing is disabled.
-                    If Not mailMessage.AttachFile(txtFile.Text) Then
+                    If Not mailMessage.AttachFile(filePathName) Then
                         MessageBox.Show("Error attaching file")
                         Return False
                     End If
@@ -559,7 +567,7 @@ Public Class ExternalReporting
                 _c1Report.RenderToStream(m_stream, C1.C1Report.FileFormatEnum.PDF)
 
                 m_stream.Position = 0
-                Dim buffer As Byte() = m_stream.GetBuffer()
+                Dim buffer As Byte() = m_stream.ToArray()
                 m_stream.Close()
                 _StartDate = Replace(_StartDate, "/", "_")
                 _EndDate = Replace(_EndDate, "/", "_")

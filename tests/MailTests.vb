@@ -163,6 +163,56 @@ Public Class MailTests
         Assert.Equal(1, Logged("Upload: incoming/"))
     End Sub
 
+    ''' <summary>External Reporting opened by a report (report mode), e-mailing through SendAttachment or not.</summary>
+    Private Shared Function ReportMode(ByVal useSendAttachment As Boolean) As ExternalReporting
+        Dim report As New C1.C1Report.C1Report With {.ReportName = "Billing", .ReportDefinition = "Charges of the week"}
+        Dim screen As New ExternalReporting(report, "3/4/2026", "3/5/2026", useSendAttachment)
+        screen.Show()
+        Return screen
+    End Function
+
+    ''' <summary>The bytes of the first base64 attachment of a received message.</summary>
+    Private Shared Function AttachmentOf(ByVal message As String) As Byte()
+        Dim lines As String() = message.Substring(message.IndexOf("filename=")).Split({vbCrLf, vbLf}, StringSplitOptions.None)
+        Dim body = lines.SkipWhile(Function(l) l <> "").Skip(1).TakeWhile(Function(l) l <> "" AndAlso Not l.StartsWith("--"))
+        Return Convert.FromBase64String(String.Concat(body))
+    End Function
+
+    ''' <summary>A whole PDF: nothing follows its %%EOF but a line end.</summary>
+    Private Shared Sub AssertWholePdf(ByVal data As Byte())
+        Dim text As String = System.Text.Encoding.ASCII.GetString(data)
+        Assert.StartsWith("%PDF-", text)
+        Assert.EndsWith("%%EOF", text.TrimEnd(ControlChars.Cr, ControlChars.Lf))
+    End Sub
+
+    Private Function Received(ByVal subject As String) As String
+        Return Directory.GetFiles(Path.Combine(mail.Folder, "smtp", "new")).Select(Function(f) File.ReadAllText(f)).Single(Function(m) m.Contains("Subject: " & subject))
+    End Function
+
+    <Fact>
+    Public Sub ExternalReportingSendsTheRenderedReportWhole()
+        dbHelper.ExecuteNonQuery(swglobals.gDBConnection1, CommandType.Text,
+            "insert into external_entities (facility_id, mail_to, ftp_host, ftp_user, ftp_password, ftp_port, ftp_secure_SSL, ftp_anonymous, ftp_passive, ftp_upload_folder, ftp_prefix) " &
+            "values (@id, '', '127.0.0.1', '', 'office@example.com', '2121', 'None', 'Y', 'Y', '', 'incoming/')", New SqlParameter("@id", 802))
+        Using screen As ExternalReporting = ReportMode(False)
+            screen.populateFields(802)
+            Assert.Equal({"Upload was successful"}, MessagesOf(Sub() Find(Of Button)(screen, "btnSend").PerformClick()))
+        End Using
+        AssertWholePdf(File.ReadAllBytes(Path.Combine(mail.Folder, "ftp", "incoming", "Billing_3_4_2026_to_3_5_2026.pdf")))
+
+        ' E-mailed, the report is attached as a file, or through SendAttachment.
+        For Each useSendAttachment In {False, True}
+            Using screen As ExternalReporting = ReportMode(useSendAttachment)
+                Find(Of RadioButton)(screen, "rbEmail").Checked = True
+                Find(Of TextBox)(screen, "txtEMTo").Text = "billing@example.com"
+                Find(Of TextBox)(screen, "txtEMSubject").Text = "Billing " & useSendAttachment
+                Assert.Equal({If(useSendAttachment, "The report has been sent.", "Message sent successfully")},
+                             MessagesOf(Sub() Find(Of Button)(screen, "btnSend").PerformClick()))
+            End Using
+            AssertWholePdf(AttachmentOf(Received("Billing " & useSendAttachment)))
+        Next
+    End Sub
+
     <Fact>
     Public Sub ExternalReportingRefusesAnInvalidAddress()
         Using screen As ExternalReporting = Reporting()
