@@ -329,7 +329,7 @@ Partial Public Class QualityReporting
                     If diagnosisDate = dtNullToEmpty(rdr.Item("visit_date")).ToShortDateString Then
 
                         diagnosisActive.StartDt = dtNullToEmpty(rdr.Item("visit_date")).ToShortDateString
-                        diagnosisActive.Code = bigintNullToEmpty(rdr.Item("code")).ToString
+                        diagnosisActive.Code = sNullToEmpty(rdr.Item("code"))
                         LookupCodeSets(165, diagnosisActive.Code, diagnosisActive.CodeSystem, diagnosisActive.CodeSystemName, diagnosisActive.Description, diagnosisActive.ValueSet)
                         qumstats.PatientDataSection.Add(diagnosisActive)
 

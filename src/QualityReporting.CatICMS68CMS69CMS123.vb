@@ -334,7 +334,7 @@ Partial Public Class QualityReporting
                     If Counter = 0 Then AssessmentDate = dtNullToEmpty(dr.Item("visit_date")).ToShortDateString
                     If AssessmentDate = dtNullToEmpty(dr.Item("visit_date")).ToShortDateString Then
                         Diagnosis.StartDt = dtNullToEmpty(dr.Item("visit_date")).ToShortDateString
-                        Diagnosis.Code = bigintNullToEmpty(dr.Item("code")).ToString
+                        Diagnosis.Code = sNullToEmpty(dr.Item("code"))
                         LookupCodeSets(123, Diagnosis.Code, Diagnosis.CodeSystem, Diagnosis.CodeSystemName, _
                                            Diagnosis.Description, Diagnosis.ValueSet)
                         Stats.PatientDataSection.Add(Diagnosis)

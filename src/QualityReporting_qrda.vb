@@ -59,7 +59,8 @@ Partial Public Class QualityReporting
                 ' "Pneumococcal Vaccine" becomes a medication administered, "Pneumococcal
                 ' Vaccine Administered" becomes a procedure performed, and any other name
                 ' becomes a risk category. The names are compared as exact, case-sensitive
-                ' strings against the table text.
+                ' strings against the table text. A patient without a code in the period adds
+                ' nothing.
                 If valueset = "Pneumococcal Vaccine" Then
                     With medicationadmin
                         .StartDt = valuedate
@@ -79,7 +80,7 @@ Partial Public Class QualityReporting
                         LookupCodeSets(127, .Code, .CodeSystem, .CodeSystemName, .Description, .ValueSet)
                     End With
                     measurestats.PatientDataSection.Add(procedureperform)
-                Else
+                ElseIf procedurecode <> "" Then
                     With riskcategory
                         .EndDt = valuedate
                         .StartDt = valuedate

@@ -50,14 +50,15 @@ Public Class QrdaTests
     Private Const Hispanic As Integer = 2
 
     Private Shared bRows As Boolean
-    Private Shared Ada, Bob, Cy, Dee As Integer
+    Private Shared Ada, Bob, Cy, Dee, Fay As Integer
 
     ''' <summary>
     ''' Connects and makes, once, the rows the screen's jobs run on: the provider, the office, the
-    ''' value sets and three patients seen by the provider in 2014. Ada (73, White, not Hispanic,
+    ''' value sets and the patients seen by the provider in 2014. Ada (73, White, not Hispanic,
     ''' Medicare) had her pneumococcal vaccine and a fall screening; Bob (68, Black, Hispanic,
     ''' private insurance) has a medical reason not to be screened; Cy (53, Asian) is diabetic and
-    ''' lost his left foot in February and his right foot in June; Dee (79) was seen at a nursing facility.
+    ''' lost his left foot in February and his right foot in June; Dee (79) was seen at a nursing facility;
+    ''' Fay (29) has hypertension and became pregnant in July.
     ''' </summary>
     Private Shared Sub MakeRows()
         Connect()
@@ -77,9 +78,12 @@ Public Class QrdaTests
             New String() {"139", "73830-2", "LOINC", "Falls Screening", "2.16.840.1.113883.3.464.1003.118.12.1028", "Fall risk assessment"},
             New String() {"139", "183932001", "SNOMEDCT", "Medical Reason", "2.16.840.1.113883.3.526.3.1007", "Procedure contraindicated"},
             New String() {"123", "99213", "CPT", "Office Visit", "2.16.840.1.113883.3.464.1003.101.12.1001", "Office visit"},
-            New String() {"123", "25000", "ICD9CM", "Diabetes", "2.16.840.1.113883.3.464.1003.103.12.1001", "Diabetes mellitus"},
-            New String() {"123", "89510", "ICD9CM", "Left Foot Amputee", "2.16.840.1.113883.3.464.1003.113.12.1059", "Amputation of left foot"},
-            New String() {"123", "89520", "ICD9CM", "Right Foot Amputee", "2.16.840.1.113883.3.464.1003.113.12.1060", "Amputation of right foot"}}
+            New String() {"123", "250.00", "ICD9CM", "Diabetes", "2.16.840.1.113883.3.464.1003.103.12.1001", "Diabetes mellitus"},
+            New String() {"123", "896.0", "ICD9CM", "Left Foot Amputee", "2.16.840.1.113883.3.464.1003.113.12.1059", "Amputation of left foot"},
+            New String() {"123", "896.1", "ICD9CM", "Right Foot Amputee", "2.16.840.1.113883.3.464.1003.113.12.1060", "Amputation of right foot"},
+            New String() {"165", "99213", "CPT", "Office Visit", "2.16.840.1.113883.3.464.1003.101.12.1001", "Office visit"},
+            New String() {"165", "401.9", "ICD9CM", "Essential Hypertension", "2.16.840.1.113883.3.464.1003.104.12.1011", "Essential hypertension"},
+            New String() {"165", "V22.2", "ICD9CM", "Pregnancy", "2.16.840.1.113883.3.526.3.378", "Pregnant state"}}
             Sql("insert into codes..cqm_value_sets (cms_id, code, code_system, value_set_name, value_set_oid, description) values (@p0, @p1, @p2, @p3, @p4, @p5)",
                  CInt(row(0)), row(1), row(2), row(3), row(4), row(5))
         Next
@@ -93,12 +97,16 @@ Public Class QrdaTests
         Sql("update phys_exam_quality_measures set fall_exception_code = 183932001 where visit_id = @p0", visitId)
 
         Cy = Patient("Cy", "Male", New Date(1960, 7, 7), "Asian", NotHispanic, "5", caseId)
-        Diagnose(Visit(Cy, caseId, New Date(2014, 2, 3), "99213"), "25000")
-        Diagnose(Visit(Cy, caseId, New Date(2014, 2, 17), "99213"), "89510")
-        Diagnose(Visit(Cy, caseId, New Date(2014, 6, 2), "99213"), "89520")
+        Diagnose(Visit(Cy, caseId, New Date(2014, 2, 3), "99213"), "250.00")
+        Diagnose(Visit(Cy, caseId, New Date(2014, 2, 17), "99213"), "896.0")
+        Diagnose(Visit(Cy, caseId, New Date(2014, 6, 2), "99213"), "896.1")
 
         Dee = Patient("Dee", "Female", New Date(1935, 1, 20), "White", NotHispanic, "1", caseId)
         Visit(Dee, caseId, New Date(2014, 5, 5), "99304")
+
+        Fay = Patient("Fay", "Female", New Date(1985, 3, 3), "White", NotHispanic, "5", caseId)
+        Diagnose(Visit(Fay, caseId, New Date(2014, 5, 12), "99213"), "401.9")
+        Diagnose(Visit(Fay, caseId, New Date(2014, 7, 1), "99213"), "V22.2")
     End Sub
 
     ''' <summary>A fresh folder as mu_setup.ccr_path, where the screen saves its files.</summary>
@@ -200,12 +208,16 @@ Public Class QrdaTests
 
         ' Cy's exclusion: the amputation of his first exclusion date only.
         ns = Load(Directory.GetFiles(folder, "qrda1_" & Cy & "_*.xml").Single())
-        Assert.Equal(1, LoadedDoc.SelectNodes("//h:observation[h:templateId/@root='2.16.840.1.113883.10.20.24.3.11'][h:value/@code='89510']", ns).Count)
-        Assert.Equal(0, LoadedDoc.SelectNodes("//h:observation[h:value/@code='89520']", ns).Count)
+        Assert.Equal(1, LoadedDoc.SelectNodes("//h:observation[h:templateId/@root='2.16.840.1.113883.10.20.24.3.11'][h:value/@code='896.0']", ns).Count)
+        Assert.Equal(0, LoadedDoc.SelectNodes("//h:observation[h:value/@code='896.1']", ns).Count)
 
         ' Dee is in CMS 139 through her nursing facility visit alone.
         ns = Load(Directory.GetFiles(folder, "qrda1_" & Dee & "_*.xml").Single())
         Assert.Equal(1, LoadedDoc.SelectNodes("//h:encounter[h:code/@code='99304']", ns).Count)
+
+        ' Fay's CMS 165 exclusion: her pregnancy.
+        ns = Load(Directory.GetFiles(folder, "qrda1_" & Fay & "_*.xml").Single())
+        Assert.Equal(1, LoadedDoc.SelectNodes("//h:observation[h:templateId/@root='2.16.840.1.113883.10.20.24.3.11'][h:value/@code='V22.2']", ns).Count)
     End Sub
 
     <Fact>
@@ -219,6 +231,20 @@ Public Class QrdaTests
             Assert.Empty(MessagesOf(Sub() Find(Of Button)(screen, "pbGetMetrics").PerformClick()))
             Assert.Equal("1 0 0 0", MetricRow(screen, "127"))
         End Using
+    End Sub
+
+    <Fact>
+    Public Sub ExportAfterTheRangeIsNarrowedAddsNoEmptyRiskCategory()
+        MakeRows()
+        Dim folder As String = ReportFolder()
+        Using screen As QualityReporting = OpenScreen(FromDate, ToDate, False)
+            Assert.Empty(MessagesOf(Sub() Find(Of Button)(screen, "pbGetMetrics").PerformClick()))
+            ' Ada's pneumococcal vaccine (March 10) falls before the narrowed range.
+            Find(Of DateTimePicker)(screen, "dtpFromDate").Value = New Date(2014, 4, 1)
+            Assert.Empty(MessagesOf(Sub() Find(Of Button)(screen, "pbExportMetrics").PerformClick()))
+        End Using
+        Dim ns As XmlNamespaceManager = Load(Directory.GetFiles(folder, "qrda1_" & Ada & "_*.xml").Single())
+        Assert.Equal(0, LoadedDoc.SelectNodes("//h:observation[h:templateId/@root='2.16.840.1.113883.10.20.24.3.69']", ns).Count)
     End Sub
 
     <Fact>
