@@ -132,14 +132,14 @@ Partial Public Class MeaningfulUseStatistics
         sSQL &= " and c.result_type = 'Y'"
         'Performance Met
         sSQL &= " select @nPerformanceMet = count(*) "
-        ' Performance is counted from lab results created in the range, whatever the creation date
-        ' of the order. Each result row counts, so it is not limited to orders in the eligible
-        ' count.
-        sSQL &= " from patient_lab_results a, patient_orders_detail b, orders c, patient_orders d "
-        sSQL &= " where a.create_dt between '" & dtpFromDate.Value.ToShortDateString & "' and '" & dtpToDate.Value.ToShortDateString & " 23:59'"
+        ' Performance counts the eligible order detail lines that have a lab result created in the
+        ' range, each line once however many results it has.
+        sSQL &= " from patient_orders_detail b, orders c, patient_orders d "
+        sSQL &= " where d.create_dt between '" & dtpFromDate.Value.ToShortDateString & "' and '" & dtpToDate.Value.ToShortDateString & " 23:59'"
         sSQL &= " and d.provider_id = " & cmbProvider.SelectedValue.ToString
-        sSQL &= " and a.patient_id = b.patient_id and a.patient_order_id = b.patient_order_id and a.order_id = b.order_id and b.order_id = c.order_id "
-        sSQL &= " and a.patient_id = d.patient_id and a.patient_order_id = d.patient_order_id "
+        sSQL &= " and exists (select * from patient_lab_results a where a.create_dt between '" & dtpFromDate.Value.ToShortDateString & "' and '" & dtpToDate.Value.ToShortDateString & " 23:59'"
+        sSQL &= " and a.patient_id = b.patient_id and a.patient_order_id = b.patient_order_id and a.order_id = b.order_id) and b.order_id = c.order_id "
+        sSQL &= " and d.patient_id = b.patient_id and d.patient_order_id = b.patient_order_id "
         sSQL &= " and c.result_type = 'Y'"
 
         sSQL &= " "
@@ -174,6 +174,7 @@ Partial Public Class MeaningfulUseStatistics
         NumeratorSQL &= " from patient_lab_results a, patient_orders_detail b, orders c, patient_orders d, patient p "
         NumeratorSQL &= " where a.create_dt between '" & dtpFromDate.Value.ToShortDateString & "' and '" & dtpToDate.Value.ToShortDateString & " 23:59'"
         NumeratorSQL &= " and d.provider_id = " & cmbProvider.SelectedValue.ToString
+        NumeratorSQL &= " and d.create_dt between '" & dtpFromDate.Value.ToShortDateString & "' and '" & dtpToDate.Value.ToShortDateString & " 23:59'"
         NumeratorSQL &= " and a.patient_id = b.patient_id and a.patient_order_id = b.patient_order_id and a.order_id = b.order_id and b.order_id = c.order_id "
         NumeratorSQL &= " and a.patient_id = d.patient_id and a.patient_order_id = d.patient_order_id "
         NumeratorSQL &= " and c.result_type = 'Y' and a.patient_id = p.patient_id "

@@ -103,11 +103,11 @@ Public Class MuTests
                {9401, adams, "lab", "Completed", ProviderA, #2/10/2024#, 9301}, {9402, frank, "lab", "Pending", ProviderA, #8/8/2024#, 9301},
                {9403, clark, "XRay", "Completed", ProviderA, #4/4/2024#, 9303}, {9404, adams, "XRay", "Pending", ProviderA, #2/10/2024#, 9303},
                {9407, frank, "XRay", "Completed", ProviderA, #8/8/2024#, 9303}, {9405, evans, "lab", "Completed", ProviderB, #6/6/2024#, 9301},
-               {9406, davis, "lab", "Completed", ProviderA, #1/5/2025#, 9301})
+               {9406, davis, "lab", "Completed", ProviderA, #1/5/2025#, 9301}, {9408, adams, "lab", "Completed", ProviderA, #12/20/2023#, 9301})
         Sql("insert into patient_orders_detail (patient_id, patient_order_id, order_id) values (@p0, 9401, 9302)", adams)
         Insert("insert into patient_lab_results (lab_result_id, patient_id, patient_order_id, order_id, create_dt) values (@p0, @p1, @p2, @p3, @p4)",
                {9501, adams, 9401, 9301, #2/12/2024#}, {9502, adams, 9401, 9302, #2/12/2024#}, {9503, evans, 9405, 9301, #6/7/2024#},
-               {9504, davis, 9406, 9301, #1/6/2025#})
+               {9504, davis, 9406, 9301, #1/6/2025#}, {9505, adams, 9408, 9301, #1/3/2024#}, {9506, adams, 9401, 9301, #2/13/2024#})
         Sql("insert into patient_images (patient_id, patient_order_id, order_id, image_path) values (@p0, 9403, 9303, 'chest.jpg')", clark)
         Sql("insert into patient_reminders_status (patient_id, decision_id, provider_id, action, communicate_by_preference, communication_dt) values (@p0, 9701, 9201, 'Done', 'Y', '3/1/2024')", adams)
         Sql("insert into patient_reminders_status (patient_id, decision_id, provider_id, action, communicate_by_preference, communication_dt) values (@p0, 9701, 9202, 'Done', 'N', '3/2/2024')", evans)
@@ -172,7 +172,7 @@ Public Class MuTests
                           "5 4 80.00", "4 3 75.00",                ' A's 5 prescriptions of the year, 4 completed, 3 of them sent
                           "4 2 50.00",                             ' demographics (Baker: no race, Frank: no language)
                           "4 2 50.00", "4 3 75.00", "3 2 66.67",   ' vitals: all (Baker, 2, needs no BP), height/weight, BP from age 3
-                          "3 1 33.33", "3 2 66.67",                ' smoking from age 13, lab results of 3 ordered tests
+                          "3 1 33.33", "3 2 66.67",                ' smoking from age 13, lab results of 3 tests ordered in the year
                           "2 1 50.00",                             ' reminders of A's patients of the age (Evans was seen by B)
                           "4 1 25.00", "4 2 50.00",                ' timely access sent, viewed
                           "3 2 66.67", "4 2 50.00",                ' summaries of 3 office visits (Frank's in 3 days), education
@@ -241,6 +241,8 @@ Public Class MuTests
             Assert.Equal({"MuAdams", "MuClark", "MuFrank"}, PatientList(screen, 9, 5))
             ' Smoking's list joins the medical history with *=, so Clark, who has none, is listed too.
             Assert.Equal({"MuAdams", "MuClark", "MuFrank"}, PatientList(screen, 10, 5))
+            ' The results of tests ordered in the year, one row each: Adams's three (two of one test).
+            Assert.Equal({"MuAdams", "MuAdams", "MuAdams"}, PatientList(screen, 11, 6))
             Assert.Equal({"MuAdams", "MuFrank"}, PatientList(screen, 15, 6))
             Assert.Equal({"MuAdams", "MuBaker"}, PatientList(screen, 12, 5))
         End Using
