@@ -131,6 +131,19 @@ Public Class MailTests
         Return screen
     End Function
 
+    ''' <summary>The one message the SMTP server received with that subject.</summary>
+    Private Function Received(ByVal subject As String) As String
+        Return Directory.GetFiles(Path.Combine(mail.Folder, "smtp", "new")).Select(Function(f) File.ReadAllText(f)).Single(Function(m) m.Contains("Subject: " & subject))
+    End Function
+
+    ''' <summary>An external entity that uploads anonymously to the FTP server, into the folder and with the prefix given.</summary>
+    Private Shared Sub FtpFacility(ByVal id As Integer, ByVal folder As String, ByVal prefix As String)
+        dbHelper.ExecuteNonQuery(swglobals.gDBConnection1, CommandType.Text,
+            "insert into external_entities (facility_id, mail_to, ftp_host, ftp_user, ftp_password, ftp_port, ftp_secure_SSL, ftp_anonymous, ftp_passive, ftp_upload_folder, ftp_prefix) " &
+            "values (@id, '', '127.0.0.1', '', 'office@example.com', '2121', 'None', 'Y', 'Y', @folder, @prefix)",
+            New SqlParameter("@id", id), New SqlParameter("@folder", folder), New SqlParameter("@prefix", prefix))
+    End Sub
+
     Private Shared Function Logged(ByVal description As String) As Integer
         Return CInt(dbHelper.ExecuteDataset(swglobals.gDBConnection1, CommandType.Text, "select count(*) from audit_trail where description = @d",
                                            New SqlParameter("@d", description)).Tables(0).Rows(0)(0))
@@ -144,7 +157,7 @@ Public Class MailTests
             Find(Of TextBox)(screen, "txtEMSubject").Text = "Referral for Jane"
             Assert.Equal({"Message sent successfully"}, MessagesOf(Sub() Find(Of Button)(screen, "btnSend").PerformClick()))
         End Using
-        Dim sent As String = Directory.GetFiles(Path.Combine(mail.Folder, "smtp", "new")).Select(Function(f) File.ReadAllText(f)).Single(Function(m) m.Contains("Subject: Referral for Jane"))
+        Dim sent As String = Received("Referral for Jane")
         Assert.Contains("X-RcptTo: dr.smith@example.com", sent)
         Assert.Contains("filename=referral.pdf", sent)
         Assert.Equal(1, Logged("E-Mail: Referral for Jane"))
@@ -152,9 +165,7 @@ Public Class MailTests
 
     <Fact>
     Public Sub ExternalReportingUploadsTheChosenFileWithTheFacilitysFtpSettings()
-        dbHelper.ExecuteNonQuery(swglobals.gDBConnection1, CommandType.Text,
-            "insert into external_entities (facility_id, mail_to, ftp_host, ftp_user, ftp_password, ftp_port, ftp_secure_SSL, ftp_anonymous, ftp_passive, ftp_upload_folder, ftp_prefix) " &
-            "values (@id, '', '127.0.0.1', '', 'office@example.com', '2121', 'None', 'Y', 'Y', 'incoming', '')", New SqlParameter("@id", 801))
+        FtpFacility(801, "incoming", "")
         Using screen As ExternalReporting = Reporting()
             screen.populateFields(801)
             Assert.Equal({"Upload completed successfully"}, MessagesOf(Sub() Find(Of Button)(screen, "btnSend").PerformClick()))
@@ -185,15 +196,9 @@ Public Class MailTests
         Assert.EndsWith("%%EOF", text.TrimEnd(ControlChars.Cr, ControlChars.Lf))
     End Sub
 
-    Private Function Received(ByVal subject As String) As String
-        Return Directory.GetFiles(Path.Combine(mail.Folder, "smtp", "new")).Select(Function(f) File.ReadAllText(f)).Single(Function(m) m.Contains("Subject: " & subject))
-    End Function
-
     <Fact>
     Public Sub ExternalReportingSendsTheRenderedReportWhole()
-        dbHelper.ExecuteNonQuery(swglobals.gDBConnection1, CommandType.Text,
-            "insert into external_entities (facility_id, mail_to, ftp_host, ftp_user, ftp_password, ftp_port, ftp_secure_SSL, ftp_anonymous, ftp_passive, ftp_upload_folder, ftp_prefix) " &
-            "values (@id, '', '127.0.0.1', '', 'office@example.com', '2121', 'None', 'Y', 'Y', '', 'incoming/')", New SqlParameter("@id", 802))
+        FtpFacility(802, "", "incoming/")
         Using screen As ExternalReporting = ReportMode(False)
             screen.populateFields(802)
             Assert.Equal({"Upload was successful"}, MessagesOf(Sub() Find(Of Button)(screen, "btnSend").PerformClick()))
